@@ -1,0 +1,81 @@
+' User settings of the program (user.config): the main window's size, place and state.
+Namespace My
+
+    Partial Friend NotInheritable Class MySettings
+        Inherits Global.System.Configuration.ApplicationSettingsBase
+
+        Private Shared ReadOnly defaultInstance As MySettings =
+            CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New MySettings()), MySettings)
+
+        Public Shared ReadOnly Property [Default]() As MySettings
+            Get
+                Return defaultInstance
+            End Get
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>
+        Public Property WindowWidth() As Double
+            Get
+                Return CType(Me("WindowWidth"), Double)
+            End Get
+            Set(ByVal value As Double)
+                Me("WindowWidth") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>
+        Public Property WindowHeight() As Double
+            Get
+                Return CType(Me("WindowHeight"), Double)
+            End Get
+            Set(ByVal value As Double)
+                Me("WindowHeight") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>
+        Public Property WindowLocationX() As Double
+            Get
+                Return CType(Me("WindowLocationX"), Double)
+            End Get
+            Set(ByVal value As Double)
+                Me("WindowLocationX") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>
+        Public Property WindowLocationY() As Double
+            Get
+                Return CType(Me("WindowLocationY"), Double)
+            End Get
+            Set(ByVal value As Double)
+                Me("WindowLocationY") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("")>
+        Public Property WindowState() As String
+            Get
+                Return CType(Me("WindowState"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("WindowState") = value
+            End Set
+        End Property
+    End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleName()>
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.Aquarius3.My.MySettings
+            Get
+                Return Global.Aquarius3.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+
+End Namespace
