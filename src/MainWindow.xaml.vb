@@ -204,7 +204,7 @@ Partial Public Class Window1
     ''' <summary>
     ''' The list is rebuilt from scratch each time the tab gets focus.
     ''' </summary>
-    Private Sub TabCtrlRightDaten_GotFocus(sender As Object, e As System.Windows.RoutedEventArgs)
+    Private Sub TabCtrlRightDaten_GotFocus(sender As Object, e As System.Windows.RoutedEventArgs) Handles TabCtrlRightDaten.GotFocus
         DatenUpdate()
     End Sub
     Private Sub DatenHighlightOn(sender As Object, e As System.Windows.RoutedEventArgs)
@@ -442,6 +442,9 @@ Partial Public Class Window1
             MessageBox.Show("Fehler bei Zugriff auf Server", "Web Synchronisation Fehler", MessageBoxButton.OK)
 
         End Try
+    End Sub
+    Private Sub MenDateiBeenden_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles MenDateiBeenden.Click
+        Close()
     End Sub
 #End Region
 

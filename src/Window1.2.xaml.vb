@@ -265,12 +265,12 @@ Partial Public Class Window1
         ' The panel and its event handlers are created only once, so repeated calls do not
         ' subscribe twice. LoadData runs on every call.
         If _LeftDBpanel Is Nothing Then
-            _LeftDBpanel = New d(True, True)
+            _LeftDBpanel = New UCDBPanel(True, True)
             LeftBlockGrid.Children.Add(_LeftDBpanel)
             ' This runs from Loaded, so layout has given LeftBlockGrid its actual size.
             _LeftDBpanel.SetSize(LeftBlockGrid.ActualWidth, LeftBlockGrid.ActualHeight)
-            AddHandler _LeftDBpanel.HoroskopClick, New d.HoroskopClickEventHandler(AddressOf EventLoadNewHoroskop)
-            AddHandler _LeftDBpanel.HoroskopRemove, New d.HoroskopRemoveEventHandler(AddressOf EventRemoveHoroskop)
+            AddHandler _LeftDBpanel.HoroskopClick, New UCDBPanel.HoroskopClickEventHandler(AddressOf EventLoadNewHoroskop)
+            AddHandler _LeftDBpanel.HoroskopRemove, New UCDBPanel.HoroskopRemoveEventHandler(AddressOf EventRemoveHoroskop)
 
         End If
         _LeftDBpanel.LoadData(False)
