@@ -285,7 +285,7 @@ Public Class DiaExportImport
                     Return True
             End Select
 
-            If mDBServiceHoroskop.serviceHoroscopeWrite(myPersonItem2, myPersonItem, RetSave, NewPersonID) <> mDBServiceHoroskop.DBServiceResult.Ok Then
+            If mDBServiceHoroskop.serviceHoroscopeWrite(myPersonItem2, myPersonItem, RetSave, NewPersonID) <> mDBServiceHoroskop.DBServiceResult.Success Then
                 WriteLogfile("Error in function PersonWrite; line: " & ConcStringArray(pRow), True)
                 MessageBox.Show("Error in function PersonWrite; line: " & ConcStringArray(pRow))
                 Return False
@@ -327,7 +327,7 @@ Public Class DiaExportImport
                 Return True
             End If
 
-            If mDBServiceHoroskop.serviceHoroscopeWrite(myPersonItem2, myPersonItem, RetSave, 0) <> mDBServiceHoroskop.DBServiceResult.Ok Then  'Wenn bereits vorhanden; Eintrag überschreiben 
+            If mDBServiceHoroskop.serviceHoroscopeWrite(myPersonItem2, myPersonItem, RetSave, 0) <> mDBServiceHoroskop.DBServiceResult.Success Then  'Wenn bereits vorhanden; Eintrag überschreiben 
                 WriteLogfile("Error in function PersonWrite; line: " & ConcStringArray(pRow), True)
                 MessageBox.Show("Error in function PersonWrite; line: " & ConcStringArray(pRow))
                 Return False
@@ -412,7 +412,7 @@ Public Class DiaExportImport
                 Return True
             End If
 
-            If mDBServiceHoroskop.serviceHoroscopeWrite(myPersonItem2, myPersonItem, RowOrt, 0) = mDBServiceHoroskop.DBServiceResult.Ok Then  'Wenn bereits vorhanden; Eintrag überschreiben 
+            If mDBServiceHoroskop.serviceHoroscopeWrite(myPersonItem2, myPersonItem, RowOrt, 0) = mDBServiceHoroskop.DBServiceResult.Success Then  'Wenn bereits vorhanden; Eintrag überschreiben 
             Else
                 WriteLogfile("Error in function PersonWrite; line: " & ConcStringArray(pRow), True)
                 Return False
@@ -494,7 +494,7 @@ Public Class DiaExportImport
                 WriteLogfile(message, True)
                 Return True
             End If
-            If mDBServiceHoroskop.PPRelationWrite(pRow(0), LocalIDFrom, LocalIDto, False) <> mDBServiceHoroskop.DBServiceResult.Ok Then
+            If mDBServiceHoroskop.PPRelationWrite(pRow(0), LocalIDFrom, LocalIDto, False) <> mDBServiceHoroskop.DBServiceResult.Success Then
                 WriteLogfile("Error in function PPRelationWrite; line " & ConcStringArray(pRow), True)
                 MessageBox.Show("Error in function PPRelationWrite; line " & ConcStringArray(pRow))
                 Return False

@@ -142,7 +142,7 @@ Public Class DiaMondkalender
 
         For II = 1 To objID_AscendingMoonnode
             Dim ChB As New CheckBox
-            ChB.IsChecked = IsActive(II)
+            ChB.IsChecked = mPlaneten.IsActive(II)
             ChB.Content = getName(II)
             ChB.Margin = New Thickness(2, 2, 2, 2)
             ChB.VerticalAlignment = VerticalAlignment.Center
@@ -150,7 +150,7 @@ Public Class DiaMondkalender
             ' Tag holds the object ID that the change handlers use as array index.
             ChB.Tag = II
             StackPanelAspektePlaneten.Children.Add(ChB)
-            _aPlanetAktiv(II) = IsActive(II)
+            _aPlanetAktiv(II) = mPlaneten.IsActive(II)
 
             AddHandler ChB.Click, AddressOf SettingsPlanet_Changed
         Next
@@ -741,12 +741,12 @@ Public Class DiaMondkalender
         ParameterHorWrite(eParameterType.Unspecified, 0, 0, eParameterID.ParIDHor_MondkalenderEnd, TextBoxEndDate.Text, False)
         ParameterHorWrite(eParameterType.Unspecified, 0, 0, eParameterID.ParIDHor_MondkalenderTierkreisArt, _zodiac, False)
 
-        ParameterHorWrite(eParameterType.Unspecified, 0, 1, eParameterID.ParIDHor_MondkalenderSelection, CheckBoxAspekte.IsChecked, False)
-        ParameterHorWrite(eParameterType.Unspecified, 0, 2, eParameterID.ParIDHor_MondkalenderSelection, CheckBoxAufAbsteigend.IsChecked, False)
-        ParameterHorWrite(eParameterType.Unspecified, 0, 3, eParameterID.ParIDHor_MondkalenderSelection, CheckBoxEklipsen.IsChecked, False)
-        ParameterHorWrite(eParameterType.Unspecified, 0, 4, eParameterID.ParIDHor_MondkalenderSelection, CheckBoxPeriApi.IsChecked, False)
-        ParameterHorWrite(eParameterType.Unspecified, 0, 5, eParameterID.ParIDHor_MondkalenderSelection, CheckBoxRichtung.IsChecked, False)
-        ParameterHorWrite(eParameterType.Unspecified, 0, 6, eParameterID.ParIDHor_MondkalenderSelection, CheckBoxZeichenwechsel.IsChecked, True)
+        ParameterHorWrite(eParameterType.Unspecified, 0, 1, eParameterID.ParIDHor_MondkalenderSelection, CBool(CheckBoxAspekte.IsChecked), False)
+        ParameterHorWrite(eParameterType.Unspecified, 0, 2, eParameterID.ParIDHor_MondkalenderSelection, CBool(CheckBoxAufAbsteigend.IsChecked), False)
+        ParameterHorWrite(eParameterType.Unspecified, 0, 3, eParameterID.ParIDHor_MondkalenderSelection, CBool(CheckBoxEklipsen.IsChecked), False)
+        ParameterHorWrite(eParameterType.Unspecified, 0, 4, eParameterID.ParIDHor_MondkalenderSelection, CBool(CheckBoxPeriApi.IsChecked), False)
+        ParameterHorWrite(eParameterType.Unspecified, 0, 5, eParameterID.ParIDHor_MondkalenderSelection, CBool(CheckBoxRichtung.IsChecked), False)
+        ParameterHorWrite(eParameterType.Unspecified, 0, 6, eParameterID.ParIDHor_MondkalenderSelection, CBool(CheckBoxZeichenwechsel.IsChecked), True)
 
 
         'set Planeten-Aspekte

@@ -192,10 +192,10 @@ Partial Public Class DiaPrintTexte
             ' ----------------------- Aspekte
             For bez = 1 To maxObjectExtendedPlanetsArabic
 
-                aspekt = _Horoskop.Aspects(bez, kp, eHoroskopTyp.NatalGeo).AspectType
+                aspekt = _Horoskop.Aspects(bez, kp, clHoroskop.eAspKat.Normal).AspectType
                 If aspekt <> 0 Then
                     ' --------- Check for Orbis
-                    If CSng((mPlaneten.GetPlanetOrbis(bez) + mPlaneten.GetPlanetOrbis(kp)) / 2.0F * (mAspekte.AspekteHoroskoptypOrbisPercent(aspekt) / 100.0)) < _Horoskop.Aspects(bez, kp, eHoroskopTyp.NatalGeo).Orbis Then
+                    If CSng((mPlaneten.GetPlanetOrbis(bez) + mPlaneten.GetPlanetOrbis(kp)) / 2.0F * (mAspekte.AspekteHoroskoptypOrbisPercent(aspekt) / 100.0)) < _Horoskop.Aspects(bez, kp, clHoroskop.eAspKat.Normal).Orbis Then
                         aspekt = 0
                     End If
                 End If
@@ -213,8 +213,8 @@ Partial Public Class DiaPrintTexte
                     If (_Horoskop.RefHoroskopList.Count > 0) Then
                         Dim refHor As clHoroskop.sRefHoroskopItem
                         refHor = _Horoskop.RefHoroskopList(_Horoskop.RefHoroskopIndexForAspektwiederholung)
-                        aspektOrbis = refHor.RefHoroskop.Aspects(bez, kp, eHoroskopTyp.NatalGeo).Orbis
-                        bezugAspekt = refHor.RefHoroskop.Aspects(bez, kp, eHoroskopTyp.NatalGeo).AspectType
+                        aspektOrbis = refHor.RefHoroskop.Aspects(bez, kp, clHoroskop.eAspKat.Normal).Orbis
+                        bezugAspekt = refHor.RefHoroskop.Aspects(bez, kp, clHoroskop.eAspKat.Normal).AspectType
 
                         If CSng((mPlaneten.GetPlanetOrbis(bez) + mPlaneten.GetPlanetOrbis(kp)) / 2.0F * (mAspekte.AspekteHoroskoptypOrbisPercent(aspekt) / 100.0)) < aspektOrbis Then
                             bezugAspekt = 0
@@ -430,10 +430,10 @@ Partial Public Class DiaPrintTexte
 
             ' --------- Aspekte
             For bez = 1 To maxObjectExtendedPlanetsArabic
-                aspekt = _Horoskop.Aspects(bez, kp, eHoroskopTyp.NatalGeo).AspectType
+                aspekt = _Horoskop.Aspects(bez, kp, clHoroskop.eAspKat.Normal).AspectType
                 If (aspekt <> 0) Then
                     ' --------- Check for Orbis
-                    If CSng((mPlaneten.GetPlanetOrbis(bez) + mPlaneten.GetPlanetOrbis(kp)) / 2.0F * (mAspekte.AspekteHoroskoptypOrbisPercent(aspekt) / 100.0)) < _Horoskop.Aspects(bez, kp, eHoroskopTyp.NatalGeo).Orbis Then
+                    If CSng((mPlaneten.GetPlanetOrbis(bez) + mPlaneten.GetPlanetOrbis(kp)) / 2.0F * (mAspekte.AspekteHoroskoptypOrbisPercent(aspekt) / 100.0)) < _Horoskop.Aspects(bez, kp, clHoroskop.eAspKat.Normal).Orbis Then
                         aspekt = 0
                     End If
                 End If

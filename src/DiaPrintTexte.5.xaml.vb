@@ -367,7 +367,7 @@ Partial Public Class DiaPrintTexte
 
         RTBText = "<FlowDocument><Paragraph>" & mTexts.Txt(eTxt.DiaHouses) & ": " & mHouse.houseSystemName(_Horoskop.HouseSystem)
         ' The sidereal line is only added when the zodiac is not tropical.
-        If _Horoskop.Zodiac <> eZodiacs.tropic Then
+        If _Horoskop.Zodiac <> mTierkreis.eZodiac.Tropical Then
             RTBText = RTBText & "<LineBreak/>" & mTexts.Txt(eTxt.DiaSiderisch) & " " & mTexts.STxt(eTxt.ArrZodiacType, _Horoskop.Zodiac)
         End If
         RTBText = RTBText & "</Paragraph></FlowDocument>"

@@ -175,7 +175,7 @@ Partial Public Class DiaPrintTexte
     pTx = "<FlowDocument><Paragraph>" & Txt(eTxt.DiaHouses) & ": " & houseSystemName(pHoroskopA.HouseSystem)
     ' The sidereal line is added only when the main chart is not tropical, but it names chart A's
     ' zodiac type.
-    If _Horoskop.Zodiac <> eZodiac.tropic Then
+    If _Horoskop.Zodiac <> mTierkreis.eZodiac.Tropical Then
       pTx = pTx & "<LineBreak/>" & Txt(eTxt.DiaSiderisch) & " " & STxt(eTxt.ArrZodiacType, pHoroskopA.Zodiac)
     End If
     pTx = pTx & "</Paragraph></FlowDocument>"

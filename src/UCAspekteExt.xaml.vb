@@ -839,11 +839,11 @@ Public Class UCAspekteExt
 
         Select Case pHoroskopTyp
             Case clHoroskop.eHoroskopType.Radix,
-                 clHoroskop.eHoroskopType.RadixFirdaria,
+                 clHoroskop.eHoroskopType.Radix,
                  clHoroskop.eHoroskopType.Harmonic,
                  clHoroskop.eHoroskopType.Komposit,
-                 clHoroskop.eHoroskopType.SolarReturn,
-                 clHoroskop.eHoroskopType.SonnenWende,
+                 clHoroskop.eHoroskopType.Solar,
+                 clHoroskop.eHoroskopType.Lunar,
                  clHoroskop.eHoroskopType.SternenUhr
                  Return True
             Case Else

@@ -221,7 +221,7 @@ Public Class UCTimePeriod
 
     'Sideric 
     LabSideric.Content = ""
-    If _Horoskop.Zodiac <> clhoroskop.eZodiacType.Tropic And Not _PrinterMode Then
+    If _Horoskop.Zodiac <> mTierkreis.eZodiac.Tropical And Not _PrinterMode Then
       LabSideric.Content = mTexts.Txt(mTexts.eTxt.DiaZodiacSideral) & ControlChars.NewLine & mTexts.STxt(mTexts.eTxt.ArrZodiacType, _Horoskop.Zodiac)
     End If
 

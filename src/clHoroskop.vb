@@ -120,7 +120,7 @@ Public Class clHoroskop
 
         ' Calculate reads the zodiac setting again, so a changed parameter takes effect on the
         ' next calculation.
-        Zodiac = mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDZodiac)
+        Zodiac = mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDZodiac, mTierkreis.eZodiac.Tropical)
 
     End Sub
 
@@ -168,7 +168,7 @@ Public Class clHoroskop
         mDebug.Logfile("clHoroskop\calculate", "---- Start", 2)
 
         ' *** read the ephemeridmode
-        Zodiac = mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDZodiac)
+        Zodiac = mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDZodiac, mTierkreis.eZodiac.Tropical)
         ' Reference charts must be calculated first. The solar and lunar searches read their
         ' Planets, and the Combin average reads their place and JD.
         For i = 0 To RefHoroskopList.Count - 1
@@ -511,7 +511,7 @@ Public Class clHoroskop
                 End If
             Next
             ' Set date LastUsed
-            mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, PersonID, 0, mParameter.eParameterID.ParIDHor_LastUsed, System.DateTime.Now)
+            mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, PersonID, 0, mParameter.eParameterID.ParIDHor_LastUsed, System.DateTime.Now, False)
 
         End If
     End Sub
@@ -598,7 +598,7 @@ Public Class clHoroskop
         ' ---- Load RefHoroskop
         Dim lPPRelations As Collection
         RefHoroskopList.Clear()
-        mDBServiceHoroskop.GetPPRelation(pPersonID, lPPRelations, True)
+        mDBServiceHoroskop.GetPPRelation(pPersonID, lPPRelations, True, False)
         For Each lPPRelation As mPPRelation.DBHoroskopPPRelation In lPPRelations
             ' Only ToRadix relations that start at this person count as base charts; other
             ' relations returned by GetPPRelation are ignored.
@@ -640,7 +640,7 @@ Public Class clHoroskop
         DateTime.CalcJD()
         Calculate()
         If pSetLastUsedDate Then
-            mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, pPersonID, 0, mParameter.eParameterID.ParIDHor_LastUsed, System.DateTime.Now)
+            mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, pPersonID, 0, mParameter.eParameterID.ParIDHor_LastUsed, System.DateTime.Now, False)
         End If
 
         Return True

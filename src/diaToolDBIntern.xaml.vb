@@ -39,7 +39,7 @@ Partial Public Class diaToolDBIntern
             rand = Rnd() * 210000 + 2305447
             Dim laenge, breite, distanz As Double
 
-            Call getAsteroid(12, rand, laenge, breite, distanz)
+            Call getAsteroid(objID_Chiron, rand, laenge, breite, distanz)
 
             cnt += 1
         Next

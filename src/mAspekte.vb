@@ -56,6 +56,30 @@ Module mAspekte
       Public OrbisPercent As Integer
    End Structure
 
+   ''' <summary>
+   ''' IDs of ConfigAspects.csv; the UCSymbol glyph of an aspect is its ID + 50.
+   ''' </summary>
+   Public Enum eAspektIDs
+      Konjunktion = 1
+      Opposition = 2
+      Trigon = 3
+      Quadrat = 4
+      Sextil = 5
+      Halbquadrat = 6
+      Anderthalbquadrat = 7
+      Quinkunx = 8
+      Quintil = 9
+      Biquintil = 10
+      Nonagon = 11
+      Halbsextil = 12
+   End Enum
+
+   Public Enum eAspekte
+      Konjunktion = eAspektIDs.Konjunktion
+      Conjunction = eAspektIDs.Konjunktion
+      Opposition = eAspektIDs.Opposition
+   End Enum
+
    Public Enum eAspektWiederholung
       disabled = 0
       Exakt = 1
@@ -698,7 +722,7 @@ Module mAspekte
 
          Dim IsAsp As Boolean = False
          For MO = 1 To MaxAspektID
-            dOrbisSumme = (getObjectOrbis(pPlanetID1, _HoroskopType) + getObjectOrbis(pPlanetID2, _HoroskopType)) / 2
+            dOrbisSumme = (GetPlanetOrbis(pPlanetID1, _HoroskopType) + GetPlanetOrbis(pPlanetID2, _HoroskopType)) / 2
             dOrbisSumme *= AspekteHoroskoptypOrbisPercent(MO, _HoroskopType) / 100
             AspektWinkel = AspektConfig(MO).Winkel
             dAW = Math.Abs(dDiff - AspektWinkel)
@@ -740,7 +764,7 @@ Module mAspekte
             MsgBox("Error in Configuration, Mirrorpoint 0 not found", , "Errr in configuration")
             Return Nothing
          End If
-         AspektOrbis = (getObjectOrbis(pPlanetID1) + getObjectOrbis(pPlanetID2)) / 2
+         AspektOrbis = (GetPlanetOrbis(pPlanetID1) + GetPlanetOrbis(pPlanetID2)) / 2
          AspektOrbis *= AspekteHoroskoptypOrbisPercent(MO) / 100
 
          BW1 = pHoroskop1.Planets(pPlanetID1).Length
@@ -768,7 +792,7 @@ Module mAspekte
             MsgBox("Error in Configuration, Mirrorpoint 45 not found", , "Errr in configuration")
             Return Nothing
          End If
-         AspektOrbis = (getObjectOrbis(pPlanetID1) + getObjectOrbis(pPlanetID2)) / 2
+         AspektOrbis = (GetPlanetOrbis(pPlanetID1) + GetPlanetOrbis(pPlanetID2)) / 2
          AspektOrbis *= AspekteHoroskoptypOrbisPercent(MO) / 100
 
          BW1 = pHoroskop1.Planets(pPlanetID1).Length - 45

@@ -140,7 +140,7 @@ Module mDBTexte
 
         ' Categories from max (11) on, i.e. the cover and last page, have no chart-type part, so
         ' one file serves all chart types.
-        If pTextType < 11 Then myFilename &= get_STxt(eTxt.HoroskopTypeShort, pChartType) & "_"
+        If pTextType < 11 Then myFilename &= STxt(eTxt.HoroskopTypeShort, pChartType) & "_"
         ' For example, PlanetinZeichen = 3 selects "PLSIGN".
         myFilename &= TextCategoryString(pTextType)
         ' Only for text set 2, transit aspect files are named with the two planets swapped.
@@ -198,7 +198,7 @@ Module mDBTexte
 
         myFilename = textGetParameterStr(eTextParameter.textSetPath, Active, 0, "default") & "_"
 
-        myFilename &= get_STxt(eTxt.HoroskopTypeShort, pChartType) & "_" & pFilenameBody
+        myFilename &= STxt(eTxt.HoroskopTypeShort, pChartType) & "_" & pFilenameBody
 
         If pIncludingPath Then myFilename = DatabaseDir & "\text\" & textGetParameterStr(eTextParameter.textSetPath, Active, 0, "default") & "\" & myFilename
 
@@ -228,7 +228,7 @@ Module mDBTexte
         For istart As Integer = 1 To 6
             Dim L1 As New Label
             L1.Padding = New Thickness(1)
-            L1.Content = get_STxt(eTxt.TextCategory, istart)
+            L1.Content = STxt(eTxt.TextCategory, istart)
             L1.Tag = istart
             pCombo.Items.Add(L1)
         Next
@@ -236,7 +236,7 @@ Module mDBTexte
         For istart As eTextCategory = eTextCategory.FirstPage To eTextCategory.LastPage
             Dim L1 As New Label
             L1.Padding = New Thickness(1)
-            L1.Content = get_STxt(eTxt.TextCategory, istart)
+            L1.Content = STxt(eTxt.TextCategory, istart)
             L1.Tag = istart
             pCombo.Items.Add(L1)
         Next
@@ -467,7 +467,7 @@ Module mDBTexte
         ' delete errors are ignored.
         If Not IO.File.Exists(myFilename & ".enc") And Not IO.File.Exists(myFilename & ".rtf") Then Exit Sub
 
-        If Not MessageBoxResult.Yes = MessageBox.Show(get_Txt(eTxt.MsgDeleteTextfile) & vbCrLf & myFilename, get_Txt(eTxt.DiaDeleteText), MessageBoxButton.YesNo) Then Exit Sub
+        If Not MessageBoxResult.Yes = MessageBox.Show(Txt(eTxt.MsgDeleteTextfile) & vbCrLf & myFilename, Txt(eTxt.DiaDeleteText), MessageBoxButton.YesNo) Then Exit Sub
 
         Try
             IO.File.Delete(myFilename & ".enc")

@@ -12,6 +12,18 @@ Module mDebug
     Friend LogLevel As Integer
     Dim file As IO.StreamWriter
     ''' <summary>
+    ''' Log levels for Logfile: a line is written when its level is at most LogLevel.
+    ''' </summary>
+    Friend Enum eDebugReportType
+        Warning = 0
+        NormalLog = 1
+        NormalLog2 = 2
+    End Enum
+    Friend Enum eLogType
+        Warnings = 0
+        Full = 2
+    End Enum
+    ''' <summary>
     ''' The date is appended as yyyyMMdd, so each day gets its own file in the database directory.
     ''' </summary>
     Friend Function LogfileName() As String

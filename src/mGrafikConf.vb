@@ -984,12 +984,12 @@ Module mGrafikConf
             Next I
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Transit) = Colors.DarkRed
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Direktion) = Colors.DarkRed
-            ColorHoroskoptypeText(clHoroskop.eHoroskopType.MidpointTransit) = Colors.DarkRed
+            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Transit) = Colors.DarkRed
 
-            ColorHoroskoptypeText(clHoroskop.eHoroskopType.ZweiMenschen) = Colors.YellowGreen
+            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Combin) = Colors.YellowGreen
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Synastrie) = Colors.YellowGreen
 
-            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Sekundär) = Colors.Blue
+            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Progression) = Colors.Blue
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Relokation) = Colors.Blue
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Harmonic) = Colors.Blue
             AspektariumStrokeThickness = 1
@@ -1096,12 +1096,12 @@ Module mGrafikConf
             Next I
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Transit) = Colors.DarkRed
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Direktion) = Colors.DarkRed
-            ColorHoroskoptypeText(clHoroskop.eHoroskopType.MidpointTransit) = Colors.DarkRed
+            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Transit) = Colors.DarkRed
 
-            ColorHoroskoptypeText(clHoroskop.eHoroskopType.ZweiMenschen) = Colors.YellowGreen
+            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Combin) = Colors.YellowGreen
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Synastrie) = Colors.YellowGreen
 
-            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Sekundär) = Colors.Blue
+            ColorHoroskoptypeText(clHoroskop.eHoroskopType.Progression) = Colors.Blue
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Relokation) = Colors.Blue
             ColorHoroskoptypeText(clHoroskop.eHoroskopType.Harmonic) = Colors.Blue
 
