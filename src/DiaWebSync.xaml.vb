@@ -116,7 +116,7 @@ Public Class DiaWebSync
 		Dim myRequest As String
 		Dim requestString As String
 
-		myUrl = "http://www.chartsync.example/syncdb/aqsyncdb_1.php"
+		myUrl = My.Settings.SyncURL
 		If doEncrypt = False Then
 			myUrl &= "?noenc=t"
 			If doShuffle = False Then

@@ -1,4 +1,5 @@
-' User settings of the program (user.config): the main window's size, place and state.
+' User settings of the program (user.config): the main window's size, place and state, and the
+' addresses of the vendor's servers (update version file, notifications, web sync).
 Namespace My
 
     Partial Friend NotInheritable Class MySettings
@@ -65,6 +66,39 @@ Namespace My
             End Get
             Set(ByVal value As String)
                 Me("WindowState") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.vendor.example/versinfo.txt")>
+        Public Property UpdateVersionURL() As String
+            Get
+                Return CType(Me("UpdateVersionURL"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("UpdateVersionURL") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.vendor.example/notify")>
+        Public Property NotifyURL() As String
+            Get
+                Return CType(Me("NotifyURL"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("NotifyURL") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.chartsync.example/syncdb/aqsyncdb_1.php")>
+        Public Property SyncURL() As String
+            Get
+                Return CType(Me("SyncURL"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("SyncURL") = value
             End Set
         End Property
     End Class
