@@ -5,7 +5,6 @@ Imports System.Windows.Documents
 Partial Public Class DiaPrintTexte
     Inherits System.Windows.Window
 
-    Friend WithEvents ProgressBarTexte As System.Windows.Controls.ProgressBar
 
 
 #Region "Variables"

@@ -9,49 +9,6 @@ Imports System.Windows.Documents
 Partial Public Class DiaPrintTexte
     Inherits System.Windows.Window
 
-#Region "Controls"
-    Friend WithEvents LeftGrid As System.Windows.Controls.Grid
-    Friend WithEvents labLayout As System.Windows.Controls.Label
-    Friend WithEvents labTexttype As System.Windows.Controls.Label
-    Friend WithEvents ComboBoxSetting As System.Windows.Controls.ComboBox
-    Friend WithEvents GroupPrintAllgemein As System.Windows.Controls.GroupBox
-    Friend WithEvents labPageBorders As System.Windows.Controls.Label
-    Friend WithEvents labTop As System.Windows.Controls.Label
-    Friend WithEvents labBottom As System.Windows.Controls.Label
-    Friend WithEvents labLeft As System.Windows.Controls.Label
-    Friend WithEvents labRight As System.Windows.Controls.Label
-    Friend WithEvents TextBoxPrnBorderLeft As System.Windows.Controls.TextBox
-    Friend WithEvents TextBoxPrnBorderTop As System.Windows.Controls.TextBox
-    Friend WithEvents TextBoxPrnBorderRight As System.Windows.Controls.TextBox
-    Friend WithEvents TextBoxPrnBorderBottom As System.Windows.Controls.TextBox
-    Friend WithEvents GroupPrintHauptgrafik As System.Windows.Controls.GroupBox
-    Friend WithEvents labAdditionalText As System.Windows.Controls.Label
-    Friend WithEvents CheckBoxZusatztext As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxZusatztextCentered As System.Windows.Controls.CheckBox
-    Friend WithEvents labFontsize As System.Windows.Controls.Label
-    Friend WithEvents ComboZusatztextFontsize As System.Windows.Controls.ComboBox
-    Friend WithEvents TextBoxZusatztextInput As System.Windows.Controls.TextBox
-    Friend WithEvents GroupPrintEinstellungen As System.Windows.Controls.GroupBox
-    Friend WithEvents labSettings As System.Windows.Controls.Label
-    Friend WithEvents CheckBoxCoverpage As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxFinalpage As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxFrontpage As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxFrontpageGrafik As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxRadixseite As System.Windows.Controls.CheckBox
-    Friend WithEvents LabSchriftgrad As System.Windows.Controls.Label
-    Friend WithEvents ComboFontsize As System.Windows.Controls.ComboBox
-    Friend WithEvents CheckBoxBlocksatz As System.Windows.Controls.CheckBox
-    Friend WithEvents CheckBoxPlanetHeader As System.Windows.Controls.CheckBox
-    Friend WithEvents GrpJahresvorschau As System.Windows.Controls.GroupBox
-    Friend WithEvents labFrom As System.Windows.Controls.Label
-    Friend WithEvents ComboMonat As System.Windows.Controls.ComboBox
-    Friend WithEvents ComboPeriode As System.Windows.Controls.ComboBox
-    Friend WithEvents TextBoxJahresvorschauJahr As System.Windows.Controls.TextBox
-    Friend WithEvents comUpdate As System.Windows.Controls.Button
-    Friend WithEvents comPrint As System.Windows.Controls.Button
-    Friend WithEvents comCancel As System.Windows.Controls.Button
-    Friend WithEvents DocumentViewerPrint As System.Windows.Controls.DocumentViewer
-#End Region
 
 #Region "Private Property"
     ' Horoscope to be printed
