@@ -391,7 +391,7 @@ Public Class DiaExportImport
             End If
             ' This only checks that the zone in pRow(10) is known. The offset that is stored comes
             ' from the place found above.
-            If mTimezone.TimezoneGetOffset(CInt(pRow(10))) = False Then     'Wenn nicht gefunden
+            If mTimezone.TimezoneGetOffset(CInt(pRow(10)) / 100) = False Then     'Wenn nicht gefunden
                 WriteLogfile("Error in function PersonWrite. Timezone not found: " & pRow(10) & "; line " &
                              ConcStringArray(pRow), True)
                 Return True

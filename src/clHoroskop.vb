@@ -598,7 +598,7 @@ Public Class clHoroskop
         ' ---- Load RefHoroskop
         Dim lPPRelations As Collection
         RefHoroskopList.Clear()
-        mDBServiceHoroskop.GetPPRelation(pPersonID, lPPRelations, True)
+        mDBServiceHoroskop.GetPPRelation(pPersonID, lPPRelations, True, False)
         For Each lPPRelation As mPPRelation.DBHoroskopPPRelation In lPPRelations
             ' Only ToRadix relations that start at this person count as base charts; other
             ' relations returned by GetPPRelation are ignored.

@@ -77,7 +77,7 @@ Public Class diaToolsIntern
         TxtOutput.Text = ""
         anz = locationGetName(inpName.Text, orte, "")
 
-        For i = 1 To anz
+        For i = 0 To anz - 1
             ortitem = orte.Item(i)
             TxtOutput.Text = TxtOutput.Text & vbCrLf & "ID: " & ortitem.OrtID & "; Name: " & ortitem.Name
         Next
@@ -97,7 +97,7 @@ Public Class diaToolsIntern
         ' The ID box doubles as the country-code input.
         anz = locationGetCountryCode(inpID.Text, orte)
 
-        For i = 1 To anz
+        For i = 0 To anz - 1
             ortitem = orte.Item(i)
             TxtOutput.Text = TxtOutput.Text & vbCrLf & "ID: " & ortitem.OrtID & "; Name: " & ortitem.Name
         Next
