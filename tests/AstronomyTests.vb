@@ -7,6 +7,34 @@ Public Class AstronomyTests
         Return (jd - 2451545.0) / 36525.0
     End Function
 
+    ''' <summary>Difference of two longitudes in degrees, folded into -180..180.</summary>
+    Private Shared Function Diff(a As Double, b As Double) As Double
+        Return (a - b + 540.0) Mod 360.0 - 180.0
+    End Function
+
+    ''' <summary>
+    ''' Geocentric longitude of a planet (GEOCEN number) the way mPlaneten.CalculatePlanets gets
+    ''' it: SUN200, the planet's series, GEOCEN in mode 2 and Polar.
+    ''' </summary>
+    Private Shared Function GeoLength(planet As Integer, jd As Double) As Double
+        Dim ls, bs, rs, lp, bp, rp As Double
+        Dim xp, yp, zp, xs, ys, zs, x, y, z, delta, dist, lat, lon As Double
+        mSun200.SUN200(T(jd), ls, bs, rs)
+        Select Case planet
+            Case 1 : mMer200.MER200(T(jd), lp, bp, rp)
+            Case 2 : mVen200.VEN200(T(jd), lp, bp, rp)
+            Case 4 : mMar200.MAR200(T(jd), lp, bp, rp)
+            Case 5 : mJup200.JUP200(T(jd), lp, bp, rp)
+            Case 6 : mSat200.SAT200(T(jd), lp, bp, rp)
+            Case 7 : mUra200.URA200(T(jd), lp, bp, rp)
+            Case 8 : mNep200.NEP200(T(jd), lp, bp, rp)
+            Case 9 : mPlu200.PLU200(T(jd), lp, bp, rp)
+        End Select
+        mGeocen.GEOCEN(T(jd), lp, bp, rp, ls, bs, rs, planet, 2, xp, yp, zp, xs, ys, zs, x, y, z, delta)
+        mMyMath.Polar(x, y, z, dist, lat, lon)
+        Return lon
+    End Function
+
     ' Reference positions: heliocentric ecliptic coordinates, mean equinox of date, from a
     ' published VSOP87-based ephemeris.
     <Fact>
@@ -20,6 +48,86 @@ Public Class AstronomyTests
         Assert.InRange(l, 53.4805 - 0.01, 53.4805 + 0.01)
         Assert.InRange(b, -0.2727 - 0.01, -0.2727 + 0.01)
         Assert.InRange(r, 19.5866 - 0.001, 19.5866 + 0.001)
+    End Sub
+
+    ' Geometric longitude of the Sun, mean equinox of date: PyEphem 4.1 (astrometric position,
+    ' equinox of date; times converted to UT with PyEphem's delta T).
+    <Fact>
+    Public Sub SUN200_GivesGeocentricSunLongitude()
+        Dim cases = {({2433282.5, 280.0112}), ({2451545.0, 280.3778}), ({2460476.5, 84.4043})}
+        For Each c In cases
+            Dim l, b, r As Double
+            mSun200.SUN200(T(c(0)), l, b, r)
+            Assert.InRange(Diff(l, c(1)), -0.005, 0.005)
+        Next
+        Dim l0, b0, r0 As Double
+        mSun200.SUN200(T(2451545.0), l0, b0, r0)
+        Assert.InRange(r0, 0.98333 - 0.00001, 0.98333 + 0.00001)    ' PyEphem earth_distance
+    End Sub
+
+    ' Geocentric longitude of the planets through SUN200, the planet's series, GEOCEN (mode 2:
+    ' light time and aberration) and Polar. Reference: PyEphem 4.1 astrometric geocentric
+    ' position on the ecliptic and mean equinox of date, plus the annual aberration
+    ' -20.496" cos(Sun - planet) / cos(latitude), i.e. the apparent place without nutation that
+    ' mode 2 gives. Dates in TT: 1950-01-01 0h, 2000-01-01 12h, 2024-06-15 0h.
+    <Fact>
+    Public Sub Planets_GeocentricLongitudeThroughGeocenAndPolar()
+        Dim planets = {1, 2, 4, 5, 6, 7, 8, 9}
+        Dim jds = {2433282.5, 2451545.0, 2460476.5}
+        Dim expected = {
+            ({299.4479, 316.9803, 182.2119, 306.5062, 169.4383, 92.6835, 197.2669, 137.7992}),
+            ({271.8921, 241.5689, 327.9667, 25.2569, 40.3995, 314.8132, 303.1971, 251.4577}),
+            ({84.7843, 87.2184, 34.301, 64.654, 349.2473, 54.9359, 359.851, 301.6952})}
+        For d = 0 To jds.Length - 1
+            For p = 0 To planets.Length - 1
+                Dim l = GeoLength(planets(p), jds(d))
+                Assert.True(Math.Abs(Diff(l, expected(d)(p))) < 0.005,
+                            $"planet {planets(p)} at JD {jds(d)}: {l} instead of {expected(d)(p)}")
+            Next
+        Next
+    End Sub
+
+    ' Geometric longitude of the Moon, mean equinox of date. 1992-04-12 0h TT: Meeus,
+    ' Astronomical Algorithms, example 47.a (lambda 133.162655, beta -3.229126, 368409.7 km);
+    ' the others: PyEphem 4.1 astrometric position, equinox of date.
+    <Fact>
+    Public Sub MOON_GivesGeocentricMoonPosition()
+        Dim l, b, r As Double
+        mMoon.MOON(T(2448724.5), l, b, r)
+        Assert.InRange(Diff(l, 133.162655), -0.001, 0.001)
+        Assert.InRange(b, -3.229126 - 0.001, -3.229126 + 0.001)
+        Assert.InRange(r, 368409.7 / 6378.14 - 0.01, 368409.7 / 6378.14 + 0.01)  ' Earth radii
+        Dim cases = {({2433282.5, 61.4123}), ({2451545.0, 223.3187}), ({2460476.5, 182.8439})}
+        For Each c In cases
+            mMoon.MOON(T(c(0)), l, b, r)
+            Assert.InRange(Diff(l, c(1)), -0.01, 0.01)
+        Next
+    End Sub
+
+    ' Greenwich mean sidereal time 1987-04-10 0h UT = 13h10m46.3668s and 19h21m UT =
+    ' 128.7378734 deg (Meeus, Astronomical Algorithms, examples 12.a and 12.b); the program
+    ' stores east longitudes negative, so 11.5 E adds 11.5/15 h.
+    <Fact>
+    Public Sub LMST_GivesLocalMeanSiderealTime()
+        Assert.InRange(mMyMath.LMST(46895.0, 0), 13.1795463 - 0.00001, 13.1795463 + 0.00001)
+        Assert.InRange(mMyMath.LMST(46895.80625, 0), 8.5825249 - 0.00001, 8.5825249 + 0.00001)
+        Assert.InRange(mMyMath.LMST(46895.80625, -11.5), 9.3491916 - 0.00001, 9.3491916 + 0.00001)
+    End Sub
+
+    ' Mean ascending node 11.2531 deg at JDE 2446895.5 (Meeus, example 22.a) and 125.0445 deg at
+    ' J2000, moving back once in 6798.4 days (18.61 years); mean Lilith (lunar apogee) at J2000 =
+    ' mean perigee 83.3532 deg + 180, once round in 8.85 years (ELP-2000/82 mean elements).
+    <Fact>
+    Public Sub MeanNodeAndLilith_MatchMeanLunarElements()
+        Dim l, r, b, speed As Double
+        mMyMath2.Calc_mean_Node(2446895.5, l, r, b, speed)
+        Assert.InRange(l, 11.2531 - 0.0002, 11.2531 + 0.0002)
+        mMyMath2.Calc_mean_Node(2451545.0, l, r, b, speed)
+        Assert.InRange(l, 125.0445 - 0.0002, 125.0445 + 0.0002)
+        Assert.InRange(speed, -360.0 / 6798.4 - 0.00001, -360.0 / 6798.4 + 0.00001)
+        mMyMath2.Calc_Lilith(2451545.0, l, r, b, speed)
+        Assert.InRange(l, 263.3532 - 0.0002, 263.3532 + 0.0002)
+        Assert.InRange(speed, 360.0 / (8.85 * 365.25) - 0.0001, 360.0 / (8.85 * 365.25) + 0.0001)
     End Sub
 
 End Class
