@@ -7,8 +7,8 @@ Module mMar200
     '/**********************************************************************/
     '/*   Mars from the planetary theory VSOP87 (Bretagnon & Francou,      */
     '/*   1988), version D (ecliptic and equinox of date), truncated as in */
-    '/*   Meeus, Astronomical Algorithms, appendix III, without the terms  */
-    '/*   below 1e-6 (after the power of tau for 1800-2200).               */
+    '/*   Meeus, Astronomical Algorithms, appendix III, less the terms     */
+    '/*   that stay below 1e-6 rad (AU) from 1800 to 2200 (|tau| <= 0.2). */
     '/*   Input: time in Julian centuries since J2000. Light time ignored. */
     '/**********************************************************************/
     ''' <summary>
