@@ -130,4 +130,49 @@ Public Class AstronomyTests
         Assert.InRange(speed, 360.0 / (8.85 * 365.25) - 0.0001, 360.0 / (8.85 * 365.25) + 0.0001)
     End Sub
 
+    ''' <summary>Rows of a shipped ephemeris file (program folder), split at ";" as its reader does.</summary>
+    Private Shared Function EphRows(name As String) As List(Of String())
+        Dim rows As New List(Of String())
+        For Each line In IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name)).Skip(1)
+            rows.Add(line.Replace(",", ".").Split(";"c))
+        Next
+        Return rows
+    End Function
+
+    ' Ceres (Ephemerides_21.csv) on 2022-08-09 00:00 TT, the epoch of the osculating elements the
+    ' file was computed from: heliocentric longitude of date 123.668 deg, latitude 7.278 deg
+    ' (published elements, JPL small-body database). The file holds J2000 coordinates every 20
+    ' days; they are interpolated and precessed as mEphemeriden.getAsteroid and LoadEphemerides do.
+    <Fact>
+    Public Sub PlanetoidEphemeris_GivesCeresPositionOfDate()
+        Dim jd = 2459800.5
+        Dim rows = EphRows("Ephemerides_" & mObjects.EphemeridenFileID(mObjects.getObjectID("S_CERES")) & ".csv")
+        Dim i = rows.FindIndex(Function(r) CDbl(r(3)) > jd) - 1
+        Dim f = (jd - CDbl(rows(i)(3))) / 20.0
+        Dim lon, lat, dist, x, y, z As Double
+        Dim a(3, 3) As Double
+        mMyMath.CART(CDbl(rows(i)(4)), CDbl(rows(i)(6)) + (CDbl(rows(i + 1)(6)) - CDbl(rows(i)(6))) * f,
+                     CDbl(rows(i)(5)) + (CDbl(rows(i + 1)(5)) - CDbl(rows(i)(5))) * f, x, y, z)
+        mMyMath.PMATECL(0, T(jd), a)
+        mMyMath.PRECART(a, x, y, z)
+        mMyMath.Polar(x, y, z, dist, lat, lon)
+        Assert.InRange(Diff(lon, 123.668), -0.02, 0.02)
+        Assert.InRange(lat, 7.278 - 0.01, 7.278 + 0.01)
+    End Sub
+
+    ' Ephemerides_Moon.csv: the true node of the osculating lunar orbit agrees with the true node
+    ' series of Mondknoten, and both apogees stay in their known bands around the mean apogee
+    ' (osculating within 30 deg, interpolated within about 5 deg).
+    <Fact>
+    Public Sub MoonEphemeris_NodeAndApogeesAgreeWithLunarTheory()
+        For Each r In EphRows("Ephemerides_Moon.csv")
+            Dim jd = CDbl(r(1)), node, speed, lil, dist, lat As Double
+            mMyMath2.Mondknoten(T(jd), node, speed)
+            mMyMath2.Calc_Lilith(jd, lil, dist, lat, speed)
+            Assert.InRange(Diff(CDbl(r(6).Replace("r", "")), node), -0.3, 0.3)
+            Assert.InRange(Diff(CDbl(r(3).Replace("r", "")), lil), -31.0, 31.0)
+            Assert.InRange(Diff(CDbl(r(4).Replace("r", "")), lil), -6.0, 6.0)
+        Next
+    End Sub
+
 End Class
