@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Text.RegularExpressions
 Imports Xunit
 
 Public Class StringsTests
@@ -7,8 +6,7 @@ Public Class StringsTests
     ''' <summary>
     ''' Reads strings.csv from the output folder with the parser settings of mTexts.LoadTexts
     ''' (TAB, Encoding.Default with BOM detection, header line "Key", "\b" = one blank).
-    ''' mTexts itself is not in the build yet (it needs mDebug, mLicense, mParameter and
-    ''' DiaLanguageSelection), so its loader cannot be called here.
+    ''' mTexts.LoadTexts finds the file through My.Application (WPF), so it cannot run here.
     ''' </summary>
     Private Shared Function ReadStrings() As Dictionary(Of String, String())
         Dim result As New Dictionary(Of String, String())
@@ -29,19 +27,9 @@ Public Class StringsTests
         Return result
     End Function
 
-    ''' <summary>The member names of mTexts.eTxt from test up to _MaxID, read from src/mTexts.vb.</summary>
+    ''' <summary>The member names of mTexts.eTxt from test up to _MaxID.</summary>
     Private Shared Function EnumMembers() As List(Of String)
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not System.IO.File.Exists(Path.Combine(dir.FullName, "src", "mTexts.vb"))
-            dir = dir.Parent
-        End While
-        Dim code As String = System.IO.File.ReadAllText(Path.Combine(dir.FullName, "src", "mTexts.vb"))
-        Dim body As String = Regex.Match(code, "Public Enum eTxt(.*?)End Enum", RegexOptions.Singleline).Groups(1).Value
-        Dim names As New List(Of String)
-        For Each line As String In body.Split({vbLf}, StringSplitOptions.None)
-            Dim s As String = line.Trim()
-            If Regex.IsMatch(s, "^[A-Za-z_]\w*$") Then names.Add(s)
-        Next
+        Dim names As New List(Of String)([Enum].GetNames(GetType(mTexts.eTxt)))
         Return names.GetRange(names.IndexOf("test"), names.IndexOf("_MaxID") - names.IndexOf("test"))
     End Function
 
@@ -61,6 +49,7 @@ Public Class StringsTests
         {"ArrPIHTeil", Enumerable.Range(0, 5).ToArray()},          ' DiaConfPlaneten, UCDBPanel
         {"ArrHalf", {1, 2}},                                       ' UCDBPanel
         {"ArrResetGrafikBase", Enumerable.Range(0, 3).ToArray()},  ' diaGrapfikConfRestore
+        {"ArrSymbArab", Enumerable.Range(31, 7).ToArray()},        ' mObjects.getObjectCharacter, UCAspekteExt
         {"ArrObjectName", Enumerable.Range(1, 53).ToArray()}}      ' mObjects object IDs
 
     <Fact>
