@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Lunar node and Black Moon Lilith (mean lunar apogee). Longitudes in degrees, mean equinox of
-''' date, speeds in degrees per day; formulas of the lunar theory ELP-2000/82 as given in Meeus,
+''' date, speeds as the change over 0.042 days like the planets' speeds in mPlaneten; formulas of the lunar theory ELP-2000/82 as given in Meeus,
 ''' Astronomical Algorithms, chapters 47 and 50.
 ''' </summary>
 Module mMyMath2
@@ -34,7 +34,7 @@ Module mMyMath2
         L = MeanNode(T)
         R = MoonDistance
         B = 0.0
-        Speed = (-1934.1362891 + (2.0 * 0.0020754 + (3.0 / 467441.0 - 4.0 * T / 60616000.0) * T) * T) / 36525.0
+        Speed = 0.042 * (-1934.1362891 + (2.0 * 0.0020754 + (3.0 / 467441.0 - 4.0 * T / 60616000.0) * T) * T) / 36525.0
     End Sub
 
     ''' <summary>
@@ -46,7 +46,7 @@ Module mMyMath2
         L = MyMod(263.3532465 + (4069.0137287 + (-0.01032 + (-1.0 / 80053.0 + T / 18999000.0) * T) * T) * T)
         R = MoonDistance * (1.0 + MoonExcentricity)
         B = 0.0
-        Speed = (4069.0137287 + (-2.0 * 0.01032 + (-3.0 / 80053.0 + 4.0 * T / 18999000.0) * T) * T) / 36525.0
+        Speed = 0.042 * (4069.0137287 + (-2.0 * 0.01032 + (-3.0 / 80053.0 + 4.0 * T / 18999000.0) * T) * T) / 36525.0
     End Sub
 
     'Wahrer Mondknoten: mittlerer Knoten plus die periodischen Hauptterme
@@ -62,11 +62,11 @@ Module mMyMath2
 
     ''' <summary>
     ''' True ascending lunar node for T (Julian centuries since J2000): longitude L and Speed, the
-    ''' change over one day.
+    ''' change over 0.042 days.
     ''' </summary>
     Public Sub Mondknoten(ByVal T As Double, ByRef L As Double, ByRef Speed As Double)
         L = TrueNode(T)
-        Speed = TrueNode(T + 1.0 / 36525.0) - L
+        Speed = TrueNode(T + 0.042 / 36525.0) - L
         If Speed > 180.0 Then Speed -= 360.0
         If Speed <= -180.0 Then Speed += 360.0
     End Sub
