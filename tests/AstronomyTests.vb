@@ -124,10 +124,10 @@ Public Class AstronomyTests
         Assert.InRange(l, 11.2531 - 0.0002, 11.2531 + 0.0002)
         mMyMath2.Calc_mean_Node(2451545.0, l, r, b, speed)
         Assert.InRange(l, 125.0445 - 0.0002, 125.0445 + 0.0002)
-        Assert.InRange(speed, -360.0 / 6798.4 - 0.00001, -360.0 / 6798.4 + 0.00001)
+        Assert.InRange(speed, -0.042 * 360.0 / 6798.4 - 0.000001, -0.042 * 360.0 / 6798.4 + 0.000001)
         mMyMath2.Calc_Lilith(2451545.0, l, r, b, speed)
         Assert.InRange(l, 263.3532 - 0.0002, 263.3532 + 0.0002)
-        Assert.InRange(speed, 360.0 / (8.85 * 365.25) - 0.0001, 360.0 / (8.85 * 365.25) + 0.0001)
+        Assert.InRange(speed, 0.042 * 360.0 / (8.85 * 365.25) - 0.00001, 0.042 * 360.0 / (8.85 * 365.25) + 0.00001)
     End Sub
 
     ''' <summary>Rows of a shipped ephemeris file (program folder), split at ";" as its reader does.</summary>
