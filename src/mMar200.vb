@@ -81,24 +81,7 @@ Module mMar200
     Private ReadOnly LS As Double()() = {L0, L1, L2}
     Private ReadOnly BS As Double()() = {B0, B1, B2}
     Private ReadOnly RS As Double()() = {R0, R1, R2}
-    ''' <summary>
-    ''' Sums the series of one coordinate as S0 + tau*(S1 + tau*(S2 + ...)), in 1e-8 units.
-    ''' </summary>
-    Private Function SERIES(ByVal S As Double()(), ByVal TAU As Double) As Double
-        Dim Sum As Double = 0.0
-        For N As Integer = S.Length - 1 To 0 Step -1
-            Sum *= TAU
-            For I As Integer = 0 To S(N).Length - 1 Step 3
-                Sum += S(N)(I) * Math.Cos(S(N)(I + 1) + S(N)(I + 2) * TAU)
-            Next
-        Next
-        Return Sum
-    End Function
     Public Sub MAR200(ByVal T As Double, ByRef L As Double, ByRef B As Double, ByRef R As Double)
-        Dim TAU As Double = T / 10.0
-        ' The series give radians and AU in units of 1e-8.
-        L = MyMod(SERIES(LS, TAU) / 100000000.0 * 180.0 / Math.PI)
-        B = SERIES(BS, TAU) / 100000000.0 * 180.0 / Math.PI
-        R = SERIES(RS, TAU) / 100000000.0
+        VSOP87(LS, BS, RS, T, L, B, R)
     End Sub
 End Module

@@ -165,4 +165,30 @@ Module mMyMath
         Z = CSDEC * CSPHI * CSTAU + SNDEC * SNPHI
         Polar(X, Y, Z, DUMMY, H, Az)
     End Sub
+
+    ''' <summary>
+    ''' Heliocentric L, B (degrees) and R (AU) from the truncated VSOP87 series of a planet: terms
+    ''' A, B, C of A*cos(B + C*tau) in 1e-8 rad (AU), series n multiplied by tau^n, tau in Julian
+    ''' millennia since J2000 (T / 10).
+    ''' </summary>
+    Public Sub VSOP87(ByVal LS As Double()(), ByVal BS As Double()(), ByVal RS As Double()(), ByVal T As Double, ByRef L As Double, ByRef B As Double, ByRef R As Double)
+        Dim TAU As Double = T / 10.0
+        L = MyMod(SERIES(LS, TAU) / 100000000.0 * 180.0 / Math.PI)
+        B = SERIES(BS, TAU) / 100000000.0 * 180.0 / Math.PI
+        R = SERIES(RS, TAU) / 100000000.0
+    End Sub
+
+    ''' <summary>
+    ''' Sums the series of one coordinate as S0 + tau*(S1 + tau*(S2 + ...)), in 1e-8 units.
+    ''' </summary>
+    Private Function SERIES(ByVal S As Double()(), ByVal TAU As Double) As Double
+        Dim Sum As Double = 0.0
+        For N As Integer = S.Length - 1 To 0 Step -1
+            Sum *= TAU
+            For I As Integer = 0 To S(N).Length - 1 Step 3
+                Sum += S(N)(I) * Math.Cos(S(N)(I + 1) + S(N)(I + 2) * TAU)
+            Next
+        Next
+        Return Sum
+    End Function
 End Module
