@@ -836,6 +836,7 @@ Partial Public Class DiaDatainput
                 .HouseSystem = -1
             End If
 
+            .OrtItem.TimezoneOffset = _TimeZoneItem.Offset
             .OrtItem.UseManualOffset = _TimeZoneItem.UseManualOffset
             .OrtItem.ManualOffset = _TimeZoneItem.ManualOffset
 

@@ -100,6 +100,10 @@ Public Class DiaRelokation
       ' With nothing selected, the copied or loaded country and place stay unchanged.
       If ComboLand.SelectedIndex >= 0 Then _Horoskop.LandItem = ComboLand.SelectedItem
       If ComboOrt.SelectedIndex >= 0 Then _Horoskop.OrtItem = ComboOrt.SelectedItem
+      ' Same moment (JD), date and time as local time of the new place, which LoadFromDB reads
+      ' them as.
+      _Horoskop.DateTime.OffsetTotal = If(_Horoskop.OrtItem.UseManualOffset, _Horoskop.OrtItem.ManualOffset, _Horoskop.OrtItem.TimezoneOffset) + _Horoskop.DateTime.Sommerzeit
+      _Horoskop.DateTime.CalcCaldat()
 
       ResultOK = True
       Me.Close()

@@ -171,6 +171,7 @@ Public Class DiaTransitdaten
         _Horoskop.DateTime.SommerzeitAutomatik = CheckBoxSommerzeit.IsChecked
         _Horoskop.DateTime.Sommerzeit = TextBoxSommerzeitStd.Text
         _Horoskop.OrtItem.UseManualOffset = 0
+        _Horoskop.OrtItem.TimezoneOffset = _TimeZoneItem.Offset
         If _Horoskop.OrtItem.OrtID = 0 Then
             MessageBox.Show("debug: no ort-item")
         End If

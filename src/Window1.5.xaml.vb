@@ -609,7 +609,7 @@ Partial Public Class Window1
         End If
     End Sub
 
-    Private Sub TBHoroskopNeueRelokation_MouseDown(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles TBRelokation.MouseDown
+    Private Sub TBHoroskopNeueRelokation_MouseDown(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles TBRelokation.MouseDown, TBRelocate.Click
         ' OrElse keeps HoroskopType from being read when no chart is loaded.
         If myHoroskop Is Nothing OrElse myHoroskop.HoroskopType <> clHoroskop.eHoroskopType.Radix Then
             MessageBox.Show(mTexts.Txt(eTxt.Err_NoRadix), mTexts.Txt(eTxt.Head_Datainput))

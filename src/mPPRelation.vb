@@ -1,4 +1,4 @@
-Imports System.Data
+﻿Imports System.Data
 Imports System.IO
 
 ''' <summary>
@@ -123,7 +123,11 @@ Module mPPRelation
     Private Function selectRelations(ByVal pFilter As String, ByRef pResult As Collection) As Integer
         If pResult Is Nothing Then pResult = New Collection Else pResult.Clear()
         If Not Initialize() Then Return 0
-        For Each row In DT.Select(pFilter, "FromPersonID ASC, ToPersonID ASC")
+        ' In the order stored: a chart's base charts come back as they were written (the first
+        ' is the inner chart of a synastry).
+        Dim selected As DataRow() = DT.Select(pFilter)
+        For Each row As DataRow In DT.Rows
+            If Array.IndexOf(selected, row) < 0 Then Continue For
             Dim relation As New DBHoroskopPPRelation
             relation.FromPersonID = row("FromPersonID")
             relation.ToPersonID = row("ToPersonID")

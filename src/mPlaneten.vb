@@ -516,7 +516,7 @@ Public Module mPlaneten
         ' horizon conversion. Type 2 only replaces the length and speed.
         Call Calc_mean_Node(sJD, PSun, PMars, PVenus, GK2)
         '//Arithmetisch - Mittleres Datum des Mondknotens
-        If _MoonnodeType = 2 Then
+        If getMoonnodeType() = 2 Then
             Mondknoten(sT, PSun, GK2)
         End If
         pHoroskop.Planets(PlanetID).Length = PSun
@@ -774,7 +774,7 @@ Public Module mPlaneten
                     GEOCEN(sT, LSun, BSun, RSun, s1, b1, r1, 9, 2, F1, F2, GK1, GK2, GK3, GK4, GK5, GK6, GK7, GK8)
                     Polar(GK5, GK6, GK7, distanz, breite, LThis)
                 Case objID_AscendingMoonnode
-                    If _MoonnodeType = 1 Then
+                    If getMoonnodeType() = 1 Then
                         Call Calc_mean_Node(JD, LThis, distanz, BSun, GK5)
                     Else
                         Mondknoten(sT, LThis, GK5)
@@ -1171,9 +1171,6 @@ Public Module mPlaneten
             ' The value is 266.85° at JD 2451574.5 and drifts 1.4° per century. For example, 50
             ' years later it is about 267.55°.
             x = 266.85 + (pHoroskop.DateTime.JD - 2451574.5) / 365.25636 / 100 * 1.4
-            If pHoroskop.Zodiac <> mTierkreis.eZodiac.Tropical Then
-                x = mTierkreis.getSideric(x, pHoroskop.DateTime.JD, pHoroskop.Zodiac)
-            End If
             obj = x
         ElseIf pHoroskop.HouseSystem >= 0 Then
             InSonnenHaus = mHouse.InHouse(pHoroskop, objID_Sonne, pHoroskop.Planets(objID_Sonne).Length, True)

@@ -126,6 +126,27 @@ Public Class PlacesTests
         Assert.Equal(mPPRelation.eRefHoroskopType.ToStichwort, CType(rel.Item(2), mPPRelation.DBHoroskopPPRelation).RelationType)
     End Sub
 
+    ''' <summary>
+    ''' The first base chart of a synastry is its inner chart; swapping them (StoreToDB deletes and
+    ''' rewrites the relations) must survive the reload, also from the file.
+    ''' </summary>
+    <Fact>
+    Public Sub PPRelations_BaseChartsComeBackInStoredOrder()
+        reloadRelations()
+        Dim rel As Collection = Nothing
+        mPPRelation.servicePPRelationWrite(mPPRelation.eRefHoroskopType.ToRadix, 30, 12, False)
+        mPPRelation.servicePPRelationWrite(mPPRelation.eRefHoroskopType.ToRadix, 30, 11, False)
+        mPPRelation.servicePPRelationGetID(30, rel, True, False, mPPRelation.eRefHoroskopType.none)
+        Assert.Equal({12, 11}, {rel.Item(1).ToPersonID, rel.Item(2).ToPersonID})
+
+        mPPRelation.servicePPRelationDelete(30, -1, mPPRelation.eRefHoroskopType.ToRadix, False)
+        mPPRelation.servicePPRelationWrite(mPPRelation.eRefHoroskopType.ToRadix, 30, 11, False)
+        mPPRelation.servicePPRelationWrite(mPPRelation.eRefHoroskopType.ToRadix, 30, 12, True)
+        reloadRelations()
+        mPPRelation.servicePPRelationGetID(30, rel, True, False, mPPRelation.eRefHoroskopType.ToRadix)
+        Assert.Equal({11, 12}, {rel.Item(1).ToPersonID, rel.Item(2).ToPersonID})
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(dir, True)
     End Sub
