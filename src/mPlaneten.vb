@@ -791,9 +791,6 @@ Public Module mPlaneten
                     getAsteroid(pPlanetID, JD, RSun, LSun, BSun)
                     GEOCEN(sT, LSun, BSun, RSun, s1, b1, r1, 0, 0, F1, F2, GK1, GK2, GK3, GK4, GK5, GK6, GK7, GK8)
                     Polar(GK5, GK6, GK7, distanz, breite, LThis)
-                    ' This correction grows linearly with the distance from JD 2451544. For
-                    ' example, 36500 days later it adds about 1.37°.
-                    LThis -= (2451544 - JD) / 365 / 73
                 Case objID_PointOfFortune To objID_GalacticCenter
                     LThis = GetHoroskopObject(pHoroskop, pPlanetID)
                 Case Else
