@@ -737,7 +737,7 @@ Public Class UCHoroskopGrafik
                                  mTierkreis.GradToTKZeichen(_InnerHoroskop.Planets(mObjects.objID_AC).Length) & " " & _
                                  mTierkreis.GradToGMS(_InnerHoroskop.Planets(mObjects.objID_AC).Length Mod 30, False, False, False)
 
-                    mySymbol = New UCSymbol(mObjects.objID_AC, myTKZeichenRadius, myTKZeichenRadius, _
+                    mySymbol = New UCSymbol(mObjects.Ext2GraphicID(mObjects.objID_AC), myTKZeichenRadius, myTKZeichenRadius, _
                                                            ZoStrokeThicknessMain / 2, "", mysymbName, 0, _
                                                            New Windows.Media.SolidColorBrush(_BackgroundColor), _
                                                            New Windows.Media.SolidColorBrush(ColorPlanets))
@@ -786,7 +786,7 @@ Public Class UCHoroskopGrafik
                                  mTierkreis.GradToTKZeichen(_InnerHoroskop.Planets(mObjects.objID_MC).Length) & " " & _
                                  mTierkreis.GradToGMS(_InnerHoroskop.Planets(mObjects.objID_MC).Length Mod 30, False, False, False)
 
-                    mySymbol = New UCSymbol(mObjects.objID_MC, myTKZeichenRadius, myTKZeichenRadius, _
+                    mySymbol = New UCSymbol(mObjects.Ext2GraphicID(mObjects.objID_MC), myTKZeichenRadius, myTKZeichenRadius, _
                                                            ZoStrokeThicknessMain / 2, "", mysymbName, 0, _
                                                            New Windows.Media.SolidColorBrush(_BackgroundColor), _
                                                            New Windows.Media.SolidColorBrush(ColorPlanets))

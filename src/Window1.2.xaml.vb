@@ -196,7 +196,7 @@ Partial Public Class Window1
         Dim info As String = ""
         Select Case e.Key
             Case System.Windows.Input.Key.Escape
-                Fullscreen(False)
+                If _FullScreen Then Fullscreen(False)
             Case System.Windows.Input.Key.F4
                 ' F4 toggles fullscreen, and Escape always leaves it.
                 Fullscreen(Not _FullScreen)

@@ -24,6 +24,10 @@ Partial Public Class Window1
         ' The old main chart must leave the grid before a new one is created and added.
         If _MainTKGrafik IsNot Nothing Then MiddleGrid.Children.Remove(_MainTKGrafik)
         _MainTKGrafik = Nothing
+        ' The small charts too: MiddleGrid is cleared only when UnhideRightArea below runs.
+        For Each g As UCHoroskopGrafik In _TKGrafik
+            If g IsNot Nothing Then MiddleGrid.Children.Remove(g)
+        Next
 
         mGrafikConf.SetDevicePresentationConfig(mGrafikConf.eDevices.Screen, mGrafikConf.ePresentations.Standard, clHoroskop.eHoroskopType.Radix)
 
@@ -102,8 +106,7 @@ Partial Public Class Window1
             'Add new Multi view graphic
             Dim i As Integer
             ' Each _TKGrafik(i) is added to MiddleGrid again below. It must not still be a child
-            ' there, or WPF throws. MiddleGrid_SizeChanged clears all children before calling
-            ' this.
+            ' there, or WPF throws, so all small charts were taken out at the top.
             For i = 1 To _Multiview - 1
                 If _TKGrafik(i) Is Nothing Then
                     _TKGrafik(i) = New UCHoroskopGrafik(Nothing, pMode, mGrafikConf.eDevices.Screen, mGrafikConf.ePresentations.Standard, _Width, _Height, mGrafikConf.ColorMainBackground, True)
@@ -155,6 +158,7 @@ Partial Public Class Window1
         MiddleGrid.Children.Add(_MainTKGrafik)
 
         If _MainTexte IsNot Nothing Then
+            MiddleGrid.Children.Remove(_MainTexte)
             MiddleGrid.Children.Add(_MainTexte)
             _MainTexte.updateHoroskop(myHoroskop)
         End If
@@ -322,6 +326,7 @@ Partial Public Class Window1
             MiddleGrid.Children.Remove(_PartnerHoroskopEingabe)
             MiddleGrid.Children.Add(_PartnerHoroskopEingabe)
         End If
+        If _SeriendruckEingabe IsNot Nothing Then MiddleGrid.Children.Add(_SeriendruckEingabe)
 
 
     End Sub

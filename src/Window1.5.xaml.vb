@@ -394,6 +394,7 @@ Partial Public Class Window1
         ' 0 is passed when no chart is loaded.
         Dim pHoroID As Integer = 0
         If myHoroskop IsNot Nothing Then pHoroID = myHoroskop.PersonID
+        If _SeriendruckEingabe IsNot Nothing Then MiddleGrid.Children.Remove(_SeriendruckEingabe)
         _SeriendruckEingabe = New UCSeriendruck(pHoroID)
         _SeriendruckEingabe.Margin = New Thickness(0)
         _SeriendruckEingabe.HorizontalAlignment = Windows.HorizontalAlignment.Left

@@ -313,6 +313,7 @@ Partial Public Class Window1
         Dim i As Integer
         _Multiview = 1
         For i = 1 To maxTKGrafik
+            If _TKGrafik(i) IsNot Nothing Then MiddleGrid.Children.Remove(_TKGrafik(i))
             _TKGrafik(i) = Nothing
         Next
         DrawMainGrafik(UCHoroskopGrafik.eHorMode.Full)

@@ -676,6 +676,8 @@ Public Class DiaPrint
                         OtherGrafikDrawHalbsummen()
                     Case eOtherPrintType.Rhythmus7er
                         OtherGrafikDraw7er()
+                    Case eOtherPrintType.AspektariumExtended
+                        OtherGrafikAspektariumExt()
                     Case Else
                         OtherGrafikDrawEnergiebeziehung()
                 End Select

@@ -28,4 +28,19 @@ Public Class ConfigDataTests
         Next
     End Sub
 
+    ' mGrafikConf.ConfigLoad reads every value with a default; the default of ZoPrintMainY (4900,
+    ' 49 % of the page width) would put the chart that DiaPrint.DrawGraphic prints onto the
+    ' aspectarium and past the page bottom. So the printer configs of the presentations it prints
+    ' a chart with (Standard, Horizont) must hold that value.
+    <Fact>
+    Public Sub GraphicParameter_PrinterChartConfigsHoldMainY()
+        Dim rows = File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "graphicparameter.csv")).Skip(1).Select(Function(l) l.Split(ControlChars.Tab)).ToList()
+        Dim configs = rows.Where(Function(r) r(0) = CStr(mGrafikConf.eGrafikParameterID.ParIDGra_Config) AndAlso r(2) = CStr(mGrafikConf.eDevices.Printer) AndAlso
+                                     (r(3) = CStr(mGrafikConf.ePresentations.Standard) OrElse r(3) = CStr(mGrafikConf.ePresentations.Horizont))).Select(Function(r) r(1)).ToList()
+        Assert.Equal(2, configs.Count)
+        For Each c As String In configs
+            Assert.Contains(rows, Function(r) r(0) = CStr(mGrafikConf.eGrafikParameterID.ParIDGra_ZoPrintMainY) AndAlso r(1) = c AndAlso r(2) = "0" AndAlso CInt(r(3)) < 4900)
+        Next
+    End Sub
+
 End Class
