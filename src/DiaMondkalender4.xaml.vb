@@ -90,10 +90,12 @@ Public Class DiaMondkalender
         ReadAspekts()
 
         'Zodiac
-        _zodiac = ParameterHorGetInteger(eParameterType.Unspecified, 0, 0, eParameterID.ParIDHor_MondkalenderTierkreisArt, 0)
+        Dim zodiac As eZodiac = ParameterHorGetInteger(eParameterType.Unspecified, 0, 0, eParameterID.ParIDHor_MondkalenderTierkreisArt, 0)
         ' The combo is filled before the radio button is set, since updateZodiac reads its
-        ' selected item.
-        fillComboSideral(ComboSidericAyanamsa, _zodiac)
+        ' selected item. Selecting it runs updateZodiac while no radio button is checked, which
+        ' sets _zodiac to Factual, so the stored value is assigned only afterwards.
+        fillComboSideral(ComboSidericAyanamsa, zodiac)
+        _zodiac = zodiac
         If _zodiac = eZodiac.Tropical Then
             RadZodiacTropic.IsChecked = True
         ElseIf _zodiac = eZodiac.Factual Then
