@@ -42,8 +42,6 @@ Public Class DiaConfPlaneten
         If pHoroskopTyp = clHoroskop.eHoroskopType.Relokation Then
             pHoroskopTyp = clHoroskop.eHoroskopType.Radix
         End If
-        IsChanges(True)
-        clHoroskop.HoroskopartFillCombo(Me.ComboHoroskoptyp, False, pHoroskopTyp)
         If mLicense.LicenseIsAllowed(mLicense.eFeature.ZodiacTypes) Then
             'Variante Tropisch / Siderisch
             _zodiac = mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDZodiac, 0)
@@ -63,6 +61,10 @@ Public Class DiaConfPlaneten
             Me.RadZodiacTropic.IsChecked = True
         End If
         updateZodiac()
+        ' Filling the combo selects the type, and its SelectionChanged runs ReadPlanets, which calls
+        ' updateZodiac; so the zodiac radios and the ayanamsa combo are set first.
+        IsChanges(True)
+        clHoroskop.HoroskopartFillCombo(Me.ComboHoroskoptyp, False, pHoroskopTyp)
         Me.ComboHoroskoptyp.Focus()
     End Sub
     Private Sub InitLanguage()
@@ -377,6 +379,8 @@ Public Class DiaConfPlaneten
         Dim iHash As Double = 0
         For i As Integer = 0 To Me.StackPanelPlaneten.Children.Count - 1
             Dim myGrid As Grid = CType(Me.StackPanelPlaneten.Children(i), Grid)
+            ' The header row from the XAML has no Tag; it is there until ReadPlanets clears the panel.
+            If myGrid.Tag Is Nothing Then Continue For
             pItem = CType(myGrid.Tag, PlanetItem)
             If Not Me.ValidateOrbis(pItem.Orbis) Then
                 ' iAmount is never reset inside the loops, so each row adds the running total so
@@ -394,6 +398,7 @@ Public Class DiaConfPlaneten
         Next
         For i As Integer = 0 To Me.StackPanelAspekte.Children.Count - 1
             Dim myGrid As Grid = CType(Me.StackPanelAspekte.Children(i), Grid)
+            If myGrid.Tag Is Nothing Then Continue For
             aItem = CType(myGrid.Tag, AspektItem)
             If Not Me.ValidateOrbisPercent(aItem.Orbis) Then
                 iAmount = iAmount + (-1 * aItem.AspektID * 10000)
@@ -444,9 +449,8 @@ Public Class DiaConfPlaneten
         If MessageBox.Show(mTexts.Txt(mTexts.eTxt.MsgRestorePlanetDefaultQuestion), mTexts.Txt(mTexts.eTxt.HeadRestoreDefaults), MessageBoxButton.YesNo) = Windows.MessageBoxResult.No Then
             Exit Sub
         End If
-        ' Combo position plus one is used as the chart type value, so the combo order must follow
-        ' the enum starting at 1.
-        Dim _selCombo As Integer = Me.ComboHoroskoptyp.SelectedIndex + 1
+        ' The item's Tag holds the chart type (Harmonic is listed last, after type 15).
+        Dim _selCombo As Integer = CType(Me.ComboHoroskoptyp.SelectedItem, Label).Tag
         Dim _selHoroskopart As clHoroskop.eHoroskopType = CInt(_selCombo)
         ' Lilith is set to mean in mPlaneten first, so setLilithRadiobox then shows mean.
         mPlaneten.setLilithType(1)

@@ -63,7 +63,7 @@ Partial Public Class diaToolDBIntern
 
         Dim laenge, breite, dist As Single
 
-        Call getAsteroid(asteroidID, zeit.JD, laenge, breite, dist)
+        Call getAsteroid(asteroidID, zeit.JD, dist, laenge, breite)
         TextBoxOuput.Text = breite.ToString
     End Sub
 

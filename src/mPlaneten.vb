@@ -516,7 +516,7 @@ Public Module mPlaneten
         ' horizon conversion. Type 2 only replaces the length and speed.
         Call Calc_mean_Node(sJD, PSun, PMars, PVenus, GK2)
         '//Arithmetisch - Mittleres Datum des Mondknotens
-        If _MoonnodeType = 2 Then
+        If getMoonnodeType() = 2 Then
             Mondknoten(sT, PSun, GK2)
         End If
         pHoroskop.Planets(PlanetID).Length = PSun
@@ -774,7 +774,7 @@ Public Module mPlaneten
                     GEOCEN(sT, LSun, BSun, RSun, s1, b1, r1, 9, 2, F1, F2, GK1, GK2, GK3, GK4, GK5, GK6, GK7, GK8)
                     Polar(GK5, GK6, GK7, distanz, breite, LThis)
                 Case objID_AscendingMoonnode
-                    If _MoonnodeType = 1 Then
+                    If getMoonnodeType() = 1 Then
                         Call Calc_mean_Node(JD, LThis, distanz, BSun, GK5)
                     Else
                         Mondknoten(sT, LThis, GK5)
