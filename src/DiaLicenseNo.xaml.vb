@@ -22,8 +22,9 @@ Public Class DiaLicenseNo
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
         _IsTexteLicense = pIsTexteLicense
+        InitLanguage()
 
-        ' Only the text-package case replaces the label. Otherwise the designer text stays.
+        ' Only the text-package case replaces the label.
         If pIsTexteLicense = True Then
             Label1.Content = mTexts.Txt(mTexts.eTxt.DiaLicensenumberTexts)
         End If

@@ -82,9 +82,7 @@ Partial Public Class DiaPrintTexte
                 DatumBis.CalcCaldat()
 
                 TxtT = mRTFManipulate.minRTFHeader & mTexts.txt(mTexts.eTxt.From) & " " & DatumAb.StrDate(True, False) & " " & mTexts.txt(mTexts.eTxt.DiaTo) & " " & DatumBis.StrDate(True, False) & "}"
-                ' The sign is taken from the natal chart's position of Planet1, not from a transit
-                ' position.
-                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetinZeichen, TrEle.Planet1ID, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(TrEle.Planet1ID).Length), CStr(0), WasViewed)
+                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetinZeichen, TrEle.Planet1ID, TrEle.ValueID, CStr(0), WasViewed)
                 If Txt.Length > 0 Then
                     Txt = mRTFManipulate.concatenateRTFDocuments(TxtT, Txt, False)
 

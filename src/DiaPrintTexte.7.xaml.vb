@@ -334,8 +334,8 @@ Partial Public Class DiaPrintTexte
     Private Sub comUpdate_Click(sender As Object, e As RoutedEventArgs) Handles comUpdate.Click
 
         mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_ZusatztextZentriert, CheckBoxZusatztextCentered.IsChecked.Value, False)
-        mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_Zusatztext, ComboZusatztextFontsize.SelectedIndex, False)
-        mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_Zusatztext, TextBoxZusatztextInput.Text, False)
+        mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, 0, 2, mParameter.eParameterID.ParIDTexte_Zusatztext, ComboZusatztextFontsize.SelectedIndex, False)
+        mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, 0, 1, mParameter.eParameterID.ParIDTexte_Zusatztext, TextBoxZusatztextInput.Text, False)
         mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_Zusatztext, CheckBoxZusatztext.IsChecked.Value, False)
         mParameter.ParameterHorWrite(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_Fontsize, ComboFontsize.SelectedIndex, False)
 

@@ -176,8 +176,8 @@ Partial Public Class DiaPrintTexte
         Next
 
         CheckBoxZusatztextCentered.IsChecked = mParameter.ParameterHorGetBoolean(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_ZusatztextZentriert, False)
-        TextBoxZusatztextInput.Text = mParameter.ParameterHorGetString(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_Zusatztext, "")
-        ComboZusatztextFontsize.SelectedIndex = mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_Zusatztext, 0)
+        TextBoxZusatztextInput.Text = mParameter.ParameterHorGetString(mParameter.eParameterType.Unspecified, 0, 1, mParameter.eParameterID.ParIDTexte_Zusatztext, "")
+        ComboZusatztextFontsize.SelectedIndex = mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 2, mParameter.eParameterID.ParIDTexte_Zusatztext, 0)
         If mParameter.ParameterHorGetBoolean(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.ParIDTexte_Zusatztext, False) = True Then
             ' Check Usage of additional text
             CheckBoxZusatztext.IsChecked = True
