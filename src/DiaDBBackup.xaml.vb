@@ -259,6 +259,9 @@ Partial Public Class DiaDBBackup
             Exit Sub
         End If
 
+        ' Stored before the copy, so the restored parameter file is not overwritten afterwards.
+        SavePath(lTgtPath)
+
         'Database Files laden
         Dim lFiles() As String = System.IO.Directory.GetFiles(lTgtPath)
         Dim lTo As String
@@ -301,8 +304,6 @@ Partial Public Class DiaDBBackup
                 Exit Sub
             End If
         End If
-
-        SavePath(lTgtPath)
 
         MessageBox.Show(mTexts.Txt(eTxt.MsgRestoreSuccess))
         ProgressBar1.Value = 0

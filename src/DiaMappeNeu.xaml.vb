@@ -51,7 +51,7 @@ Class DiaMappeNeu
             End If
         Else
             ' Rename folder
-            mFolder.folderUpdateID(_folderID, TextBoxName.Text, False)
+            mFolder.folderUpdateID(_folderID, TextBoxName.Text, True)
         End If
         ResultNewName = TextBoxName.Text
         Me.Close()

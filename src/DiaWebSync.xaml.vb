@@ -383,7 +383,7 @@ Public Class DiaWebSync
 				If (isDeleted = True) Then
 					Flags = "D"
 				End If
-				myResult &= Format(Year, "0000") & Format(Month, "00") & Format(Day, "00") & "#" & Format(Hour, "00") & Format(Minute, "00") & Format(Second, "00") & "#" & OrtCountryCode & "#" & mUpdate.myURLEncode(OrtName) & "#" & Format(OrtLatitude, "0.0").Replace(",", ".") & "#" & Format(-OrtLongitude, "0.0").Replace(",", ".") & "#" & Format(OrtTimezone, "0.0").Replace(",", ".") & "#" & Format(DaylightSavingActive, "0") & "#" & Format(DaylightSaving, "0.0").Replace(",", ".") & "#" & Calendar & "#" & HouseSystem & "#" & Flags & "#" & LastUpdate.ToString("yyyyMMddHHmmss")
+				myResult &= Format(Year, "0000") & Format(Month, "00") & Format(Day, "00") & "#" & Format(Hour, "00") & Format(Minute, "00") & Format(Second, "00") & "#" & OrtCountryCode & "#" & mUpdate.myURLEncode(OrtName) & "#" & Format(OrtLatitude, "0.0000").Replace(",", ".") & "#" & Format(-OrtLongitude, "0.0000").Replace(",", ".") & "#" & Format(OrtTimezone, "0.0").Replace(",", ".") & "#" & Format(DaylightSavingActive, "0") & "#" & Format(DaylightSaving, "0.0").Replace(",", ".") & "#" & Calendar & "#" & HouseSystem & "#" & Flags & "#" & LastUpdate.ToString("yyyyMMddHHmmss")
 				myResult &= "#" & mUpdate.myURLEncode(NoteText)
 			Else
 				myResult = mTexts.STxt(mTexts.eTxt.HoroskopType, HoroskopType) & "; "

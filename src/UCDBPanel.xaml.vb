@@ -1045,9 +1045,9 @@ Public Class UCDBPanel
         'Erst einmal die source items der horoskope löschen....
         Dim pPersonenColl As New Collection
 
-        ' Charts named as FromPersonID in this chart's relations are deleted before the chart
-        ' itself.
-        GetPPRelation(pPersonID, pPersonenColl, False, True, eRefHoroskopType.none)
+        ' Charts derived from this chart (ToRadix relations pointing at it) are deleted before the
+        ' chart itself.
+        GetPPRelation(pPersonID, pPersonenColl, False, True, eRefHoroskopType.ToRadix)
         For Index As Integer = 1 To pPersonenColl.Count
             Dim pPRelationElement As DBHoroskopPPRelation
             pPRelationElement = pPersonenColl.Item(Index)
