@@ -97,7 +97,7 @@ Partial Public Class DiaPrintTexte
             End If
 
             ' ----------- Sings
-            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, kp, mTierkreis.GradToTKZeichenNumber(HoroskopGebHor.Planets(kp).Length), 0, infoFindOrNot)
+            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, kp, mTierkreis.GradToTKZeichenNumber(HoroskopTransitHor.Planets(kp).Length), 0, infoFindOrNot)
             If (doc.Length > 0) Then
                 doc = ReplaceChartName(doc, Pers2, Pers2,
                                        Pers1, "")
@@ -114,7 +114,7 @@ Partial Public Class DiaPrintTexte
                 End If
             End If
 
-            PlanetHoroskopList = mDBTexte.textRefReadReference(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, kp, mTierkreis.GradToTKZeichenNumber(HoroskopGebHor.Planets(kp).Length), 0)
+            PlanetHoroskopList = mDBTexte.textRefReadReference(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, kp, mTierkreis.GradToTKZeichenNumber(HoroskopTransitHor.Planets(kp).Length), 0)
             If (PlanetHoroskopList IsNot Nothing) Then
                 For Each refItem As mDBTexte.textRefItem In PlanetHoroskopList
                     ' CheckReferenz decides per reference whether the extra text applies to this
@@ -144,8 +144,7 @@ Partial Public Class DiaPrintTexte
             ' ----------- House
             If (HoroskopGebHor.HouseSystem >= 0) Then
                 ' House texts place the transit planet's longitude in the natal chart's houses,
-                ' which is why the natal chart's house system is tested. The sign texts above use
-                ' the natal longitude instead.
+                ' which is why the natal chart's house system is tested.
                 Dim ahouse As Integer = mHouse.InHouse(HoroskopGebHor, kp, HoroskopTransitHor.Planets(kp).Length, False)
 
                 doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, kp, ahouse, 0, infoFindOrNot)

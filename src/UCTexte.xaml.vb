@@ -95,7 +95,7 @@ Public Class UCTexte
 
         Dim Text3Ref As String = ""
         If _HoroskopType <> clHoroskop.eHoroskopType.Radix Then
-            For Each textRef As mDBTexte.textRefItem In mDBTexte.textRefReadReference(_HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, pPlanetId, aZeichenNumber, 0)
+            For Each textRef As mDBTexte.textRefItem In mDBTexte.textRefReadReference(_HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, pPlanetId, Hausnummer, 0)
                 If mDBTexte.CheckReferenz(_Horoskop, textRef, aRefTitle) Then
                     Text3Ref = mDBTexte.textGetDocument(textRef, aUseAlternate)
                 End If

@@ -429,10 +429,9 @@ Partial Public Class Window1
 
     Private Sub TBOrteDB_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles TBOrteDB.Click
 
-        ' The default country code is stored as an integer parameter and passed to the places
-        ' dialog as a string.
-        Dim DiaSet As New DiaOrteDatenbank(CType(mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, _
-                                    mParameter.eParameterID.ParIDHor_OrtDefaultCountryCode, 0), String), 0)
+        ' The default country code is stored as a string parameter (DiaSettings).
+        Dim DiaSet As New DiaOrteDatenbank(mParameter.ParameterHorGetString(mParameter.eParameterType.Unspecified, 0, 0, _
+                                    mParameter.eParameterID.ParIDHor_OrtDefaultCountryCode, ""), 0)
         DiaSet.ShowDialog()
 
     End Sub

@@ -218,6 +218,8 @@ Module mDBTexte
     Friend Sub setActiveTextSet(pActive As Integer)
 
         textSetParameter(eTextParameter.selectedTexts, 0, 0, pActive, "")
+        ' The reference file belongs to the set; the next lookup reads the one of the new set.
+        _textRefInit = False
 
     End Sub
 
