@@ -108,9 +108,9 @@ Public Class DiaGMap
     Dim myColl As New Collections.ObjectModel.Collection(Of mLocation.OrtItem)
 
     If CreateNewCountry Then myLandItem.Name = "%"
-    ' With no known country the search uses "%" as the country name; the first hit then supplies
-    ' the place and its country code.
-    OrtID = mLocation.locationFindName(Ort, myColl, False, myLandItem.Name)
+    ' A known country limits the search to its places; with no known country the search runs over
+    ' all countries. The first hit then supplies the place and its country code.
+    OrtID = mLocation.locationFindName(Ort, myColl, Not CreateNewCountry, myLandItem.CountryCode)
     If myColl.Count > 0 Then
       OrtID = CInt(myColl(0).OrtID)
       CountryCode = myColl(0).CountryCode
