@@ -474,7 +474,7 @@ Partial Public Class DiaPrintTexte
                 ' Symbol
                 planetSize = CSng(RowHeight * 0.8)
                 Dim x As Single = 0
-                que = New UCSymbol(planetid, planetSize, planetSize, 1, "", formname, 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
+                que = New UCSymbol(mObjects.Ext2GraphicID(planetid), planetSize, planetSize, 1, "", formname, 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
                 que.Margin = New Thickness(5 + x, rowmargin, 0, 0)
                 que.VerticalAlignment = VerticalAlignment.Top
                 que.HorizontalAlignment = HorizontalAlignment.Left
