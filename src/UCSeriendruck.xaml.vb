@@ -36,12 +36,8 @@ Public Class UCSeriendruck
 
     Private Sub comOK_Click(sender As Object, e As RoutedEventArgs) Handles comOK.Click
         'test, ob zwei Horoskope ausgewählt
-        If StackPanelSelection.Children.Count <> 2 Then
-            MessageBox.Show(mTexts.Txt(mTexts.eTxt.MsgMultiPrint2Charts), mTexts.Txt(mTexts.eTxt.MultiPrint))
-        Else
-            ' ResultOK is set only for exactly two charts and never reset here.
-            ResultOK = True
-        End If
+        ResultOK = (StackPanelSelection.Children.Count = 2)
+        If Not ResultOK Then MessageBox.Show(mTexts.Txt(mTexts.eTxt.MsgMultiPrint2Charts), mTexts.Txt(mTexts.eTxt.MultiPrint))
     End Sub
 
 #End Region

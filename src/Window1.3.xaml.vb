@@ -326,7 +326,10 @@ Partial Public Class Window1
             MiddleGrid.Children.Remove(_PartnerHoroskopEingabe)
             MiddleGrid.Children.Add(_PartnerHoroskopEingabe)
         End If
-        If _SeriendruckEingabe IsNot Nothing Then MiddleGrid.Children.Add(_SeriendruckEingabe)
+        If _SeriendruckEingabe IsNot Nothing Then
+            MiddleGrid.Children.Remove(_SeriendruckEingabe)
+            MiddleGrid.Children.Add(_SeriendruckEingabe)
+        End If
 
 
     End Sub
