@@ -356,8 +356,8 @@ Module mDatabase
 
         Try
             ' Copies the set-specific "<set>textRef.csv" to a plain "textRef.csv" in the same
-            ' folder. Without overwrite, this fails if that file already exists.
-            File.Copy(DatabaseDirText & "\" & tsPath & "\" & tsPath & "textRef.csv", DatabaseDirText & "\" & tsPath & "\" & "textRef.csv")
+            ' folder, replacing an older one.
+            File.Copy(DatabaseDirText & "\" & tsPath & "\" & tsPath & "textRef.csv", DatabaseDirText & "\" & tsPath & "\" & "textRef.csv", True)
         Catch ex As Exception
             mDebug.Logfile(ms, "Error copy textRef.csv: " & ex.Message, 1)
             System.Windows.MessageBox.Show("Error; copy and rename textref.csv: " & tsPath & "textRef.csv" & vbNewLine & ex.Message)
