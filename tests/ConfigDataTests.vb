@@ -10,6 +10,8 @@ Public Class ConfigDataTests
     ' mDatabase.copyTextSet copies only the files "<set>*" of a set and needs "<set>textRef.csv";
     ' UCTexte hands the UTF-8 bytes of a text to the RTF reader (so plain ASCII with \'xx escapes);
     ' mRTFManipulate.concatenateRTFDocuments cuts off the last character, which must be the "}".
+    ' mRTFManipulate.getRTFHeader looks up the first 5 plain characters in the raw RTF, so the first
+    ' paragraph (up to the first "\par ") must hold at least 5, or text print shows an error box.
     <Fact>
     Public Sub TextSets_HoldAsciiRtfFilesCopiedBySetName()
         Dim textDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "text")
@@ -24,6 +26,9 @@ Public Class ConfigDataTests
                 Assert.True(b.All(Function(x) x < 128), f)
                 Assert.StartsWith("{\rtf1", Text.Encoding.ASCII.GetString(b))
                 Assert.Equal(AscW("}"c), CInt(b(b.Length - 1)))
+                Dim head As String = Text.Encoding.ASCII.GetString(b).Split({"\par "}, 2, StringSplitOptions.None)(0)
+                Dim firstLine As String = Text.RegularExpressions.Regex.Replace(Text.RegularExpressions.Regex.Replace(head.Substring(head.LastIndexOf("}") + 1), "\\'..", "x"), "\\[a-z]+-?\d* ?", "")
+                Assert.True(firstLine.Length >= 5, f & ": " & firstLine)
             Next
         Next
     End Sub
