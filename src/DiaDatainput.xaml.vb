@@ -575,9 +575,9 @@ Partial Public Class DiaDatainput
         ' TextBoxSommerzeitStd_LostFocus catches that; the other callers let it through.
         _DateTime.OffsetTotal = TextBoxSommerzeitStd.Text
 
-        ' A manual offset of exactly zero is treated as no manual offset, so the zone offset is
-        ' used instead. For example, 1 DST hour plus a zone offset of 1 gives OffsetTotal 2.
-        If _TimeZoneItem.ManualOffset <> 0 Then
+        ' A manual offset replaces the zone offset. For example, 1 DST hour plus a zone offset of
+        ' 1 gives OffsetTotal 2.
+        If _TimeZoneItem.UseManualOffset Then
             _DateTime.OffsetTotal += _TimeZoneItem.ManualOffset
         Else
             _DateTime.OffsetTotal += _TimeZoneItem.Offset
@@ -885,9 +885,9 @@ Partial Public Class DiaDatainput
 
             ' The offset is converted from h:m:s to decimal hours. For example, "01:30:00" gives 1
             ' + 30/60 + 0/3600 = 1.5.
-            _TimeZoneItem.ManualOffset = itStunden + itMinuten / 60 + itSecunden / 3600
+            _TimeZoneItem.ManualOffset = Math.Abs(itStunden) + itMinuten / 60 + itSecunden / 3600
 
-            If itStunden < 0 Then
+            If TextBoxVerschieung.Text.StartsWith("-") Then
                 _TimeZoneItem.ManualOffset = -_TimeZoneItem.ManualOffset
             End If
 

@@ -256,14 +256,16 @@ Public Class clDateTime
         Dim hourPart As Integer
         Dim minutePart As Integer
         Dim secondPart As Integer
-        ' For example, 1.5 gives "01:30:00". Seconds are rounded, while hours and minutes are
-        ' floored.
+        Dim sign As String = If(pHourFraction < 0, "-", "")
+        ' For example, 1.5 gives "01:30:00" and -5.5 gives "-05:30:00". Seconds are rounded,
+        ' while hours and minutes are floored.
+        pHourFraction = Math.Abs(pHourFraction)
         hourPart = Math.Floor(pHourFraction)
         pHourFraction = (pHourFraction - hourPart) * 60
         minutePart = Math.Floor(pHourFraction)
         pHourFraction = (pHourFraction - minutePart) * 60
         secondPart = Math.Round(pHourFraction)
-        StrTime = Format(hourPart, "00") & ":" & Format(minutePart, "00") & ":" & Format(secondPart, "00")
+        StrTime = sign & Format(hourPart, "00") & ":" & Format(minutePart, "00") & ":" & Format(secondPart, "00")
     End Function
     Public Function StrDate(ByVal pDay As Integer, ByVal pMonth As Integer, ByVal pYear As Integer, Optional ByVal pInclYear As Boolean = True, Optional ByVal pInclWeekday As Boolean = False) As String
         Dim s As String = ""

@@ -316,10 +316,9 @@ Partial Public Class Window1
 
             _PartnerAssistent.Height = MiddleGrid.ActualHeight
 
-            ' The DB panel is removed from the left area and its reference dropped. ShowLeftDBArea
-            ' restores the left area when the assistant closes.
+            ' The DB panel is taken out of the left area but kept, so chart jobs can still update
+            ' it. PartnerAssistentClose puts it back.
             LeftBlockGrid.Children.Clear()
-            _LeftDBpanel = Nothing
             LeftBlockGrid.Children.Add(_PartnerAssistent)
 
 
@@ -341,8 +340,9 @@ Partial Public Class Window1
             ' If CleanUp returns False the assistant stays open.
             If _PartnerAssistent.CleanUp() Then
                 LeftBlockGrid.Children.Remove(_PartnerAssistent)
-                ' Pending messages are processed between removing the assistant and rebuilding the
-                ' DB area.
+                LeftBlockGrid.Children.Add(_LeftDBpanel)
+                ' Pending messages are processed between removing the assistant and reloading the
+                ' DB panel.
                 System.Windows.Forms.Application.DoEvents()
                 _PartnerAssistent = Nothing
                 ShowLeftDBArea()

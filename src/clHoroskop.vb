@@ -443,6 +443,7 @@ Public Class clHoroskop
             lPerson.PersonId = PersonID
             lPerson.isDeleted = isDeleted
             lPerson.WebID = WebID
+            lPerson.doSync = doSync
             lPerson.LastHorDataUpdate = System.DateTime.Now
 
             ' Fill DateTime
@@ -587,6 +588,7 @@ Public Class clHoroskop
 
         isDeleted = lPerson.isDeleted
         WebID = lPerson.WebID
+        doSync = lPerson.doSync
 
         If Not mCountry.CountryGetCode(lPersonOrt.CountryCode, LandItem) AndAlso HoroskopType <> eHoroskopType.Combin AndAlso HoroskopType <> eHoroskopType.Komposit AndAlso HoroskopType <> eHoroskopType.Synastrie Then
             If mLicense.isDevelopmentVersion Then

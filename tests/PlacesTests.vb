@@ -98,6 +98,12 @@ Public Class PlacesTests
         Assert.False(mTimezone.TimezoneGetOffset(100.0F))     ' hours, not hours*100
     End Sub
 
+    ' DiaDatainput shows a stored manual offset through StrTime(Single).
+    <Fact>
+    Public Sub StrTime_ShowsNegativeManualOffsetWithItsSign()
+        Assert.Equal("-05:30:00", New clDateTime().StrTime(-5.5F))
+    End Sub
+
     <Fact>
     Public Sub PPRelations_WriteFilterDeleteAndReadBack()
         reloadRelations()
