@@ -797,8 +797,8 @@ Public Class DiaMondkalender
         ElseIf RadZodiacSiderical.IsChecked Then
             ComboSidericAyanamsa.Visibility = System.Windows.Visibility.Visible
             labAyanamsha.Visibility = System.Windows.Visibility.Visible
-            If ComboSidericAyanamsa.SelectedItem.tag = 0 Then
-                ComboSidericAyanamsa.SelectedItem = 1
+            If ComboSidericAyanamsa.SelectedItem Is Nothing Then
+                ComboSidericAyanamsa.SelectedIndex = 0
             End If
             ' In sidereal mode the zodiac value is the selected item's Tag.
             _zodiac = ComboSidericAyanamsa.SelectedItem.tag

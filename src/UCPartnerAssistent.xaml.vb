@@ -157,7 +157,7 @@ Public Class UCPartnerAssistent
     Private Sub StackPanelSelection_Loaded(sender As Object, e As RoutedEventArgs) Handles StackPanelSelection.Loaded
 
         'Anzeige der Basishoroskope
-        Dim x As Single = StackPanelSelection.ActualWidth
+        Dim x As Single = ScrollViewerSelection.ActualWidth
         Dim y As Single = x
 
         Dim lUCHoro As UCHoroskopGrafik
@@ -298,7 +298,7 @@ Public Class UCPartnerAssistent
         SynastrieHoroskop.StoreToDB(True)
 
         'Grafik neu aufbauen
-        Dim x As Single = StackPanelSelection.ActualWidth
+        Dim x As Single = ScrollViewerSelection.ActualWidth
         Dim y As Single = x
 
         StackPanelSelection.Children.Remove(SynastrieGrafik)

@@ -298,6 +298,7 @@ Public Class UCToolbox
     If Me._Loaded = False Then Return
     Dim tCB = CType(sender, CheckBox)
 
+    mPlaneten.SetHoroskopTyp(_Horoskop.HoroskopType)
     mPlaneten.UpdatePlanetenHoroskoptyp(CInt(tCB.Tag), tCB.IsChecked, -1, False)
 
     RaiseEvent RedrawAll()
@@ -312,6 +313,7 @@ Public Class UCToolbox
     Dim tOrbis As Boolean
 
     ' The current Zo flag is read back so that only the active state changes.
+    mAspekte.AspekteSetHoroskoptyp(_Horoskop.HoroskopType)
     tOrbis = mAspekte.AspekteHoroskoptypActiveZo(CInt(tCB.Tag))
     mAspekte.UpdateAspekteHoroskoptyp(CInt(tCB.Tag), tCB.IsChecked, tOrbis, -1, False)
 
@@ -357,7 +359,7 @@ Public Class UCToolbox
     ' Each list is reinitialised before it is rebuilt, so the checkboxes show the reset state.
     mAspekte.Initialize()
     Me.ReadAspekts()
-    mPlaneten.Initialize()
+    mPlaneten.Initialize(True)
     Me.ReadPlanets()
     Me.SliderOrbus.Value = 100.0
     ' Setting Value raises no mouse event, so the handler is called directly to apply the reset

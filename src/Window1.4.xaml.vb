@@ -232,6 +232,7 @@ Partial Public Class Window1
 
         ' Only one partner input panel may sit in MiddleGrid; a previous one is removed first.
         If Not _PartnerHoroskopEingabe Is Nothing Then MiddleGrid.Children.Remove(_PartnerHoroskopEingabe)
+        _PartnerHoroskopEingabe = Nothing
 
         UnhideLeftArea()
 
@@ -321,6 +322,7 @@ Partial Public Class Window1
             LeftBlockGrid.Children.Clear()
             _LeftDBpanel = Nothing
             LeftBlockGrid.Children.Add(_PartnerAssistent)
+            _PartnerAssistent.SetSize(LeftBlockGrid.ActualWidth, LeftBlockGrid.ActualHeight)
 
 
             AddHandler _PartnerAssistent.comClose.Click, AddressOf PartnerAssistentClose

@@ -633,6 +633,7 @@ Partial Public Class Window1
             ' list is reloaded so it shows.
             myHoroskop.StoreToDB(False)
             _LeftDBpanel.LoadData(False)
+            UpdateToolbox()
         Else
             ' On cancel the new chart is dropped and the previous chart becomes the main chart
             ' again.

@@ -354,9 +354,9 @@ Partial Public Class Window1
     End Sub
 
     ''' <summary>
-    ''' The button Tag holds the slot index. Only indexes from 1 to maxTKGrafik are acted on, and
-    ''' the slot is emptied before its reference is dropped. Parse errors are shown only in the
-    ''' development version and are otherwise silent.
+    ''' The button Tag holds the slot index. Only indexes from 1 to maxTKGrafik are acted on; the
+    ''' slot's control is emptied and keeps its place to take a dropped chart. Parse errors are
+    ''' shown only in the development version and are otherwise silent.
     ''' </summary>
     Private Sub RemoveMultiviewGraphic(sender As Object, e As RoutedEventArgs)
         Dim i As Integer
@@ -368,7 +368,7 @@ Partial Public Class Window1
         End Try
         If i > 0 And i <= maxTKGrafik Then
             If _TKGrafik(i) IsNot Nothing Then _TKGrafik(i).TKGrafikEmpty()
-            _TKGrafik(i) = Nothing
+            _TKGrafik(i)._Horoskop = Nothing
         End If
     End Sub
 

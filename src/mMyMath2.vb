@@ -14,7 +14,7 @@ Module mMyMath2
     Private Const MoonExcentricity = 0.0549
 
     ''' <summary>
-    ''' Called once from mPlaneten.Initialize. The routines below work from constants only, so
+    ''' Called from mPlaneten.Initialize. The routines below work from constants only, so
     ''' there is nothing to prepare.
     ''' </summary>
     Public Sub Init_AQMOD2()

@@ -35,8 +35,8 @@ Public Module mPlaneten
 
 #Region "Methods"
     Dim _Initialized As Boolean = False
-    Public Sub Initialize()
-        If _Initialized Then Return
+    Public Sub Initialize(Optional pReload As Boolean = False)
+        If _Initialized And Not pReload Then Return
         Call SetStandard()
         ' On a failed read, _Initialized stays False, so every later accessor retries the whole
         ' initialization, standard orbs included.
