@@ -788,7 +788,12 @@ Public Module mPlaneten
                     LThis += 180
                     If LThis >= 360 Then LThis -= 360
                 Case objID_PlanetoidMin To objID_PlanetoidMax
-                    getAsteroid(pPlanetID, JD, RSun, LSun, BSun)
+                    ' Outside the ephemeris files there is no position, as in CalculatePlanets.
+                    If Not getAsteroid(pPlanetID, JD, RSun, LSun, BSun) Then
+                        pL = -1
+                        pR = -1
+                        Exit Sub
+                    End If
                     GEOCEN(sT, LSun, BSun, RSun, s1, b1, r1, 0, 0, F1, F2, GK1, GK2, GK3, GK4, GK5, GK6, GK7, GK8)
                     Polar(GK5, GK6, GK7, distanz, breite, LThis)
                 Case objID_PointOfFortune To objID_GalacticCenter

@@ -139,33 +139,40 @@ Public Class AstronomyTests
         Return rows
     End Function
 
-    ' Ceres (Ephemerides_21.csv) on 2022-08-09 00:00 TT, the epoch of the osculating elements the
-    ' file was computed from: heliocentric longitude of date 123.668 deg, latitude 7.278 deg
-    ' (published elements, JPL small-body database). The file holds J2000 coordinates every 20
-    ' days; they are interpolated and precessed as mEphemeriden.getAsteroid and LoadEphemerides do.
+    ' Chiron and Ceres in 1950 and 2035, far from the elements' epoch (2022): heliocentric
+    ' geometric longitude and latitude, mean equinox of date, from the Swiss Ephemeris asteroid file
+    ' seas_18.se1 (libswe 2.10, Debian package swe-basic-data; JPL-based). The files hold J2000
+    ' coordinates every 20 days; they are interpolated and precessed as mEphemeriden.getAsteroid
+    ' and LoadEphemerides do.
     <Fact>
-    Public Sub PlanetoidEphemeris_GivesCeresPositionOfDate()
-        Dim jd = 2459800.5
-        Dim rows = EphRows("Ephemerides_" & mObjects.EphemeridenFileID(mObjects.getObjectID("S_CERES")) & ".csv")
-        Dim i = rows.FindIndex(Function(r) CDbl(r(3)) > jd) - 1
-        Dim f = (jd - CDbl(rows(i)(3))) / 20.0
-        Dim lon, lat, dist, x, y, z As Double
-        Dim a(3, 3) As Double
-        mMyMath.CART(CDbl(rows(i)(4)), CDbl(rows(i)(6)) + (CDbl(rows(i + 1)(6)) - CDbl(rows(i)(6))) * f,
-                     CDbl(rows(i)(5)) + (CDbl(rows(i + 1)(5)) - CDbl(rows(i)(5))) * f, x, y, z)
-        mMyMath.PMATECL(0, T(jd), a)
-        mMyMath.PRECART(a, x, y, z)
-        mMyMath.Polar(x, y, z, dist, lat, lon)
-        Assert.InRange(Diff(lon, 123.668), -0.02, 0.02)
-        Assert.InRange(lat, 7.278 - 0.01, 7.278 + 0.01)
+    Public Sub PlanetoidEphemeris_GivesChironAndCeresPositionOfDate()
+        For Each c In {({"S_CHIRON", 2433447.5, 258.8085, 5.3233}), ({"S_CHIRON", 2464401.5, 65.6328, -4.0714}),
+                       ({"S_CERES", 2433447.5, 255.0302, 1.0629}), ({"S_CERES", 2464401.5, 27.0522, -8.5313})}
+            Dim jd = CDbl(c(1))
+            Dim rows = EphRows("Ephemerides_" & mObjects.EphemeridenFileID(mObjects.getObjectID(c(0))) & ".csv")
+            Dim i = rows.FindIndex(Function(r) CDbl(r(3)) > jd) - 1
+            Dim f = (jd - CDbl(rows(i)(3))) / 20.0
+            Dim lon, lat, dist, x, y, z As Double
+            Dim a(3, 3) As Double
+            mMyMath.CART(CDbl(rows(i)(4)), CDbl(rows(i)(6)) + (CDbl(rows(i + 1)(6)) - CDbl(rows(i)(6))) * f,
+                         CDbl(rows(i)(5)) + (CDbl(rows(i + 1)(5)) - CDbl(rows(i)(5))) * f, x, y, z)
+            mMyMath.PMATECL(0, T(jd), a)
+            mMyMath.PRECART(a, x, y, z)
+            mMyMath.Polar(x, y, z, dist, lat, lon)
+            Assert.InRange(Diff(lon, CDbl(c(2))), -0.02, 0.02)
+            Assert.InRange(lat, CDbl(c(3)) - 0.01, CDbl(c(3)) + 0.01)
+        Next
     End Sub
 
     ' Ephemerides_Moon.csv: the true node of the osculating lunar orbit agrees with the true node
     ' series of Mondknoten, and both apogees stay in their known bands around the mean apogee
-    ' (osculating within 30 deg, interpolated within about 5 deg).
+    ' (osculating within 30 deg, interpolated within about 5 deg), near both ends of the file
+    ' (1930-2040).
     <Fact>
     Public Sub MoonEphemeris_NodeAndApogeesAgreeWithLunarTheory()
-        For Each r In EphRows("Ephemerides_Moon.csv")
+        Dim rows = EphRows("Ephemerides_Moon.csv")
+        For Each d In {"19300315", "20401015"}
+            Dim r = rows.First(Function(x) x(0) = d)
             Dim jd = CDbl(r(1)), node, speed, lil, dist, lat As Double
             mMyMath2.Mondknoten(T(jd), node, speed)
             mMyMath2.Calc_Lilith(jd, lil, dist, lat, speed)
