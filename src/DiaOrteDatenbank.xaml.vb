@@ -151,8 +151,8 @@ Public Class DiaOrteDatenbank
     Private Sub comOrtFind_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles comOrtFind.Click
         Dim lOrtItemColl As New Collection(Of OrtItem)
 
-        ' The result replaces the current list. Passing 0 selects the first row.
-        locationFindName(TextBoxOrt.Text, lOrtItemColl, False, "")
+        ' Places whose name starts with the typed text replace the list; 0 selects the first row.
+        locationFindName(TextBoxOrt.Text & "*", lOrtItemColl, False, "")
         FillOrteList(lOrtItemColl, 0)
         ListBoxOrt.ScrollIntoView(ListBoxOrt.SelectedItem)
     End Sub

@@ -429,9 +429,9 @@ Partial Public Class Window1
 
     Private Sub TBOrteDB_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles TBOrteDB.Click
 
-        ' The default country code is stored as a string parameter (DiaSettings).
+        ' The default country code is stored as a string parameter (DiaSettings); AT when none is stored.
         Dim DiaSet As New DiaOrteDatenbank(mParameter.ParameterHorGetString(mParameter.eParameterType.Unspecified, 0, 0, _
-                                    mParameter.eParameterID.ParIDHor_OrtDefaultCountryCode, ""), 0)
+                                    mParameter.eParameterID.ParIDHor_OrtDefaultCountryCode, "AT"), 0)
         DiaSet.ShowDialog()
 
     End Sub

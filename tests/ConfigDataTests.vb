@@ -43,4 +43,14 @@ Public Class ConfigDataTests
         Next
     End Sub
 
+    ' "Grafik Layout" lists the screen configs of the presentation shown (mGrafikConf.ConfigFillCombo);
+    ' the horizon view needs one as Standard and Geo do.
+    <Fact>
+    Public Sub GraphicParameter_ScreenConfigForEachShownPresentation()
+        Dim rows = File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "graphicparameter.csv")).Skip(1).Select(Function(l) l.Split(ControlChars.Tab)).ToList()
+        For Each p In {mGrafikConf.ePresentations.Standard, mGrafikConf.ePresentations.Geo, mGrafikConf.ePresentations.Horizont}
+            Assert.Contains(rows, Function(r) r(0) = CStr(mGrafikConf.eGrafikParameterID.ParIDGra_Config) AndAlso r(2) = CStr(mGrafikConf.eDevices.Screen) AndAlso r(3) = CStr(p))
+        Next
+    End Sub
+
 End Class

@@ -45,6 +45,17 @@ Public Class PlacesTests
         Assert.True(found.All(Function(o) o.Priority >= 9))
     End Sub
 
+    ''' <summary>
+    ''' "Suchen" in the places dialog appends "*": the name only has to start with the typed text.
+    ''' </summary>
+    <Fact>
+    Public Sub locationFindName_TrailingStarFindsByNameStart()
+        Dim found As New Collection(Of mLocation.OrtItem)
+        Assert.Equal(1, mLocation.locationFindName("Mün*", found, False, ""))
+        Assert.Equal("München", found(0).Name)
+        Assert.Equal(0, mLocation.locationFindName("Mün", found, False, ""))
+    End Sub
+
     <Fact>
     Public Sub locationAddUpdateDelete_AreReadBackAfterCommitAndReload()
         Dim place As New mLocation.OrtItem
@@ -92,8 +103,10 @@ Public Class PlacesTests
         Assert.True(mTimezone.TimezoneGetOffset(-8.0F, zone))
         Assert.Equal(-8.0F, zone.Offset)
         Assert.Equal("PST", zone.ShortName)
-        Assert.False(mTimezone.TimezoneGetOffset(5.5F, zone))
+        Assert.False(mTimezone.TimezoneGetOffset(5.25F, zone))
         Assert.Equal("PST", zone.ShortName)                  ' unchanged when not found
+        Assert.True(mTimezone.TimezoneGetOffset(5.5F, zone))
+        Assert.Equal("+05:30 IST", zone.ToString)
         Assert.True(mTimezone.TimezoneGetOffset(0.0F))
         Assert.False(mTimezone.TimezoneGetOffset(100.0F))     ' hours, not hours*100
     End Sub
