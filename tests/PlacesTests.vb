@@ -111,6 +111,17 @@ Public Class PlacesTests
         Assert.False(mTimezone.TimezoneGetOffset(100.0F))     ' hours, not hours*100
     End Sub
 
+    ' The zone of every place (all of which mLocation finds by "*") and the default zone of every
+    ' country are in timezone.csv: the places dialog and import take a place's zone from that list.
+    <Fact>
+    Public Sub PlacesAndCountries_HaveZonesOfTheList()
+        Dim places As New Collection(Of mLocation.OrtItem)
+        Assert.True(mLocation.locationFindName("*", places, False, "") > 300)
+        Dim zones = places.Select(Function(o) o.TimezoneOffset).ToList()
+        zones.AddRange(File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "country.csv")).Skip(1).Select(Function(l) CSng(l.Split(ControlChars.Tab)(4)) / 100))
+        Assert.All(zones, Sub(z) Assert.True(mTimezone.TimezoneGetOffset(z), z.ToString))
+    End Sub
+
     ' DiaDatainput shows a stored manual offset through StrTime(Single).
     <Fact>
     Public Sub StrTime_ShowsNegativeManualOffsetWithItsSign()
