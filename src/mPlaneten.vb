@@ -719,8 +719,10 @@ Public Module mPlaneten
                         pL = LenMoon
                     End If
                 Else
+                    ' Outside the Moon ephemeris file there is no position, in any zodiac.
                     pL = -1
                     pR = -1
+                    Exit Sub
                 End If
 
             End If
