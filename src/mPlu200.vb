@@ -20,14 +20,6 @@ Module mPlu200
     Private M5, M6, M9, MP As Double
     Private U, V, DL, DR, DB, T As Double
     ''' <summary>
-    ''' Fraction of a revolution in [0,1), so that large T does not feed huge angles to Cos and Sin.
-    ''' </summary>
-    Private Function FRAC(ByVal x As Double) As Double
-        x -= Int(x)
-        If x < 0.0 Then x += 1
-        Return x
-    End Function
-    ''' <summary>
     ''' Adds DLC*cos + DLS*sin of (I9*M9 + I*MP) to DL, and the same for DR and DB. With IT > 0 the
     ''' previous term's cos and sin are multiplied by T, so such a term must follow its IT-1 term.
     ''' </summary>

@@ -45,8 +45,9 @@ Module mUra200
     End Sub
     ''' <summary>
     ''' Fraction of a revolution in [0,1), so that large T does not feed huge angles to Cos and Sin.
+    ''' Shared by the series of mSun200, mJup200, mSat200 and mPlu200.
     ''' </summary>
-    Private Function FRAC(ByVal x As Double) As Double
+    Friend Function FRAC(ByVal x As Double) As Double
         x -= Int(x)
         If x < 0.0 Then x += 1
         Return x
