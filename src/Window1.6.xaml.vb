@@ -367,8 +367,10 @@ Partial Public Class Window1
             Exit Sub
         End Try
         If i > 0 And i <= maxTKGrafik Then
-            If _TKGrafik(i) IsNot Nothing Then _TKGrafik(i).TKGrafikEmpty()
-            _TKGrafik(i)._Horoskop = Nothing
+            If _TKGrafik(i) IsNot Nothing Then
+                _TKGrafik(i).TKGrafikEmpty()
+                _TKGrafik(i)._Horoskop = Nothing
+            End If
         End If
     End Sub
 
