@@ -32,6 +32,8 @@ Public Class DiaCommonNewText
         ' After Cancel, ResultString keeps the preset (or "" after a rejected OK), so callers
         ' should check ResultOK.
         ResultString = pPresetting
+        AddHandler TextBoxName.GotFocus, AddressOf TextBoxGotFocus
+        AddHandler PasswordBoxName.GotFocus, AddressOf PasswordBoxGotFocus
         ' Both input boxes sit in the same grid cell, so the unused one is removed. A password box
         ' never shows the preset.
         If pPasswordBox Then
@@ -45,8 +47,6 @@ Public Class DiaCommonNewText
         ' Only comOK with input of at least _MinLength sets this to True. Cancel or closing the
         ' window leaves it False.
         ResultOK = False
-        AddHandler TextBoxName.GotFocus, AddressOf TextBoxGotFocus
-        AddHandler PasswordBoxName.GotFocus, AddressOf PasswordBoxGotFocus
 
     End Sub
 
