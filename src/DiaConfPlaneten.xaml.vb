@@ -253,7 +253,12 @@ Public Class DiaConfPlaneten
             If MessageBox.Show(mTexts.Txt(mTexts.eTxt.DiaSaveChanges), mTexts.Txt(mTexts.eTxt.DiaHeadConfHoroskoptype), MessageBoxButton.YesNo) = Windows.MessageBoxResult.Yes Then
                 ' The rows and mPlaneten still belong to the previous chart type here, so the
                 ' answer Yes saves to that type before the new one is loaded.
-                SaveAll()
+                If Not SaveAll() Then
+                    RemoveHandler Me.ComboHoroskoptyp.SelectionChanged, AddressOf ComboHoroskoptyp_SelectionChanged
+                    If e.RemovedItems.Count > 0 Then Me.ComboHoroskoptyp.SelectedItem = e.RemovedItems(0)
+                    AddHandler Me.ComboHoroskoptyp.SelectionChanged, AddressOf ComboHoroskoptyp_SelectionChanged
+                    Exit Sub
+                End If
             End If
         End If
         ' Each combo entry is a Label whose Tag holds the chart type.
@@ -272,7 +277,7 @@ Public Class DiaConfPlaneten
     Private Sub comCancel_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles comCancel.Click
         If Me.IsChanges(False) Then
             If MessageBox.Show(mTexts.Txt(mTexts.eTxt.DiaSaveChanges), mTexts.Txt(mTexts.eTxt.DiaHeadConfHoroskoptype), MessageBoxButton.YesNo) = Windows.MessageBoxResult.Yes Then
-                SaveAll()
+                If Not SaveAll() Then Exit Sub
             End If
         End If
         Me.Close()
@@ -408,6 +413,9 @@ Public Class DiaConfPlaneten
             If aItem.isActive.IsChecked Then
                 iAmount = iAmount + 1000000 * aItem.AspektID
             End If
+            If aItem.isActiveZo.IsChecked Then
+                iAmount = iAmount + 10000000 * aItem.AspektID
+            End If
             iHash = iHash + iAmount
         Next
         If RadLilithInterpolated.IsChecked Then
@@ -429,6 +437,9 @@ Public Class DiaConfPlaneten
         End If
         If RadPlanetImHausOrbis.IsChecked Then
             iHash = iHash + 27
+        End If
+        If RadHousevariant2.IsChecked Then
+            iHash = iHash + 31
         End If
         If RadZodiacSiderical.IsChecked Then
             ' The ayanamsa only counts while sidereal is chosen, so switching the combo under
@@ -469,7 +480,9 @@ Public Class DiaConfPlaneten
         mAspekte.AspekteSetHoroskoptyp(_selCombo)
         mAspekte.ResetStandardHoroskopartOrbis(_selCombo)
         ReadAspekts(_selCombo)
+        RadZodiacTropic.IsChecked = True
         _zodiac = mTierkreis.eZodiac.Tropical
+        updateZodiac()
         RadHousevariant2.IsChecked = True
     End Sub
 #End Region
@@ -634,8 +647,10 @@ Public Class DiaConfPlaneten
     End Sub
     Private Sub InpGradHouseend_LostFocus(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles InpGradHouseend.LostFocus
         ' Rewrites the field as a whole number, for example "07" becomes "7" and "5.4" becomes
-        ' "5".
-        InpGradHouseend.Text = CInt(InpGradHouseend.Text).ToString()
+        ' "5". Text that is no number becomes "0".
+        Dim _grad As Double
+        If Not Double.TryParse(InpGradHouseend.Text, _grad) Then _grad = 0
+        InpGradHouseend.Text = CInt(_grad).ToString()
     End Sub
 #End Region
 End Class
