@@ -183,7 +183,8 @@ Partial Public Class DiaDBBackup
 
     ''' <summary>
     ''' Returns -1 when destination equals source or contains it as a substring, which also stops
-    ''' endless recursion into itself; otherwise 0. Results of the recursive calls are ignored.
+    ''' endless recursion into itself, or when a folder cannot be read or a file cannot be copied,
+    ''' also in a subfolder; otherwise 0.
     ''' </summary>
     Private Function DeepDirectoryCopy(ByVal sourcePath As String, ByVal destinationPath As String) As Integer
 
@@ -196,6 +197,7 @@ Partial Public Class DiaDBBackup
             Return -1
         End If
 
+        Try
         If Not System.IO.Directory.Exists(destinationPath) Then System.IO.Directory.CreateDirectory(destinationPath)
 
         'here we copy all of our files to the new directory
@@ -209,9 +211,13 @@ Partial Public Class DiaDBBackup
                 System.IO.File.Copy(fileToCopy.FullName, destinationFilePath, True)
             Else
                 'This code section would be for subdirectories -- if they exist we simply recursively call this method
-                DeepDirectoryCopy(fileToCopy.FullName, destinationFilePath)
+                If DeepDirectoryCopy(fileToCopy.FullName, destinationFilePath) < 0 Then Return -1
             End If
         Next
+        Catch ex As Exception
+            Logfile("DiaDBBackup/DeepDirectoryCopy", "Error: " & ex.Message, 1)
+            Return -1
+        End Try
         ' Nothing converts to 0 for an Integer, the success value.
         Return Nothing
 
