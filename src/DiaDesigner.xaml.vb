@@ -23,8 +23,12 @@ Class DiaDesigner
   End Try
 
   myLine.Stroke = Brushes.Blue
-  ' Thickness is not scaled, and it is converted outside the Try.
-  myLine.StrokeThickness = LineThickness.Text
+  ' Thickness is not scaled, and it is converted in its own Try.
+  Try
+   myLine.StrokeThickness = LineThickness.Text
+  Catch ex As Exception
+   MessageBox.Show("Fehler bei Liniendicke")
+  End Try
   myLine.Data = MyLineGeometry
   MyCanvas.Children.Add(myLine)
 
@@ -65,7 +69,11 @@ Class DiaDesigner
   End Try
 
   myEllipse.Stroke = Brushes.Blue
-  myEllipse.StrokeThickness = LineThickness.Text
+  Try
+   myEllipse.StrokeThickness = LineThickness.Text
+  Catch ex As Exception
+   MessageBox.Show("Fehler bei Liniendicke")
+  End Try
   myEllipse.Data = myEllipseGeo
   MyCanvas.Children.Add(myEllipse)
 
@@ -108,7 +116,11 @@ Class DiaDesigner
   MyPathGeometry.Figures = MyPathFigureCollection
 
   MyArc.Stroke = Brushes.Blue
-  MyArc.StrokeThickness = LineThickness.Text
+  Try
+   MyArc.StrokeThickness = LineThickness.Text
+  Catch ex As Exception
+   MessageBox.Show("Fehler bei Liniendicke")
+  End Try
   MyArc.Data = MyPathGeometry
   MyCanvas.Children.Add(MyArc)
 
