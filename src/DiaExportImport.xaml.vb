@@ -106,7 +106,7 @@ Public Class DiaExportImport
                 WriteLogfile("Delete all Charts from Database", False)
             ElseIf result = MessageBoxResult.Cancel Then
                 MessageBox.Show(mTexts.Txt(mTexts.eTxt.MsgImportCancelled), "Import", MessageBoxButton.OK)
-                WriteLogfile("Import cancelled", False)
+                WriteLogfile("Import cancelled", False, False, True)
                 Exit Sub
             End If
         End If
@@ -121,7 +121,8 @@ Public Class DiaExportImport
         Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(filename, System.Text.Encoding.Default)
             MyReader.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
             MyReader.SetDelimiters(TZ)
-            ' The stop flag is set when the file ends, a line cannot be parsed, a V2 file is met
+            ' The stop flag is set when the file ends, a line cannot be parsed or holds a
+            ' non-numeric number, a V2 file is met
             ' or ImportHoroskopV3 returns False; _Cancel is set by the Close button, reached
             ' through DoEvents below.
             While Not MyReader.EndOfData And LastRecOk = False And Not _Cancel
@@ -189,6 +190,10 @@ Public Class DiaExportImport
                         ImportedCount += 1
                     End If
                 Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
+                    MsgBox(mTexts.Txt(mTexts.eTxt.MsgErrorLine) & " " & CStr(line) & vbNewLine & ex.Message)
+                    WriteLogfile("Error in line " & CStr(line) & vbNewLine & ex.Message, True)
+                    LastRecOk = True
+                Catch ex As InvalidCastException
                     MsgBox(mTexts.Txt(mTexts.eTxt.MsgErrorLine) & " " & CStr(line) & vbNewLine & ex.Message)
                     WriteLogfile("Error in line " & CStr(line) & vbNewLine & ex.Message, True)
                     LastRecOk = True
