@@ -69,9 +69,9 @@ Public Class DiaGMap
       Exit Sub
     End If
     If ClipData.Substring(0, 7) = "AQ3Loc:" Then
-      ProcessAddress(ClipData.Substring(7))
       ' Clearing keeps the same message from being processed again on the next tick.
       Clipboard.Clear()
+      ProcessAddress(ClipData.Substring(7))
     End If
   End Sub
 
@@ -104,6 +104,7 @@ Public Class DiaGMap
     CreateNewCountry = Not mCountry.CountryGetCode(CountryCode, myLandItem)
     If CreateNewCountry Then
       CreateNewCountry = Not mCountry.CountryGetName(Land, myLandItem)
+      If Not CreateNewCountry Then CountryCode = myLandItem.CountryCode
     End If
     Dim myColl As New Collections.ObjectModel.Collection(Of mLocation.OrtItem)
 
