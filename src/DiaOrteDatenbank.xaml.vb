@@ -251,6 +251,7 @@ Public Class DiaOrteDatenbank
         Dim dlg As DiaOrteDatenbankOrt
 
         lCountry = CType(ComboLand.SelectedItem, LandItem)
+        If lCountry Is Nothing Then Exit Sub
 
         ' ID 0 opens the place dialog for a new place in the combo's country.
         dlg = New DiaOrteDatenbankOrt(0, lCountry.CountryCode)
