@@ -171,7 +171,13 @@ Public Class DiaOrteDatenbankOrt
             Return False
         End If
 
-        Prio = CInt(TextBoxPriority.Text)
+        Try
+            Prio = CInt(TextBoxPriority.Text)
+        Catch
+            MessageBox.Show(mTexts.Txt(eTxt.Err_EmptyField), mTexts.Txt(eTxt.DiaHeadOrtDetails))
+            TextBoxPriority.Focus()
+            Return False
+        End Try
         ' SomethingChanged has already forced a selection, so a is not Nothing here.
         a = ComboTimezone.SelectedItem
 
