@@ -41,6 +41,7 @@ Partial Public Class DiaPrintTexte
                                     & "<Paragraph TextAlignment=""Center""[FontNAME]><Bold>" & _Horoskop.FirstName.Trim & " " & _Horoskop.LastName.Trim.Replace("#", "") & "</Bold></Paragraph>"
 
             msg = ""
+            RTFText = RTFText & "<Paragraph TextAlignment=""Center""[FontDATA]>"
             ' Lookup and formatting errors are logged and swallowed. The title is still printed
             ' with whatever text was built before the failure.
             Try
@@ -60,7 +61,7 @@ Partial Public Class DiaPrintTexte
                                 & ":" & Format(_Horoskop.DateTime.Second, "00") _
                                 & " " & myTimezone.ShortName
 
-                RTFText = RTFText & "<Paragraph TextAlignment=""Center""[FontDATA]>" & msg & "<LineBreak/>"
+                RTFText = RTFText & msg & "<LineBreak/>"
 
                 ' Negative Laenge is labelled East and positive Laenge West. Positive Breite is
                 ' labelled North, and zero or negative Breite South. Magnitudes are passed without
@@ -92,6 +93,7 @@ Partial Public Class DiaPrintTexte
                                   & "<Paragraph TextAlignment=""Center""><Span[FontTYPE]>" & mTexts.Txt(mTexts.eTxt.SolarChart) & "</Span></Paragraph>" _
                                   & "<Paragraph TextAlignment=""Center""[FontNAME]><Bold>" & _Horoskop.FirstName.Trim & " " & _Horoskop.LastName.Trim.Replace("#", "") & "</Bold></Paragraph>"
             msgDate = ""
+            RTFText = RTFText & "<Paragraph TextAlignment=""Center""[FontDATA]>"
             Try
                 Dim myOrt As New mLocation.OrtItem
                 Dim myTimezone As New mTimezone.TimeZoneItem
@@ -107,7 +109,7 @@ Partial Public Class DiaPrintTexte
                                 & ":" & Format(_Horoskop.DateTime.Second, "00") _
                                 & " " & myTimezone.ShortName
 
-                RTFText = RTFText & "<Paragraph TextAlignment=""Center""[FontDATA]>" & msgDate & "<LineBreak/>"
+                RTFText = RTFText & msgDate & "<LineBreak/>"
 
                 msgDate = mOrte.GradMinuteString(Math.Abs(myOrt.Laenge))
                 If myOrt.Laenge < 0 Then
@@ -236,6 +238,7 @@ Partial Public Class DiaPrintTexte
             For i As Integer = 0 To 1
                 Dim myHoroskop As clHoroskop = _Horoskop.RefHoroskopList(i).RefHoroskop
                 RTFText = RTFText & "<Paragraph TextAlignment=""Center""><Span[FontTYPE]><Bold>" & myHoroskop.FirstName.Trim & " " & myHoroskop.LastName.Trim.Replace("#", "") & "</Bold></Span><LineBreak/>"
+                msgDate = ""
                 Try
                     Dim myOrt As New mLocation.OrtItem
                     Dim myTimezone As New mTimezone.TimeZoneItem
