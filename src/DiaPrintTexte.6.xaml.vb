@@ -293,6 +293,7 @@ Partial Public Class DiaPrintTexte
     ' Empty paragraphs are dropped. The prefix is removed and added once, so the text never
     ' carries it twice.
     pTx = pTx.Replace("<Paragraph></Paragraph>", "")
+    pTx = pTx.Replace("<FlowDocument>", "")
     pTx = pTx.Replace(pPrefix, "")
     pTx = pPrefix & pTx
     pTx2 = pTx
@@ -350,7 +351,7 @@ Partial Public Class DiaPrintTexte
             k = k - 1
           End If
         Loop
-        ' With no cut point, the whole text is retried on a new page with full page height.
+        ' With no cut point, the current part is retried on a new page with full page height.
         If Not pf2 Then
           NewPage(ePageFormat.A4Portrait, False, False)
           pMaxHeight = _PrintableHeight
@@ -374,6 +375,8 @@ Partial Public Class DiaPrintTexte
           pMaxHeight = _PrintableHeight
           'allein um die attribute nicht zu vergessen... <Paragraph TextAlignment="Center">
           pTx2 = "<Paragraph>" & pHelp
+          ' pTx is replaced so later split positions index into the continuation text.
+          pTx = pPrefix & pTx2
           pHelp = ""
           pRTBox = Nothing
         Else
