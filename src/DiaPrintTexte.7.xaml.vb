@@ -662,12 +662,12 @@ Partial Public Class DiaPrintTexte
         rec.Children.Add(zeile)
 
         ' Strasse & PLZ & Ort & Land
-        Dim addressFontSize As Double = Int(zeile.FontSize * 0.9 * _FontSizeFactor)
+        Dim addressFontSize As Double = Int(12 * 0.9 * _FontSizeFactor)
         zeile = New Label
         zeile.Padding = New Thickness(0)
         zeile.Height = lineHeight
-        ' This size comes from the second name line's already scaled size and is multiplied by
-        ' _FontSizeFactor again. At factor 1 it is Int(12 * 0.9) = 10, with the 10.8 truncated.
+        ' This size is the unscaled name size 12 times 0.9, multiplied by _FontSizeFactor once.
+        ' At factor 1 it is Int(12 * 0.9) = 10, with the 10.8 truncated.
         zeile.FontSize = addressFontSize
         zeile.VerticalAlignment = VerticalAlignment.Top
         zeile.HorizontalAlignment = HorizontalAlignment.Left
