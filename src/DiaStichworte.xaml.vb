@@ -198,7 +198,10 @@ Public Class DiaStichworte			'Stichworte beim Horoskop setzen
             If pLabel.Tag = sender.tag.tag Then Exit Sub
         Next
 
-        If mDBServiceHoroskop.PPRelationWrite(mPPRelation.eRefHoroskopType.ToStichwort, _Horoskop.PersonID, CInt(sender.tag.tag), False) <> 0 Then MessageBox.Show("Error assigning to horoscope", "DiaMappe.Click")
+        If mDBServiceHoroskop.PPRelationWrite(mPPRelation.eRefHoroskopType.ToStichwort, _Horoskop.PersonID, CInt(sender.tag.tag), False) <> 0 Then
+            MessageBox.Show("Error assigning to horoscope", "DiaMappe.Click")
+            Exit Sub
+        End If
         AddToList(sender.tag.content, CInt(sender.tag.Tag))
     End Sub
     '===============================================================================================================
