@@ -151,6 +151,12 @@ Public Class DiaTransitdaten
             Exit Sub
         End If
 
+        If Not IsNumeric(TextBoxSommerzeitStd.Text) Then
+            MessageBox.Show(mTexts.Txt(mTexts.eTxt.Err_InvalidTimeFormat), mTexts.Txt(mTexts.eTxt.Head_Datainput))
+            TextBoxSommerzeitStd.Focus()
+            Exit Sub
+        End If
+
         ' A transit chart keeps the whole name in LastName and leaves FirstName empty. The
         ' uniqueness check below uses the same pair.
         _Horoskop.FirstName = ""
