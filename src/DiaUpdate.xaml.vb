@@ -48,6 +48,11 @@ Public Class DiaUpdate
         Me.Close()
     End Sub
 
+    Private Sub DiaUpdate_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+        StartTimer.Stop()
+        RemoveHandler StartTimer.Tick, AddressOf StartTimer_Tick
+    End Sub
+
     Private Sub InitLanguage()
 
         Title = mTexts.Txt(mTexts.eTxt.Head_Update)
