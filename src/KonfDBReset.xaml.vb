@@ -30,10 +30,15 @@ Public Class DiaDBReset
         Logfile("DiaDBReset/comReset", "Delete all Files in: " & mDatabase.DatabaseDir, 0)
 
         ' GetFiles lists only files directly in the directory, so subfolders stay. A failing
-        ' delete throws before RestartMe is set.
-        For Each tmp In Directory.GetFiles(mDatabase.DatabaseDir)
-            File.Delete(tmp)
-        Next
+        ' delete shows its message and leaves before RestartMe is set.
+        Try
+            For Each tmp In Directory.GetFiles(mDatabase.DatabaseDir)
+                File.Delete(tmp)
+            Next
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Reset")
+            Exit Sub
+        End Try
 
         MessageBox.Show(mTexts.Txt(mTexts.eTxt.MsgResetDone))
         RestartMe = True
