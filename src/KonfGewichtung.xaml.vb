@@ -168,10 +168,10 @@ Public Class DiaConfGewichtung
 
     Private Sub comCancel_Click(sender As Object, e As RoutedEventArgs) Handles comCancel.Click
 
-        ' IsChanges(False) checks for edits without moving the baseline. Close runs whatever the
-        ' answer.
+        ' IsChanges(False) checks for edits without moving the baseline. Close runs unless a
+        ' requested save fails.
         If IsChanges(False) Then
-            If MessageBox.Show(mTexts.Txt(mTexts.eTxt.DiaSaveChanges), mTexts.Txt(mTexts.eTxt.DiaHeadConfHoroskoptype), MessageBoxButton.YesNo) = MessageBoxResult.Yes Then SaveAll()
+            If MessageBox.Show(mTexts.Txt(mTexts.eTxt.DiaSaveChanges), mTexts.Txt(mTexts.eTxt.DiaHeadConfHoroskoptype), MessageBoxButton.YesNo) = MessageBoxResult.Yes AndAlso Not SaveAll() Then Exit Sub
         End If
 
         Close()
