@@ -591,6 +591,7 @@ Partial Public Class Window1
             ' Processes pending window messages between steps so each intermediate width is shown.
             System.Windows.Forms.Application.DoEvents()
         Next
+        MainGrid.ColumnDefinitions(0).Width = New GridLength(0)
 
         _DisableSizeChange = False
         Call MiddleGrid_SizeChanged(MiddleGrid, Nothing)
@@ -608,6 +609,7 @@ Partial Public Class Window1
             MainGrid.ColumnDefinitions(0).Width = New GridLength(i)
             System.Windows.Forms.Application.DoEvents()
         Next
+        MainGrid.ColumnDefinitions(0).Width = New GridLength(pWidth)
 
         _DisableSizeChange = False
         ' The panel is resized only after the column has reached its final width.
@@ -625,6 +627,7 @@ Partial Public Class Window1
             MainGrid.ColumnDefinitions(2).Width = New GridLength(i)
             System.Windows.Forms.Application.DoEvents()
         Next
+        MainGrid.ColumnDefinitions(2).Width = New GridLength(0)
 
         _DisableSizeChange = False
         Call MiddleGrid_SizeChanged(MiddleGrid, Nothing)
@@ -641,6 +644,7 @@ Partial Public Class Window1
             MainGrid.ColumnDefinitions(2).Width = New GridLength(i)
             System.Windows.Forms.Application.DoEvents()
         Next
+        MainGrid.ColumnDefinitions(2).Width = New GridLength(pWidth)
 
         _DisableSizeChange = False
         Call MiddleGrid_SizeChanged(MiddleGrid, Nothing)
