@@ -103,7 +103,7 @@ Partial Public Class UC7Rhythm
                 ButtonDown.IsEnabled = True
                 ButtonUp.IsEnabled = True
                 RBDirekt.IsEnabled = True
-                RBRueck.IsEnabled = True
+                RBRueck.IsEnabled = Not (CheckBoxAlterspunkt.IsChecked = True)
                 CheckBoxSekundaer.IsEnabled = True
                 CheckBoxAlterspunkt.IsEnabled = True
 
@@ -477,7 +477,7 @@ Partial Public Class UC7Rhythm
             ' Read as a 1-based sign, Int(OwnPointNext / 30) is the sign before the one holding
             ' the next cusp, which retrograde motion enters first. A value of 0 stands for sign
             ' 12.
-            Me.aZeichenUebergang(0).ZielZeichen = Int(OwnPointNext / 30)
+            Me.aZeichenUebergang(0).ZielZeichen = Int(OwnPointNext / 30) Mod 12
             If Me.aZeichenUebergang(0).ZielZeichen < 1 Then Me.aZeichenUebergang(0).ZielZeichen = 12
             If pDirection Then
                 Me.aZeichenUebergang(0).Zeitpunkt = ((OwnPointNext - (Int(OwnPointNext / 30) * 30)) / (OwnPointNext - hausGrad) * Me._Periode) + pPeriode
@@ -803,6 +803,7 @@ Partial Public Class UC7Rhythm
             ' interval and retrograde controls stay locked until the box is unchecked.
             ComboBoxInterval.SelectedIndex = 5
             RBDirekt.IsChecked = True
+            Call UpdateRH7()
             ComboBoxInterval.IsEnabled = False
             RBRueck.IsEnabled = False
         Else
