@@ -282,6 +282,9 @@ Partial Public Class UCAspektarium
         While Canvas.Children.Count > 0
             Canvas.Children.Remove(Canvas.Children(0))
         End While
+        If _Horoskop Is Nothing Then
+            Exit Sub
+        End If
         Me.DrawAspektarium()
     End Sub
 #End Region
