@@ -253,7 +253,7 @@ Public Class UCDBPanel
         Dim myMouseEvent As MouseButtonEventArgs = e
         ' The cast assumes a mouse-button event. Only mouse-button events are wired to this
         ' handler.
-        If myMouseEvent.ChangedButton = MouseButton.Left And myMouseEvent.LeftButton = MouseButtonState.Released Then
+        If myMouseEvent.ChangedButton = MouseButton.Left And (myMouseEvent.LeftButton = MouseButtonState.Released Or Not _AllowDragDrop) Then
             Dim myID As Integer = sender.Tag
             RaiseEvent HoroskopClick(myID)
         End If
@@ -339,6 +339,7 @@ Public Class UCDBPanel
         txtSonstigeTreeViewItem.Tag = 0
         txtSonstigeTreeViewItem.Items.Add("")
         AddHandler txtSonstigeTreeViewItem.Expanded, AddressOf Me.TreeNodeExpand
+        AddHandler txtSonstigeTreeViewItem.Collapsed, AddressOf Me.TreeNodeCollapse
         TreeView1.Items.Add(txtSonstigeTreeViewItem)
         StackPanelMappe.Children.Add(TreeView1)
 
@@ -584,11 +585,10 @@ Public Class UCDBPanel
         MousePos = e.GetPosition(Me)
         MouseMove = StartPoint - MousePos
 
-        ' Both axes must exceed the system drag distance, so a purely horizontal or purely
-        ' vertical move never starts a drag.
+        ' Either axis must exceed the system drag distance to start a drag.
         If (e.LeftButton = MouseButtonState.Pressed) And
-            (Math.Abs(MouseMove.X) > SystemParameters.MinimumHorizontalDragDistance) And
-            (Math.Abs(MouseMove.Y) > SystemParameters.MinimumVerticalDragDistance) Then
+            ((Math.Abs(MouseMove.X) > SystemParameters.MinimumHorizontalDragDistance) Or
+            (Math.Abs(MouseMove.Y) > SystemParameters.MinimumVerticalDragDistance)) Then
             'get the drag data and put it in a DataObject, in in this case it is a string data
             Dim dragData As DataObject = New DataObject("Text", sender.Tag.ToString)
             DragDrop.DoDragDrop(sender, dragData, DragDropEffects.Move)
@@ -873,10 +873,12 @@ Public Class UCDBPanel
                     ' AC and MC are taken into account only when the chart has a house system.
                     If (Not (Planet2 = mObjects.getObjectID("H_AC")) And Not (Planet2 = mObjects.getObjectID("H_MC"))) Or pHor.HouseSystem >= 0 Then
                         Dim AspektCurrent As Integer = pHor.Aspects(Planet1, Planet2, 0).AspectType
+                        Dim OrbCurrent As Single = pHor.Aspects(Planet1, Planet2, 0).Orbis
                         ' An aspect may be stored under either index order, so the reverse pair is
                         ' read when the first one holds none.
                         If AspektCurrent = 0 Then
                             AspektCurrent = pHor.Aspects(Planet2, Planet1, 0).AspectType
+                            OrbCurrent = pHor.Aspects(Planet2, Planet1, 0).Orbis
                         End If
                         If Not AspekteHoroskoptypActive(AspektCurrent) Then
                             AspektCurrent = 0
@@ -887,7 +889,7 @@ Public Class UCDBPanel
                             ' percentage for this aspect type. For example, orbs of 10 and 6 with
                             ' 50 % give 8 * 0.5 = 4.
                             Var = ((GetPlanetOrbis(Planet1) + GetPlanetOrbis(Planet2)) / 2) * (AspekteHoroskoptypOrbisPercent(AspektCurrent) / 100)
-                            If Var >= pHor.Aspects(Planet1, Planet2, 0).Orbis Then
+                            If Var >= OrbCurrent Then
                                 Return False
                             End If
                         End If
@@ -896,15 +898,17 @@ Public Class UCDBPanel
             Else
                 Planet2 = comboAspekteZu.SelectedItem.tag
                 Dim AspektCurrent As Integer = pHor.Aspects(Planet1, Planet2, 0).AspectType
+                Dim OrbCurrent As Single = pHor.Aspects(Planet1, Planet2, 0).Orbis
                 If AspektCurrent = 0 Then
                     AspektCurrent = pHor.Aspects(Planet2, Planet1, 0).AspectType
+                    OrbCurrent = pHor.Aspects(Planet2, Planet1, 0).Orbis
                 End If
                 ' A specific target planet requires an aspect within the allowed orb. Without an
                 ' aspect the chart fails.
                 If AspektCurrent > 0 Then
                     Dim Var1 As Single
                     Var1 = ((GetPlanetOrbis(Planet1) + GetPlanetOrbis(Planet2)) / 2) * (AspekteHoroskoptypOrbisPercent(AspektCurrent) / 100)
-                    If Var1 < pHor.Aspects(Planet1, Planet2, 0).Orbis Then
+                    If Var1 < OrbCurrent Then
                         Return False
                     End If
                     ' Tag 15 accepts any aspect type. Tag 16 accepts only aspects for which
