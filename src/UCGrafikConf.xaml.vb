@@ -441,6 +441,8 @@ Public Class UCGrafikConf
         AddHandler RectangleZeichen.MouseDown, AddressOf UpdateColor
         AddHandler RectanglePlaneten.MouseDown, AddressOf UpdateColor
         AddHandler RectanglePlanetenZus.MouseDown, AddressOf UpdateColor
+        AddHandler RectangleGeoWater.MouseDown, AddressOf UpdateColor
+        AddHandler RectangleGeoLand.MouseDown, AddressOf UpdateColor
         AddHandler LabColFeuer.MouseDown, AddressOf UpdateColor
         AddHandler LabColErde.MouseDown, AddressOf UpdateColor
         AddHandler LabColLuft.MouseDown, AddressOf UpdateColor
@@ -800,6 +802,8 @@ Public Class UCGrafikConf
         TextBoxSternzeichenkreisInnen.Text = Format(SternzeichenkreisInnen, "##0.#")
         TextBoxSternzeichenkreisAussen.Text = Format(SternzeichenkreisAussen, "##0.#")
         TextBoxSternzeichenkreisOffset.Text = Format(SternzeichenkreisOffset, "##0.#")
+        CheckBoxSternzeichenkreisFill.IsChecked = mGrafikConf.SternzeichenkreisFill
+        CheckBoxSternzeichenkreisGrade.IsChecked = mGrafikConf.SternzeichenkreisGrade
         mDebug.Logfile("UCGrafikConf\UpdateGrafikSettings", "----- Exit", 2)
     End Sub
 
@@ -808,7 +812,11 @@ Public Class UCGrafikConf
     ''' all boxes are copied into mGrafikConf before the configuration is written.
     ''' </summary>
     Private Sub ComSave_Click(sender As Object, e As RoutedEventArgs) Handles comSave.Click
-        Call CheckNumberField(TextBoxZOCircle1, -999999, 9999999)     'Checks all fields and updates if necessary
+        If Not CheckNumberField(TextBoxZOCircle1, -999999, 9999999) Then     'Checks all fields and updates if necessary
+            ' Called from Close too: Handled keeps the host's close handler from removing the panel.
+            e.Handled = True
+            Exit Sub
+        End If
         Me.Cursor = Cursors.Wait
         ' Pumps pending messages so the wait cursor can take effect before the blocking write
         ' starts.
@@ -842,6 +850,21 @@ Public Class UCGrafikConf
         If Not ok Then
             MessageBox.Show(mTexts.Txt(eTxt.Err_InvalidNumberField) & minValue & " ... " & maxValue, mTexts.Txt(eTxt.DiaHeadGrafikConf))
             Return False
+        End If
+
+        For Each tb As TextBox In {TextBoxZOCircle1, TextBoxZOCircle2, TextBoxZOCircleAspects, TextBoxZOCircleInner, TextBoxZOCircleInnerHouse, TextBoxZOAxis, TextBoxZOStrokeThicknessMain, TextBoxPlaStrokeThickness, TextBoxPlaSymbolSize, TextBoxTKZStrokeThickness, TextBoxPrnBorderLeft, TextBoxPrnBorderTop, TextBoxPrnBorderRight, TextBoxPrnBorderBottom, TextBoxPrnMainY, TextBoxPrnAspY}
+            If Not Double.TryParse(tb.Text, dValue) Then
+                MessageBox.Show(mTexts.Txt(eTxt.Err_InvalidNumberField), mTexts.Txt(eTxt.DiaHeadGrafikConf))
+                Return False
+            End If
+        Next
+        If CheckBoxSternzeichenkreis.IsChecked Then
+            For Each tb As TextBox In {TextBoxSternzeichenkreisInnen, TextBoxSternzeichenkreisAussen, TextBoxSternzeichenkreisOffset}
+                If Not Double.TryParse(tb.Text, dValue) Then
+                    MessageBox.Show(mTexts.Txt(eTxt.Err_InvalidNumberField), mTexts.Txt(eTxt.DiaHeadGrafikConf))
+                    Return False
+                End If
+            Next
         End If
 
         ' These boxes are taken as they stand. Only the box passed in was tested against a range
@@ -1045,7 +1068,11 @@ Public Class UCGrafikConf
 
         ' Leaving this box clamps the offset to -360..360 and rebuilds the ring at once, without
         ' going through CheckNumberField. Example: 400 becomes 360.
-        Dim OffsetDegree As Double = CType(sender.Text, Double)
+        Dim OffsetDegree As Double
+        If Not Double.TryParse(CType(sender, TextBox).Text, OffsetDegree) Then
+            MessageBox.Show(mTexts.Txt(eTxt.Err_InvalidNumberField) & "-360 ... 360", mTexts.Txt(eTxt.DiaHeadGrafikConf))
+            Exit Sub
+        End If
         'Check Offset for valid range (-360° to 360°)
         If OffsetDegree < -360 Then OffsetDegree = -360
         If OffsetDegree > 360 Then OffsetDegree = 360
