@@ -348,6 +348,12 @@ Public Class UCHoroskopGrafik
                         myRef = _Horoskop.RefHoroskopList(1)
                         LabHeader2.Content = myRef.RefHoroskop.HoroskopTypeStr & ": " & myRef.RefHoroskop.FirstName & " " & myRef.RefHoroskop.LastName
                         LabHeader2.Tag = myRef.RefHoroskop.PersonID
+                        RemoveHandler LabHeader1.MouseEnter, AddressOf TextBlockHeader_MouseEnter
+                        RemoveHandler LabHeader1.MouseLeave, AddressOf TextBlockHeader_MouseLeave
+                        RemoveHandler LabHeader1.MouseDown, AddressOf ReloadHoroskop_Click
+                        RemoveHandler LabHeader2.MouseEnter, AddressOf TextBlockHeader_MouseEnter
+                        RemoveHandler LabHeader2.MouseLeave, AddressOf TextBlockHeader_MouseLeave
+                        RemoveHandler LabHeader2.MouseDown, AddressOf ReloadHoroskop_Click
                         AddHandler LabHeader1.MouseEnter, AddressOf TextBlockHeader_MouseEnter
                         AddHandler LabHeader1.MouseLeave, AddressOf TextBlockHeader_MouseLeave
                         AddHandler LabHeader1.MouseDown, AddressOf ReloadHoroskop_Click
@@ -420,13 +426,13 @@ Public Class UCHoroskopGrafik
                 LabHeader2.Width = Width / 2
                 ' Multi-part charts show their base chart at the bottom left. A Radix base gets
                 ' two extra lines with its date and place.
-                If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _
+                If (_Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _
                     _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Lunar Or _
                     _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Progression Or _
                     _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Solar Or _
                     _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
                     _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Relokation Or _
-                    _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Harmonic Then
+                    _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Harmonic) AndAlso _Horoskop.RefHoroskopList.Count > 0 Then
                     'Mehrteilige Horoskop, mit Basishoroskop (Konstante)
 
                     'Datum und Ort der Konstanten Ausgeben
@@ -764,7 +770,7 @@ Public Class UCHoroskopGrafik
                     If _Presentation <> mGrafikConf.ePresentations.Minigrafik Then
                         If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
                           _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _
-                           _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
+                           _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Progression Or _
                            _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
                             ' In comparison charts the inner axis symbols carry ID + 100 like the
                             ' inner planets.
@@ -811,7 +817,7 @@ Public Class UCHoroskopGrafik
                     If _Presentation <> mGrafikConf.ePresentations.Minigrafik Then
                         If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
                          _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _
-                          _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
+                          _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Progression Or _
                             _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
                             mySymbol.SubInt1 = CInt(mObjects.objID_MC + 100)
                         Else
@@ -862,7 +868,7 @@ Public Class UCHoroskopGrafik
                     If _Presentation <> mGrafikConf.ePresentations.Minigrafik Then
                         If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
                          _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _
-                          _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
+                          _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Progression Or _
                             _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
                             mySymbol.SubInt1 = CInt(mObjects.objID_DC + 100)
                         Else
@@ -913,7 +919,7 @@ Public Class UCHoroskopGrafik
                     If _Presentation <> mGrafikConf.ePresentations.Minigrafik Then
                         If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
                             _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _
-                            _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
+                            _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Progression Or _
                             _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
                             mySymbol.SubInt1 = CInt(mObjects.objID_IC + 100)
                         Else
@@ -1055,6 +1061,8 @@ Public Class UCHoroskopGrafik
                     mylabel.Content = "(" & mTierkreis.GradToGMS(_InnerHoroskop.Houses(tkI) Mod 30, False, False, False) & ")"
                     mylabel.FontSize = Math.Max(Int(mysymbSize * 0.4), 1)
                     mylabel.Margin = New Windows.Thickness(mysymbx, mysymbY + mysymbSize * 0.8, 0, 0)
+                    mylabel.Tag = 1
+                    Canvas.Children.Add(mylabel)
                 End If
                 tkI += 1
             Loop
@@ -1363,7 +1371,7 @@ Public Class UCHoroskopGrafik
                     mylabel.Content = mTierkreis.GradToGMS(myPlanPosOrg Mod 30, False, False, False)
                 End If
                 If myLen < 0 Then mylabel.Content &= "R"
-                mylabel.FontSize = Int(myPlaSymbolSizeScaled * sc * 0.3)
+                mylabel.FontSize = Math.Max(Int(myPlaSymbolSizeScaled * sc * 0.3), 0.2)
                 mylabel.Margin = New Windows.Thickness(X, Y + myPlaSymbolSizeScaled * sc * 0.9, 0, 0)
                 Canvas.Children.Add(mylabel)
             End If
@@ -1401,7 +1409,7 @@ Public Class UCHoroskopGrafik
 
             If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
                      _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _
-                      _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _
+                      _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Progression Or _
                         _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
                 ' In these chart types the inner symbols also carry ID + 100, so _PlanetClick
                 ' raises no ClickPlanet for them.
