@@ -67,7 +67,7 @@ Public Class UCMappe
         sender.Background = Brushes.Blue
         sender.foreground = Brushes.White
 
-        If _lastMappe IsNot Nothing Then
+        If _lastMappe IsNot Nothing AndAlso _lastMappe IsNot sender Then
             _lastMappe.Background = sender.parent.background
             _lastMappe.Foreground = Brushes.Black
 
@@ -177,11 +177,13 @@ Public Class UCMappe
 
         If mFolder.folderDeleteID(aMappeID, True) = False Then
             MessageBox.Show("Error deleting folder", "Delete folder")
+            Exit Sub
         End If
 
         mDBServiceHoroskop.PPRelationDelete(-1, aMappeID, 2, True)
 
         LoadDataMappe("")
+        StackPanelSelection.Children.Clear()
         ' Reloading built new labels, so the old selection no longer exists in the panel.
         _lastMappe = Nothing
 
@@ -238,9 +240,7 @@ Public Class UCMappe
         If ueber = False Then
 
             Dim Horoskop As mDBServiceHoroskop.DBHoroskopPersonItem
-            If mDBServiceHoroskop.serviceLoadHoroscope(pPersonID, Horoskop) Then
-                Call AddToList(mDBServiceHoroskop.PersonItemString(Horoskop, False), Horoskop.PersonId)
-            Else
+            If Not mDBServiceHoroskop.serviceLoadHoroscope(pPersonID, Horoskop) Then
                 MessageBox.Show("Horoscop not found? PersonID: " & pPersonID, "DiaMappe.Click")
                 Exit Sub
             End If
@@ -248,6 +248,8 @@ Public Class UCMappe
             ' Any nonzero result counts as failure.
             If mDBServiceHoroskop.PPRelationWrite(mPPRelation.eRefHoroskopType.ToFolder, pPersonID, _lastMappe.Tag, False) <> 0 Then
                 MessageBox.Show("Error assigning of horoscope to folder", "DiaMappe.Click")
+            Else
+                Call AddToList(mDBServiceHoroskop.PersonItemString(Horoskop, False), Horoskop.PersonId)
             End If
 
             RaiseEvent selectionChanged()
