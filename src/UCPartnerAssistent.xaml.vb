@@ -305,9 +305,9 @@ Public Class UCPartnerAssistent
         SynastrieGrafik = New UCHoroskopGrafik(SynastrieHoroskop, UCHoroskopGrafik.eHorMode.Full, mGrafikConf.eDevices.Screen, mGrafikConf.ePresentations.Minigrafik, x, y, mGrafikConf.ColorMainBackground, False)
 
         AddHandler SynastrieGrafik.ReloadHoroskop, AddressOf ClickAufMinigrafik
-        ' The rebuilt graphic is appended at the end of the panel, after any Combin and Komposit
-        ' charts shown.
-        StackPanelSelection.Children.Add(SynastrieGrafik)
+        ' The rebuilt graphic is placed back in the fixed order, and only while the Synastrie
+        ' checkbox is checked.
+        ShowHidePartnerhoroskop()
 
         ClickAufMinigrafik(SynastrieHoroskop.PersonID)
 
