@@ -256,9 +256,9 @@ Public Class UCPartnerHoroskop
 
     Private Sub comOrtEdit_Click(sender As Object, e As RoutedEventArgs) Handles comOrtEdit.Click
         If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Komposit Then
-            ' LandItem and OrtItem must already be set here, because the dialog opens at the
-            ' current country and location.
-            Dim pDia As New DiaOrteDatenbank(_Horoskop.LandItem.CountryCode, _Horoskop.OrtItem.OrtID)
+            ' The dialog opens at the current country and location, or at empty ones when
+            ' none is set yet.
+            Dim pDia As New DiaOrteDatenbank(If(_Horoskop.LandItem, New mCountry.LandItem).CountryCode, If(_Horoskop.OrtItem, New mLocation.OrtItem).OrtID)
             pDia.ShowDialog()
             If pDia.Changes Then
                 Dim pOrtItem As New mLocation.OrtItem
