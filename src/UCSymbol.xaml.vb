@@ -341,7 +341,7 @@ Public Class UCSymbol
                                 mLabel.Content = _InputText
                                 ' The width is shared among the characters, e.g. width 60 and
                                 ' input "ABC" give font size 20.
-                                mLabel.FontSize = (1 * Canvas.Width / _InputText.Length)
+                                mLabel.FontSize = (1 * Canvas.Width / Math.Max(1, Len(_InputText)))
                             Else
                                 mLabel.Content = Chr(CInt(Val(mChr)))
                                 ' Font size steps with the height, e.g. height 30 gives 0.6 * 30 =
