@@ -270,7 +270,7 @@ Public Class UCTimePeriod
         SkalaPath = DrawHeaderBox(_NettoDrawLength - 2, _HeaderBoxHeight, False)
         SkalaPath.Margin = New Thickness(20.5, (i * _HeaderBoxHeight) + 0.5, 0, 0)
         SkalaPath.Fill = Brushes.LightGray
-        CanvasHeader.Children.Add(SkalaPath)
+        CanvasHeader.Children.Insert(0, SkalaPath)
       Next i
     ElseIf PeriodToturDays >= 20 Then
       CanvasHeader.Height = 3 * _HeaderBoxHeight
@@ -483,14 +483,14 @@ Public Class UCTimePeriod
         SkalaPath = DrawHeaderBox(_NettoDrawLength - SkalaYear - SkalaDistance, _HeaderBoxHeight, True) 'Falls Ganzzahl dann nur rechte Linie 
         SkalaPath.Margin = New Thickness(SkalaYear + SkalaDistance + 20, 0, 0, 0)
         CanvasHeader.Children.Add(SkalaPath)
-        If _NettoDrawLength - SkalaYear > 20 Then 'Float berücksichtigung 
+        If _NettoDrawLength - SkalaYear - SkalaDistance > 20 Then 'Float berücksichtigung 
           Dim tmpLable As New Label
           tmpLable.Foreground = Brushes.Black
-          tmpLable.Content = CStr(_DateTime.Year + Math.Floor(pNoBoxes))
-          tmpLable.Margin = New Thickness(SkalaYear + 2 + 20, -4, 0, 0)
+          tmpLable.Content = CStr(_DateTime.Year + Math.Floor(pNoBoxes) + 1)
+          tmpLable.Margin = New Thickness(SkalaYear + SkalaDistance + 2 + 20, -4, 0, 0)
           CanvasHeader.Children.Add(tmpLable)
           If pVertikalSkala Then
-            VertikalScalaList.Add(SkalaYear + 20)
+            VertikalScalaList.Add(SkalaYear + SkalaDistance + 20)
           End If
         End If
       End If
