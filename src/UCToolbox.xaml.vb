@@ -612,7 +612,7 @@ Public Class UCToolbox
 
     ' Room is left for the title box, the Save button and the tab headers. For example, a height
     ' of 400 gives a notes box of 310.
-    Me.TextBoxNotes.Height = Me.ActualHeight - 90.0
+    Me.TextBoxNotes.Height = Math.Max(0.0, Me.ActualHeight - 90.0)
 
   End Sub
 
