@@ -339,7 +339,7 @@ Partial Public Class Window1
         Next
         For i As Integer = 100 To 109
             Dim Symbol = New UCSymbol(i, 40, 40, 3, "", "Planet", 0.9, Brushes.White, Brushes.Black)
-            Symbol.Margin = New Thickness((i - 108) * 120, 100, 0, 0)
+            Symbol.Margin = New Thickness((i - 100) * 120, 100, 0, 0)
             MiddleGrid.Children.Add(Symbol)
             AddHandler Symbol.MouseLeftButtonDown, AddressOf CloseSymbol
 
@@ -359,7 +359,7 @@ Partial Public Class Window1
         Try
             Dialog.ShowDialog()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
