@@ -81,6 +81,8 @@ Partial Public Class Window1
         Fullscreen(Not _FullScreen)
     End Sub
 
+    Private _SavMainTopRowHeight As GridLength = New GridLength(1, GridUnitType.Auto)
+
     Private Sub Fullscreen(ByVal pOn As Boolean)
         If pOn Then
             ' Actual pixel widths are saved before the columns collapse. Restoring uses these
@@ -90,6 +92,7 @@ Partial Public Class Window1
 
             MainGrid.ColumnDefinitions(0).Width = New GridLength(0)
             MainGrid.ColumnDefinitions(2).Width = New GridLength(0)
+            _SavMainTopRowHeight = MainGrid.RowDefinitions(0).Height
             MainGrid.RowDefinitions(0).Height = New GridLength(0)
 
             OuterGrid.Background = New SolidColorBrush(mGrafikConf.ColorMainBackground)
@@ -99,6 +102,7 @@ Partial Public Class Window1
         Else
             MainGrid.ColumnDefinitions(0).Width = New GridLength(_SavLeftgridWidth)
             MainGrid.ColumnDefinitions(2).Width = New GridLength(_SavRightgridWidth)
+            MainGrid.RowDefinitions(0).Height = _SavMainTopRowHeight
             OuterGrid.RowDefinitions(0).Height = New GridLength(22)
             OuterGrid.RowDefinitions(1).Height = New GridLength(70)
             OuterGrid.RowDefinitions(3).Height = New GridLength(20)
