@@ -20,6 +20,8 @@ Partial Public Class Window1
 
     'Database update
 
+    Private _SternenuhrTimer As DispatcherTimer
+
 #End Region
 
 #Region "Commands"
@@ -176,6 +178,7 @@ Partial Public Class Window1
         Try
             DiaMap.ShowDialog()
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -681,6 +684,7 @@ Partial Public Class Window1
             CloseMainHoroskop()
         End If
 
+        If _SternenuhrTimer IsNot Nothing Then _SternenuhrTimer.Stop()
         myHoroskop = New clHoroskop(clHoroskop.eHoroskopType.SternenUhr)
         Dim dia As New DiaDatainput(myHoroskop)
         dia.ShowDialog()
@@ -693,6 +697,7 @@ Partial Public Class Window1
             'timer start: sternenuhr einstellen!!
             Dim myTimer As New System.Windows.Threading.DispatcherTimer() With {.Interval = New System.TimeSpan(0, 0, 5)}
             AddHandler myTimer.Tick, AddressOf TimerSternenuhr_Tick
+            _SternenuhrTimer = myTimer
             myTimer.Start()
         Else
             myHoroskop = Nothing
