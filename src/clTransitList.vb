@@ -212,7 +212,7 @@ Public Class clTransitList
                             .ValueID = InHouse(H, pPlanetID, PlaneLength1, True)
                             .JDBegin = JD_Check
                         End With
-                        TrEl_Zeichen.JDExact = JD_Check
+                        TrEl_Haus.JDExact = JD_Check
                         TrEl_HausAlt.JDEnd = JD_Check
                         _TraList.Add(TrEl_HausAlt)
 
