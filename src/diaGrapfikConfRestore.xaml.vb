@@ -21,7 +21,7 @@ Public Class diaGrapfikConfRestore
         '================================================================================
         ' 2. Daten füllen
 
-        labConfigName.Content = mGrafikConf.getGraphicConfigName(mGrafikConf.ActualConfigID)
+        labConfigName.Content = mGrafikConf.getGraphicConfigName(pConfigID)
         ' Standard is preselected, so BasisConfig is 0 if the user confirms without changing the
         ' choice.
         radStandard.IsChecked = True
