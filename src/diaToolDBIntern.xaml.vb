@@ -81,6 +81,7 @@ Partial Public Class diaToolDBIntern
         ' The output file is opened for appending, so each run adds another header and repeats
         ' all rows.
         ausgabe = My.Computer.FileSystem.OpenTextFileWriter(TextBoxEphDateiname.Text & "_output", True)
+        Try
         ausgabe.WriteLine("date;JD;meanapogee;oscapogee;interapogee;interperigee;truenode;meannode")
         Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(TextBoxEphDateiname.Text, System.Text.Encoding.Default)
             MyReader.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
@@ -158,7 +159,9 @@ Partial Public Class diaToolDBIntern
             End While
             MyReader.Close()
         End Using
+        Finally
         ausgabe.Close()
+        End Try
     End Sub
 
     Private Function parsePosition(ByVal pStr As String, ByRef pDirectionDirect As Boolean) As Double
