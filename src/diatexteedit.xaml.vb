@@ -306,7 +306,7 @@ Public Class diaTexteEdit
             End If
         End If
         ' textGetFilename returns the name without its extension. ".rtf" is added here.
-        myProcessStartInfo = New System.Diagnostics.ProcessStartInfo("wordpad.exe", ret + ".rtf")
+        myProcessStartInfo = New System.Diagnostics.ProcessStartInfo("wordpad.exe", """" + ret + ".rtf""")
         Try
             System.Diagnostics.Process.Start(myProcessStartInfo)
         Catch ex As Exception
@@ -407,6 +407,7 @@ Public Class diaTexteEdit
         ' The text is reloaded so that the placeholder and button states match the deletion.
         mDBTexte.textDeleteDocument(_SelectedHoroskopType, _SelectedCategory, _SelectedFrom, _SelectedTo, _SelectedIndex)
         loadText()
+        highlightExisting()
     End Sub
     Private Sub comCreate_Click(sender As Object, e As RoutedEventArgs) Handles comCreate.Click
         Dim line As String
@@ -485,7 +486,7 @@ Public Class diaTexteEdit
             l1 = ComboHoroskoptyp.Items(i)
             l1.FontWeight = FontWeights.Normal
             If _SelectedCategory = 1 Then
-                If mDBTexte.textFileExisting(i + 1, _SelectedCategory, 0, 0, 0, temp) Then
+                If mDBTexte.textFileExisting(l1.Tag, _SelectedCategory, 0, 0, 0, temp) Then
                     l1.FontWeight = FontWeights.Bold
                 End If
             End If
