@@ -228,8 +228,9 @@ Module mAspekte
       Dim isActiveZo As Integer
       Dim AspektOrbis As Integer
 
-      ' There is no existence check here. TextFieldParser throws for a missing file, and that
-      ' throw is outside the Try.
+      ' A missing file leaves the defaults in place; TextFieldParser would throw for it outside
+      ' the Try.
+      If Dir(ParameterFile) = "" Then Return True
       Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser _
                  (ParameterFile, System.Text.Encoding.Default)
          MyReader.TextFieldType = FileIO.FieldType.Delimited
@@ -532,6 +533,7 @@ Module mAspekte
                      dAW = Math.Abs(dDiff - MW)
                      If dAW <= dOrbisSumme Then
                         IsAsp = True
+                        AspektWinkel = MW
                      Else
                         I2 += 1
                         MW = AspektConfig(MO).Winkel * I2
@@ -540,12 +542,12 @@ Module mAspekte
                End If
                If IsAsp Then
                   ' Applying test: each longitude is advanced by its Speed and the distance is
-                  ' refolded. If that lands closer to the configured angle than now, the aspect is
+                  ' refolded. If that lands closer to the matched angle or multiple than now, the aspect is
                   ' applying. With zero speeds the distance is unchanged and the result is
                   ' separating.
                   dDiff = Math.Abs((pHoroskop1.Planets(pPlanetID1).Length + pHoroskop1.Planets(pPlanetID1).Speed) - (pHoroskop2.Planets(pPlanetID2).Length + pHoroskop2.Planets(pPlanetID2).Speed))
                   If dDiff > 180 Then dDiff = 360 - dDiff
-                  If Math.Abs(dDiff - AspektConfig(MO).Winkel) < dAW Then
+                  If Math.Abs(dDiff - AspektWinkel) < dAW Then
                      Applikativ = True
                   Else
                      Applikativ = False
@@ -734,6 +736,7 @@ Module mAspekte
                   dAW = Math.Abs(dDiff - MW)
                   If dAW <= dOrbisSumme Then
                      IsAsp = True
+                     AspektWinkel = MW
                   Else
                      I2 += 1
                      MW = AspektConfig(MO).Winkel * I2
@@ -743,7 +746,7 @@ Module mAspekte
             If IsAsp Then
                dDiff = Math.Abs((pHoroskop2.Planets(pPlanetID2).Length + pHoroskop2.Planets(pPlanetID2).Speed) - (pHoroskop1.Planets(pPlanetID1).Length + pHoroskop1.Planets(pPlanetID1).Speed))
                If dDiff > 180 Then dDiff = 360 - dDiff
-               If Math.Abs(dDiff - AspektConfig(MO).Winkel) < dAW Then
+               If Math.Abs(dDiff - AspektWinkel) < dAW Then
                   Applikativ = True
                Else
                   Applikativ = False
@@ -855,8 +858,6 @@ Module mAspekte
          Case 445
             TranslateWinkelToSymbol = 64
       End Select
-
-      TranslateWinkelToSymbol = 0
    End Function
 
    ''' <summary>
