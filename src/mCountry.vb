@@ -302,7 +302,7 @@ Public Module mCountry
         Dim s As String
         Try
             ' The file is overwritten, not appended. It uses the same encoding the reader uses.
-            Dim mySr As New IO.StreamWriter(filename, False, System.Text.Encoding.Default)
+            Using mySr As New IO.StreamWriter(filename, False, System.Text.Encoding.Default)
             ' first print the header
             mySr.WriteLine("CountryID" & sep & "isRegion" & sep & "CountryCodeShort" & sep & "CountryCodeFull" & sep _
                            & "DefaultTimezone*100" & sep & "Version" & sep & "NameDE" & sep & "NameEN")
@@ -323,6 +323,7 @@ Public Module mCountry
                 mySr.WriteLine(s)
             Next
             mySr.Close()
+            End Using
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
