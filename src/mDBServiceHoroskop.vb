@@ -261,7 +261,7 @@ Module mDBServiceHoroskop
         If prepareForWrite(HoroscopeFilePath) Then
             Const sep As String = vbTab
             If DT IsNot Nothing Then
-                If DT.Rows.Count > 0 Then
+                If _ServiceInit Then
                     Try
                         ' Encoding.UTF8 writes a byte order mark, and TextFieldParser detects it,
                         ' so saved files are read back as UTF-8. Encoding.Default on the reader
@@ -398,7 +398,7 @@ Module mDBServiceHoroskop
     ''' <remarks></remarks>
     Friend Function serviceHoroscopeWrite(ByRef pPerson As DBHoroskopPersonItem, pDateTime As DBHoroskopDateTime, pOrt As DBHoroskopPersonOrt, ByRef newPersonID As Integer) As DBServiceResult
 
-        If Not InitService() Then Return DBServiceResult.Success
+        If Not InitService() Then Return DBServiceResult.NotInit
 
         ' Nothing becomes an empty string so the string columns never hold DBNull, which the
         ' String assignments in serviceLoadHoroscope and PersonFindName could not convert.
@@ -718,9 +718,11 @@ Module mDBServiceHoroskop
         For i = 0 To DT.Rows.Count - 1
             Dim mDBHor As New DBHoroskopGeburtstagItem
             mDBHor = BDays(i)
-            ResultItems.Add(mDBHor)
+            If mDBHor.FirstName IsNot Nothing Then
+                ResultItems.Add(mDBHor)
+            End If
         Next
-        Return DT.Rows.Count
+        Return ResultItems.Count
 
     End Function
 
@@ -867,7 +869,7 @@ Module mDBServiceHoroskop
                 z2 = i + 1
                 While z2 < pPersonList.Count
                     If pPersonList(i) = pPersonList.Item(z2) Then
-                        pPersonList.Remove(pPersonList(z2))
+                        pPersonList.RemoveAt(z2)
                     Else
                         z2 += 1
                     End If
