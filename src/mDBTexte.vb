@@ -369,12 +369,12 @@ Module mDBTexte
         End If
 
         'remove blanks and return at beginning
-        While myText.Substring(0, 2) = ControlChars.CrLf
+        While myText.Length >= 2 AndAlso myText.Substring(0, 2) = ControlChars.CrLf
             myText = myText.Substring(2)
         End While
 
         'remove blanks and return at end
-        While (myText.Substring(myText.Length - 1) = vbCr Or myText.Substring(myText.Length - 1) = ControlChars.CrLf)
+        While myText.Length > 0 AndAlso (myText.Substring(myText.Length - 1) = vbCr Or myText.Substring(myText.Length - 1) = vbLf)
             myText = myText.Substring(0, myText.Length - 1)
         End While
 
@@ -1013,7 +1013,7 @@ Module mDBTexte
         If Aspect <> 0 Then
             ' The allowed orb is the mean of both planet orbs times the aspect's percentage. Orbs
             ' 8 and 6 at 50 percent allow 3.5; a larger Orbis discards the aspect.
-            If CSng((GetPlanetOrbis(pPlanet1) + GetPlanetOrbis(pPlanet2)) / 2 * (AspekteHoroskoptypOrbisPercent(Aspect) / 100)) < pHor.Aspects(pPlanet1, pPlanet2, 0).Orbis Then Aspect = 0
+            If CSng((GetPlanetOrbis(pPlanet1) + GetPlanetOrbis(pPlanet2)) / 2 * (AspekteHoroskoptypOrbisPercent(Aspect) / 100)) < If(pHor.Aspects(pPlanet1, pPlanet2, 0).AspectType <> 0, pHor.Aspects(pPlanet1, pPlanet2, 0).Orbis, pHor.Aspects(pPlanet2, pPlanet1, 0).Orbis) Then Aspect = 0
         End If
 
         If Aspect <> 0 Then
