@@ -82,6 +82,7 @@ Module mDebug
                 RetVal = True
             Else
                 If file Is Nothing Then
+                    _logfilename = LogfileName()
                     ' The file opens in append mode, so reopening it for each line keeps earlier
                     ' lines.
                     file = My.Computer.FileSystem.OpenTextFileWriter(_logfilename, True)
