@@ -101,6 +101,7 @@ Module mDLS
 
         Datei = mDatabase.DatabaseDir & "\" & dlsFileName
         ' FileIO is much faster than text stream!
+        Try
         Using myReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(Datei, System.Text.Encoding.Default)
 
             myReader.TextFieldType = FileIO.FieldType.Delimited
@@ -142,6 +143,10 @@ Module mDLS
 
             myReader.Close()
         End Using
+        Catch ex As Exception
+            Call logfile("mDLS\readDLSFromFile", "Error opening file " & Datei & ": " & ex.Message, 0)
+            Return False
+        End Try
         dlsInit = True
         Return True
 
