@@ -158,6 +158,13 @@ Module mEphemeriden
         End If
 
 
+        If result.Count = 1 AndAlso CSng(pJD) <> CSng(result(0)("JD")) Then
+            pR = -1
+            pL = -1
+            pB = -1
+            Return False
+        End If
+
         If result.Count = 1 Then
             pR = result(0)("R")
             pL = result(0)("L")
