@@ -127,8 +127,7 @@ Module mEphemeridenMoon
         result = eph.Select(filter, "JD ASC")
 
         If result.Count = 0 Then
-            ' Speeds are not written here or in the single-row case; the caller's values stay as
-            ' they were.
+            ' Speeds are not written here; the caller's values stay as they were.
             pApogeeInter = -1
             pApogeeOsc = -1
             pNodeTrue = -1
@@ -145,6 +144,9 @@ Module mEphemeridenMoon
             pApogeeInter = result(0)("ApoInter")
             pApogeeOsc = result(0)("ApoOsc")
             pNodeTrue = result(0)("NodeTrue")
+            pApogeeInterSpeed = result(0)("ApoInterSpeed")
+            pApogeeOscSpeed = result(0)("ApoOscSpeed")
+            pNodeTrueSpeed = result(0)("NodeTrueSpeed")
             Return True
         End If
 
