@@ -117,7 +117,7 @@ Module mFolder
 
         Try
 
-            Dim w As New StreamWriter(myfile, False, System.Text.Encoding.UTF8)
+            Using w As New StreamWriter(myfile, False, System.Text.Encoding.UTF8)
 
             w.WriteLine("FolderID" & tab & "FolderName" & tab & "FolderType" & tab & "Version")
             For i = 0 To DT.Rows.Count - 1
@@ -135,7 +135,7 @@ Module mFolder
                 w.WriteLine(s)
             Next
 
-            w.Close()
+            End Using
 
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message)
@@ -173,7 +173,7 @@ Module mFolder
 
         ' Single quotes are doubled so the name stays inside the filter literal. DataTable
         ' comparisons ignore case by default.
-        Dim s As String = "FolderName LIKE '" & Replace(pFolerName, "'", "''") & "'"
+        Dim s As String = "FolderName = '" & Replace(pFolerName, "'", "''") & "'"
         Dim r As DataRow() = DT.Select(s, "")
 
         If r.Count <= 0 Then
