@@ -89,7 +89,12 @@ Public Module mGewichtung
                     sCols = tParser.ReadFields
                     sLine += 1
                     ' The first line is the header and carries no weight.
-                    If sLine = 1 Then Continue Do
+                    If sLine = 1 Then
+                        ' The header carries the version in its fourth field.
+                        Dim hVersion As Integer
+                        If sCols.Length > 3 AndAlso Integer.TryParse(sCols(3), hVersion) AndAlso hVersion > _version Then _version = hVersion
+                        Continue Do
+                    End If
                     pType = CInt(sCols(0))
                     pObjID = CInt(sCols(1))
                     pValue = CInt(sCols(2))
@@ -142,7 +147,7 @@ Public Module mGewichtung
     ''' </summary>
     ''' <remarks>tested: 24.06.2010</remarks>
     Private Sub GewWriteFile()
-        Dim tWriter As System.IO.StreamWriter
+        Dim tWriter As System.IO.StreamWriter = Nothing
         Dim tZeile As String
         Dim tTrenn As String = vbTab
         Dim pType, pObj As Integer
@@ -157,7 +162,7 @@ Public Module mGewichtung
 
             ' False truncates the file, so every row is rewritten each time.
             tWriter = New System.IO.StreamWriter(vDBPath, False, System.Text.Encoding.UTF8)
-            ' The header keeps the version in its fourth field. The reader skips this line.
+            ' The header keeps the version in its fourth field, where the reader takes it from.
             tWriter.WriteLine("WeightType (0=pl in sign, 1=pl in house" & tTrenn & "Planet" & tTrenn & "Value" & tTrenn & _version.ToString)
             ' Writes one row per type and object id from 1 up, which is the same range the reader
             ' accepts.
@@ -172,6 +177,12 @@ Public Module mGewichtung
             tWriter.Close()
         Catch exc As Exception
             System.Windows.MessageBox.Show(exc.Message)
+            If tWriter IsNot Nothing Then
+                Try
+                    tWriter.Close()
+                Catch
+                End Try
+            End If
             'Bei Fehler in der Altdatei belassen
             Exit Sub
         End Try
