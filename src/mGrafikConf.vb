@@ -231,9 +231,9 @@ Module mGrafikConf
         If readGrafikConfFile() Then
             _init = True
         End If
-        ' This runs even after a failed read. ActualConfigDevice starts as undefined, so this
+        ' This runs only after a successful read. ActualConfigDevice starts as undefined, so this
         ' first call always loads a configuration.
-        SetDevicePresentationConfig(Aquarius3.mGrafikConf.eDevices.Screen, Aquarius3.mGrafikConf.ePresentations.Standard, Aquarius3.clHoroskop.eHoroskopType.Radix)
+        If _init Then SetDevicePresentationConfig(Aquarius3.mGrafikConf.eDevices.Screen, Aquarius3.mGrafikConf.ePresentations.Standard, Aquarius3.clHoroskop.eHoroskopType.Radix)
         Return _init
     End Function
 
@@ -1247,9 +1247,20 @@ Module mGrafikConf
         sFilter = "ParameterID=" & CInt(eGrafikParameterID.ParIDGra_ConfigName).ToString & " AND ForID=" & ActualConfigID.ToString
         dr = DT.Select(sFilter, "")
         If dr.Length > 0 Then
-            dr(0).Delete()
+            For Each drName As DataRow In dr
+                drName.Delete()
+            Next
             mDebug.Logfile("mGrafikConf\DeleteConfig", "------ Exit", eDebugReportType.NormalLog2)
         End If
+        Dim sSelIDs As String = CInt(eGrafikParameterID.ParIDGra_SelectedConfigScreen).ToString & "," & CInt(eGrafikParameterID.ParIDGra_SelectedConfigPrinter).ToString
+        sFilter = "ForID=" & ActualConfigID.ToString & " AND ParameterID NOT IN (" & sSelIDs & "," & CInt(eGrafikParameterID.ParIDGra_SetGraphicID_Screen).ToString & "," & CInt(eGrafikParameterID.ParIDGra_SetGraphicID_Printer).ToString & ")"
+        For Each drPar As DataRow In DT.Select(sFilter, "")
+            drPar.Delete()
+        Next
+        sFilter = "ParameterID IN (" & sSelIDs & ") AND ValueInteger=" & ActualConfigID.ToString
+        For Each drSel As DataRow In DT.Select(sFilter, "")
+            drSel.Delete()
+        Next
     End Sub
 
     '   Prüft, ob das Grafikdefinitionsname vorhanden ist (direkt auf Name, nicht ValueString + Sprache)
@@ -1269,7 +1280,7 @@ Module mGrafikConf
 
         If dr.Count <= 0 Then
             mDebug.Logfile(_Module, "no graphic config with this name found: " & pName, eDebugReportType.Warning)
-            Return dr.Count
+            Return -1
         End If
 
         If dr.Count > 1 Then
