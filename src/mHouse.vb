@@ -48,6 +48,7 @@ Friend Module mHouse
 
         If pHoroskop.HoroskopType = clHoroskop.eHoroskopType.Komposit Then        'Kompositberechnung 
             If Not pHoroskop.CheckHoroskop("mHouse.CalculatHouses - Komposit") Then Return
+            rDate = pHoroskop.RefHoroskopList(0).RefHoroskop.DateTime.JD
 
             ' For a composite chart the sidereal time is worked back from the composite MC, so
             ' every other system can be built on it. With KompositMittel the sub exits here, so
@@ -77,6 +78,7 @@ Friend Module mHouse
                 rDate = mPlaneten.ProgressionDatum(pHoroskop)
                 rSternzeit = LMST(rDate - 2400000.5, pHoroskop.OrtItem.Laenge)
             Else
+                rDate = mPlaneten.ProgressionDatum(pHoroskop)
                 Dim rHD2 As Double = pHoroskop.Planets(objID_Sonne).Length _
                                    - pHoroskop.RefHoroskopList(0).RefHoroskop.Planets(objID_Sonne).length
                 ' Wraps the arc into 0..360 so it always runs forward, e.g. 2 - 355 = -353 becomes
@@ -229,6 +231,7 @@ Friend Module mHouse
             rAsc = pl_AC(rSternzeit / 24 * rDegMax, pHoroskop.OrtItem.Breite, rMC)
             ' The ascendant lies in the middle of house 1, e.g. Asc 100 puts cusp 1 at 85.
             rVD = rAsc - 15.0
+            If rVD < 0.0 Then rVD += rDegMax
             rHouse11 = Equal(rVD, 11)
             rHouse12 = Equal(rVD, 12)
             rH2 = Equal(rVD, 2)
@@ -769,6 +772,12 @@ Friend Module mHouse
                 Return txt(eTxt.HouseWhole_SS)
             Case CType(eHouseSystem.Campanus, Integer)
                 Return txt(eTxt.HouseCampanus)
+            Case CType(eHouseSystem.Porphyrius, Integer)
+                Return txt(eTxt.HousePorphyrius)
+            Case CType(eHouseSystem.Vehlow, Integer)
+                Return txt(eTxt.HouseVehlow)
+            Case CType(eHouseSystem.KompositMittel, Integer)
+                Return txt(eTxt.HouseKompositMittel)
             ' Any value not listed above, negative ones included, yields an empty string.
             Case Else
                 Return ""
