@@ -131,7 +131,7 @@ Module mNote
             Dim drow As DataRow
             Dim del As String = ControlChars.Tab
             '
-            Dim MyWriter As New StreamWriter(hstr1, False, System.Text.Encoding.UTF8)
+            Using MyWriter As New StreamWriter(hstr1, False, System.Text.Encoding.UTF8)
             '
             '   Kopfzeile schreiben: Headings
             '                        Version
@@ -153,6 +153,7 @@ Module mNote
             Next
             '
             MyWriter.Close()
+            End Using
             '
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message)
@@ -319,7 +320,7 @@ Module mNote
         Dim rowsA() As DataRow
         Dim hstr1 As String
         '
-        If Not Initialize() Then Return False
+        If Not Initialize() Then Return ""
         '
         hstr1 = "HoroscopeID=" & pStichwortID.ToString & "AND NoteType=" & CInt(eNotesType.Stichworte).ToString
         rowsA = DT.Select(hstr1, "")
