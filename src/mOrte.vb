@@ -47,6 +47,7 @@ Module mOrte
 
         grad = Math.Floor(wert)
         minute = ((wert - grad) * 60)
+        If minute = 60 Then grad = grad + 1 : minute = 0
         result = grad.ToString("##0") & "° " & minute.ToString("00") & "'"
         Return result
     End Function

@@ -122,6 +122,14 @@ Public Class PlacesTests
         Assert.All(zones, Sub(z) Assert.True(mTimezone.TimezoneGetOffset(z), z.ToString))
     End Sub
 
+    ' The places dialog shows a coordinate through GradMinuteString and reads it back through
+    ' ConvStringToGrad; minutes that round up to 60 carry into the degree.
+    <Fact>
+    Public Sub GradMinuteString_ReadsBackThroughConvStringToGrad()
+        Assert.Equal("11° 00'", mOrte.GradMinuteString(10.999))
+        Assert.Equal(11.0F, mOrte.ConvStringToGrad(mOrte.GradMinuteString(10.999)))
+    End Sub
+
     ' DiaDatainput shows a stored manual offset through StrTime(Single).
     <Fact>
     Public Sub StrTime_ShowsNegativeManualOffsetWithItsSign()
