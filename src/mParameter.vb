@@ -177,9 +177,6 @@ Module mParameter
     ''' </remarks>
     Private Function readParameterFile() As Boolean
         Dim msgTitle As String = "mParameter\readParameterFile"
-        ' The double field is converted with the current culture. Commas in the file are replaced
-        ' by this culture's separator first.
-        Dim decSep As String = CurrentCulture.NumberFormat.NumberDecimalSeparator
         Dim parameterFile As String = DatabaseDir & "\" & ParameterFilename
         ' With no file, DT is not created and Initialize keeps returning False. No value can be
         ' read or written until the file exists.
@@ -237,7 +234,9 @@ Module mParameter
                             forID = currentRow(2)
                             forIndex = currentRow(3)
                             valInt = currentRow(4)
-                            valDouble = currentRow(6).Replace(",", decSep)
+                            ' Commas become points and the invariant culture reads them, so a file
+                            ' written under either separator reads back alike.
+                            valDouble = Double.Parse(currentRow(6).Replace(",", "."), InvariantCulture)
                             SeperatedString = currentRow(5)
                             DT.Rows.Add(parType, parID, forID, forIndex, valInt, valDouble, SeperatedString)
                         End If
@@ -279,9 +278,9 @@ Module mParameter
                 line = line & x("ForID").ToString & sep
                 line = line & x("ForIndex").ToString & sep
                 line = line & x("ValueInteger").ToString & sep
-                line += x("ValueString") + sep
-                ' Written with the current culture's decimal separator. The reader maps commas
-                ' back to that separator.
+                line += """" & x("ValueString").ToString.Replace("""", """""") & """" & sep
+                ' Written with the current culture's decimal separator. The reader turns a comma
+                ' into a point and parses with the invariant culture.
                 line = line & x("ValueDouble").ToString & sep
                 x = Nothing
                 ' The first data row also carries the version in a ninth field. The reader ignores
@@ -437,6 +436,7 @@ Module mParameter
             dr(0)("ParameterID") = pParameterID
             dr(0)("ForID") = pForID
             dr(0)("ForIndex") = pForIDIndex
+            dr(0)("ValueInteger") = 0
             dr(0)("ValueDouble") = pValueDouble
             dr(0)("ValueString") = ""
         End If
