@@ -19,17 +19,18 @@ Module mRTFManipulate
         If pText.Length = 0 Or pFontname.Length = 0 Then
             Return pText
         Else
-            Dim out As String = ""
+            Dim out As String = pText
             Dim ps, pe As Integer
-            ps = pText.IndexOf("\fcharset0 ", pStartFromPosition)
+            ps = out.IndexOf("\fcharset0 ", pStartFromPosition)
             Do Until ps < 0
-                pe = pText.IndexOf(";", ps)
+                pe = out.IndexOf(";", ps)
                 If pe >= 0 Then
                     ' ps + 11 skips past "\fcharset0 " (11 characters), so only the text up to the
                     ' next ";" is replaced by pFontname.
-                    out = pText.Substring(0, ps + 11) & pFontname & pText.Substring(pe)
+                    out = out.Substring(0, ps + 11) & pFontname & out.Substring(pe)
+                    pe = ps + 11 + pFontname.Length
                 End If
-                ps = pText.IndexOf("\fcharset0 ", pe + 1)
+                ps = out.IndexOf("\fcharset0 ", pe + 1)
             Loop
             Return out
         End If
@@ -209,7 +210,7 @@ Module mRTFManipulate
             found = False
             ' Looks back at most 70 characters for "\par" CRLF "\par", and if found moves pc to
             ' just after it.
-            While Not found And pos >= 10 And pos > pc - 70
+            While Not found And pos >= 11 And pos > pc - 70
                 pos -= 1
                 If pRTFString.Substring(pos - (11 - 1), 10) = "\par" & vbCrLf & "\par" Then
                     found = True
@@ -329,13 +330,13 @@ Module mRTFManipulate
         linecode = "\par" & vbCrLf & "}" & vbCrLf
         ' The match ends one character before the end. Keeping the last 4 characters keeps "}",
         ' CRLF and that final character, so only "\par" CRLF is dropped.
-        While pStrTRF.Substring(pStrTRF.Length - linecode.Length - 1, linecode.Length) = linecode
+        While pStrTRF.Length > linecode.Length AndAlso pStrTRF.Substring(pStrTRF.Length - linecode.Length - 1, linecode.Length) = linecode
             pStrTRF = pStrTRF.Substring(0, pStrTRF.Length - linecode.Length - 1) & pStrTRF.Substring(pStrTRF.Length - 4)
         End While
 
         'same with \line, e.g. "{jetzt\line}"
         linecode = "\line}" & vbCrLf
-        While pStrTRF.Substring(pStrTRF.Length - linecode.Length - 1, linecode.Length) = linecode
+        While pStrTRF.Length > linecode.Length AndAlso pStrTRF.Substring(pStrTRF.Length - linecode.Length - 1, linecode.Length) = linecode
             ' Likewise drops only "\line" and keeps "}", CRLF and the final character.
             pStrTRF = pStrTRF.Substring(0, pStrTRF.Length - linecode.Length - 1) & pStrTRF.Substring(pStrTRF.Length - 4)
         End While
