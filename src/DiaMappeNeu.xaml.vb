@@ -20,7 +20,6 @@ Class DiaMappeNeu
         ' Starts as the given name, so closing with Cancel hands the caller back the unchanged
         ' name.
         ResultNewName = pFolderName
-        TextBoxName.Focus()
         TextBoxName.Text = pFolderName
         _folderID = pFolderID
         ' Must follow InitLanguage, which sets the label to the name caption; a positive ID then
@@ -29,6 +28,7 @@ Class DiaMappeNeu
             Label1.Content = mTexts.Txt(mTexts.eTxt.DiaFolderRename)
         End If
         AddHandler TextBoxName.GotFocus, AddressOf TextBoxGotFocus
+        TextBoxName.Focus()
     End Sub
 
     Private Sub comCancel_Click(sender As Object, e As RoutedEventArgs) Handles comCancel.Click
