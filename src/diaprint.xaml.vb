@@ -1502,9 +1502,9 @@ Public Class DiaPrint
         tit.Margin = New Thickness(5, h + 3, 0, 0)
         tg.Children.Add(tit)
 
-        ' tit.FontSize already includes the font factor, so the factor enters twice. At 1.0, 12
-        ' gives 10; at 0.75, 9 gives Int(6.075) = 6.
-        Dim addressFontSize As Double = Int(tit.FontSize * 0.9 * _FontSizeFactor)
+        ' The unscaled name size 12 times 0.9, scaled once by the font factor. At 1.0 this gives
+        ' 10; at 0.75, Int(8.1) = 8.
+        Dim addressFontSize As Double = Int(12 * 0.9 * _FontSizeFactor)
 
         tit = New Label
         tit.Padding = New Thickness(0)
