@@ -297,12 +297,11 @@ Module mAspekte
       Dim isActiveZo As Integer
       Dim AspektOrbis As Integer
 
-      Dim foxFile As System.IO.StreamWriter
       Dim Outline As String
       Dim Delim As String = vbTab
 
       Try
-         foxFile = New StreamWriter(Filename, False, System.Text.Encoding.UTF8)
+         Using foxFile As New StreamWriter(Filename, False, System.Text.Encoding.UTF8)
 
          ' Of this header, only the sixth field is read back, as the version.
          foxFile.WriteLine("HoroscopType" & Delim & "AspectID" & Delim & "isActive" & Delim & "isActiveZodiac" & Delim & "OrbisPercent" & Delim & version.ToString)
@@ -334,7 +333,7 @@ Module mAspekte
                foxFile.WriteLine(Outline)
             Next
          Next
-         foxFile.Close()
+         End Using
       Catch ex As Exception
          MessageBox.Show(ex.Message)
          Exit Sub

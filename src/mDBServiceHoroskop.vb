@@ -266,7 +266,7 @@ Module mDBServiceHoroskop
                         ' Encoding.UTF8 writes a byte order mark, and TextFieldParser detects it,
                         ' so saved files are read back as UTF-8. Encoding.Default on the reader
                         ' only applies to files without such a mark.
-                        Dim FileWriter As New System.IO.StreamWriter(HoroscopeFilePath, False, System.Text.Encoding.UTF8)
+                        Using FileWriter As New System.IO.StreamWriter(HoroscopeFilePath, False, System.Text.Encoding.UTF8)
 
                         FileWriter.WriteLine("isDeleted" & sep & _
                                              "PersonID" & sep & _
@@ -337,7 +337,7 @@ Module mDBServiceHoroskop
                             FileWriter.WriteLine(record)
                         Next
 
-                        FileWriter.Close()
+                        End Using
                     Catch ex As Exception
                         MessageBox.Show(ex.Message)
                     End Try

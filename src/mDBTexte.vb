@@ -677,7 +677,7 @@ Module mDBTexte
 
         Try
 
-            Dim Writer As New IO.StreamWriter(myFilename, False, System.Text.Encoding.UTF8)
+            Using Writer As New IO.StreamWriter(myFilename, False, System.Text.Encoding.UTF8)
             Writer.WriteLine("ParameterID" & mySeparator & "ForID" & mySeparator & "ForIndex" & mySeparator & "ValueInt" & mySeparator & "ValueString" & mySeparator & "Remark")
 
             For i As Integer = 0 To _textParDT.Rows.Count - 1
@@ -696,7 +696,7 @@ Module mDBTexte
             Next
 
 
-            Writer.Close()
+            End Using
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
@@ -816,7 +816,7 @@ Module mDBTexte
 
         Try
 
-            Dim Writer As New IO.StreamWriter(myFilename, False, System.Text.Encoding.UTF8)
+            Using Writer As New IO.StreamWriter(myFilename, False, System.Text.Encoding.UTF8)
             Writer.WriteLine("MainHoroskopTyp" & mySeparator & "MainCategory" & mySeparator & "MainFrom" & mySeparator & "MainTo" & mySeparator & "MainIndex" &
                              mySeparator & "Remark" & mySeparator &
                              "HoroskopTyp" & mySeparator & "Category" & mySeparator & "From" & mySeparator & "To" & mySeparator & "Index" &
@@ -851,7 +851,7 @@ Module mDBTexte
             Next
 
 
-            Writer.Close()
+            End Using
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)

@@ -381,7 +381,7 @@ Module mGrafikConf
         delimiter = vbTab
 
         Try
-            Dim sw As New System.IO.StreamWriter(File, False, Encoding:=System.Text.Encoding.UTF8)
+            Using sw As New System.IO.StreamWriter(File, False, Encoding:=System.Text.Encoding.UTF8)
             ' The header's sixth field carries _version, which readGrafikConfFile reads back from
             ' index 5. _version is written as it was read and nothing in this module raises it, so
             ' the name checks in CheckMigration are what keep a second start from creating the
@@ -406,7 +406,7 @@ Module mGrafikConf
                     sw.WriteLine(Lines)
                 End With
             Next
-            sw.Close()
+            End Using
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try

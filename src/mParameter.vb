@@ -265,9 +265,8 @@ Module mParameter
         Dim line As String
         Dim sep As String = vbTab
         Try
-            Dim sw As StreamWriter
             ' Overwrites the whole file on every flush.
-            sw = New StreamWriter(parameterFile, False, Encoding.UTF8)
+            Using sw As New StreamWriter(parameterFile, False, Encoding.UTF8)
             ' The header column order matches the field order the reader expects, with String
             ' before Double.
             sw.WriteLine("ParameterType" & sep & "ParameterID" & sep & "ForID" & sep & "ForIndex" & sep & "ValueInteger" & sep & "ValueString" & sep & "ValueDouble" & sep & version.ToString)
@@ -290,7 +289,7 @@ Module mParameter
                 End If
                 sw.WriteLine(line)
             Next
-            sw.Close()
+            End Using
         Catch ex As Exception
             ' The error is shown and not rethrown. The in-memory table keeps its changes.
             System.Windows.MessageBox.Show(ex.Message)

@@ -177,7 +177,7 @@ Public Module mPlaneten
 
         sSep = Chr(9)
         Try
-            Dim dbWriter As New IO.StreamWriter(filename, False, Text.Encoding.UTF8)
+            Using dbWriter As New IO.StreamWriter(filename, False, Text.Encoding.UTF8)
 
             ' The fifth header column is the format version that readPlanetConfigFile reads back.
             ' Version 2 means objects are written by code.
@@ -194,7 +194,7 @@ Public Module mPlaneten
                     End With
                 Next
             Next
-            Call dbWriter.Close()
+            End Using
         Catch ex As Exception
             Call MessageBox.Show(ex.Message)
         End Try
