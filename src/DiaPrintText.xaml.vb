@@ -24,7 +24,7 @@ Partial Public Class DiaPrintTexte
     Private Sub DrawAllSingleChart()
         Dim mText As String
         Dim mRefTitel As String = ""
-        Dim mIsRef As Boolean = False 'is a reference
+        Dim isEncrypted As Boolean = False
         Dim mPageIsPrepared As Boolean = False
         'this function will
         '              add one page with planet overall text
@@ -59,7 +59,7 @@ Partial Public Class DiaPrintTexte
                 DrawPlanetTitle(i)
 
                 'PLANET GENERAL TEXT
-                mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, mIsRef)
+                mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, isEncrypted)
                 If (mTextboxDocuToAdd.Length > 0) Then
                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                     mTextbox = New RichTextBox
@@ -83,7 +83,7 @@ Partial Public Class DiaPrintTexte
                 End If
 
                 'PLANET-SIGN TEXT
-                mText = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, mIsRef)
+                mText = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, isEncrypted)
                 If (mText.Length > 0) Then
                     mText = ReplaceChartName(mText, "", "", "", "")
                     mTextbox = New RichTextBox
@@ -112,7 +112,7 @@ Partial Public Class DiaPrintTexte
 
                                 mTextbox = New RichTextBox
                                 mTextHeightToFill = _PrintableHeight - _ActY - 20
-                                mTextboxDocuToAdd = textGetDocument(aRefText, mIsRef)
+                                mTextboxDocuToAdd = textGetDocument(aRefText, isEncrypted)
                                 If mTextboxDocuToAdd.Length > 0 Then
                                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
@@ -173,7 +173,7 @@ Partial Public Class DiaPrintTexte
                     System.Windows.Forms.Application.DoEvents()
 
                     'PLANET GENERAL TEXT
-                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, mIsRef)
+                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, isEncrypted)
                     If (mTextboxDocuToAdd.Length > 0) Then
                         mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
 
@@ -190,7 +190,7 @@ Partial Public Class DiaPrintTexte
                     End If
 
                     'PLANET-SIGN TEXT
-                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, mIsRef)
+                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, isEncrypted)
                     If (mTextboxDocuToAdd.Length > 0) Then
                         mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
 
@@ -214,7 +214,7 @@ Partial Public Class DiaPrintTexte
 
                                 mTextbox = New RichTextBox
                                 mTextHeightToFill = _PrintableHeight - _ActY - 20
-                                mTextboxDocuToAdd = textGetDocument(aRefText, mIsRef)
+                                mTextboxDocuToAdd = textGetDocument(aRefText, isEncrypted)
                                 If mTextboxDocuToAdd.Length > 0 Then
                                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
@@ -234,7 +234,7 @@ Partial Public Class DiaPrintTexte
                         ' The house number returned by InHouse is the key for both the house text
                         ' and its references.
                         hsys = mHouse.InHouse(_Horoskop, i, _Horoskop.Planets(i).Length, False)
-                        mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, i, hsys, objRef1, mIsRef)
+                        mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, i, hsys, objRef1, isEncrypted)
                         If (mTextboxDocuToAdd.Length > 0) Then
                             mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
 
@@ -258,7 +258,7 @@ Partial Public Class DiaPrintTexte
 
                                     mTextbox = New RichTextBox
                                     mTextHeightToFill = _PrintableHeight - _ActY - 20
-                                    mTextboxDocuToAdd = textGetDocument(aRefText, mIsRef)
+                                    mTextboxDocuToAdd = textGetDocument(aRefText, isEncrypted)
                                     If mTextboxDocuToAdd.Length > 0 Then
                                         mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                         mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
@@ -357,13 +357,13 @@ Partial Public Class DiaPrintTexte
                     ' The general aspect-repetition text is taken without CheckReferenz. An empty
                     ' text raises a notification, and the page is still built.
                     If aRefTextText.Category = mDBTexte.eTextCategory.AspektwiederholungAllgemein Then
-                        aspektRepetitionGenText = textGetDocument(aRefTextText, mIsRef)
+                        aspektRepetitionGenText = textGetDocument(aRefTextText, isEncrypted)
                         If (aspektRepetitionGenText.Length < 1) Then
                             MessageBox.Show("Text Notification: general text for aspect repetition not found", "DiaPrintTexte\DrawAll")
                         End If
                     Else
                         If CheckReferenz(_Horoskop, aRefTextText, mRefTitel) Then
-                            mTextboxDocuToAdd = textGetDocument(aRefTextText, mIsRef)
+                            mTextboxDocuToAdd = textGetDocument(aRefTextText, isEncrypted)
                             ' [TITEL] in each accepted reference is replaced by mRefTitel before
                             ' the texts are joined.
                             If mTextboxDocuToAdd.Length > 0 Then mTextGeneralAspect = concatenateRTFDocuments(mTextGeneralAspect, mTextboxDocuToAdd.Replace("[TITEL]", mRefTitel), False)

@@ -20,7 +20,7 @@ Partial Public Class DiaPrintTexte
 
         Dim doc As String
         Dim RefText As String = ""
-        Dim infoFindOrNot As Boolean = False
+        Dim isEncrypted As Boolean = False
         Dim PlanetHoroskopList As List(Of mDBTexte.textRefItem)
         Dim aspekt As Integer
         Dim aspektOrbis As Integer
@@ -78,7 +78,7 @@ Partial Public Class DiaPrintTexte
             ' Other queued UI events can also run here, in the middle of page building.
             System.Windows.Forms.Application.DoEvents()
 
-            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, kp, 0, 0, infoFindOrNot)
+            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, kp, 0, 0, isEncrypted)
             If (doc.Length > 0) Then
                 doc = ReplaceChartName(doc, Pers2, Pers2,
                                        Pers1, "")
@@ -97,7 +97,7 @@ Partial Public Class DiaPrintTexte
             End If
 
             ' ----------- Sings
-            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, kp, mTierkreis.GradToTKZeichenNumber(HoroskopTransitHor.Planets(kp).Length), 0, infoFindOrNot)
+            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, kp, mTierkreis.GradToTKZeichenNumber(HoroskopTransitHor.Planets(kp).Length), 0, isEncrypted)
             If (doc.Length > 0) Then
                 doc = ReplaceChartName(doc, Pers2, Pers2,
                                        Pers1, "")
@@ -123,7 +123,7 @@ Partial Public Class DiaPrintTexte
 
                         Dim txtbox As New RichTextBox
                         TxtHeightMax = _PrintableHeight - _ActY - 20
-                        doc = mDBTexte.textGetDocument(refItem, infoFindOrNot)
+                        doc = mDBTexte.textGetDocument(refItem, isEncrypted)
                         If (doc.Length > 0) Then
                             doc = ReplaceChartName(doc, Pers2, Pers2,
                                                    Pers1, "")
@@ -147,7 +147,7 @@ Partial Public Class DiaPrintTexte
                 ' which is why the natal chart's house system is tested.
                 Dim ahouse As Integer = mHouse.InHouse(HoroskopGebHor, kp, HoroskopTransitHor.Planets(kp).Length, False)
 
-                doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, kp, ahouse, 0, infoFindOrNot)
+                doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, kp, ahouse, 0, isEncrypted)
                 If (doc.Length > 0) Then
                     doc = ReplaceChartName(doc, Pers2, Pers2,
                                            Pers1, "")
@@ -169,7 +169,7 @@ Partial Public Class DiaPrintTexte
 
                             Dim txtbox As New RichTextBox
                             TxtHeightMax = _PrintableHeight - _ActY - 20
-                            doc = mDBTexte.textGetDocument(refItem, infoFindOrNot)
+                            doc = mDBTexte.textGetDocument(refItem, isEncrypted)
                             If (doc.Length > 0) Then
                                 doc = ReplaceChartName(doc, Pers2, Pers2,
                                                        Pers1, "")
@@ -273,14 +273,14 @@ Partial Public Class DiaPrintTexte
         If (PlanetHoroskopList IsNot Nothing) Then
             For Each refItem As mDBTexte.textRefItem In PlanetHoroskopList
                 If (refItem.Category = mDBTexte.eTextCategory.AspektwiederholungAllgemein) Then
-                    DocMessage = mDBTexte.textGetDocument(refItem, infoFindOrNot)
+                    DocMessage = mDBTexte.textGetDocument(refItem, isEncrypted)
                     If (DocMessage.Length < 1) Then
                         ' Shown for each intro entry whose text is empty. Printing goes on without
                         ' the intro.
                         MessageBox.Show("Text Notification: general text for aspect repetition not found", "DiaPrintTexte\DrawAll")
                     End If
                 ElseIf (mDBTexte.CheckReferenz(_Horoskop, refItem, RefText)) Then
-                    doc = mDBTexte.textGetDocument(refItem, infoFindOrNot)
+                    doc = mDBTexte.textGetDocument(refItem, isEncrypted)
                     If (doc.Length > 0) Then
                         doc2 = mRTFManipulate.concatenateRTFDocuments(doc2, doc, False)
                     End If
@@ -325,7 +325,7 @@ Partial Public Class DiaPrintTexte
         Dim txtHeightNeeded As Single
         Dim TxtHeightMax As Single
 
-        Dim infoFindOrNot As Boolean = False
+        Dim isEncrypted As Boolean = False
         Dim doc As String = ""
         Dim aspekt As Integer
         Dim somethingFound As Boolean = False
@@ -380,7 +380,7 @@ Partial Public Class DiaPrintTexte
             If (kp = objID_AC Or kp = objID_MC Or kp = objID_DC Or kp = objID_IC) Then
 
                 If (HoroskopGebHor2.housesystem >= 0 Or HoroskopGebHor1.HouseSystem >= 0) Then
-                    doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, kp, 0, 0, infoFindOrNot)
+                    doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, kp, 0, 0, isEncrypted)
                     If (doc.Length > 0) Then
                         doc = ReplaceChartName(doc, Pers2, Pers2,
                                                Pers1, "")
@@ -405,7 +405,7 @@ Partial Public Class DiaPrintTexte
 
             Else
 
-                doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, kp, 0, 0, infoFindOrNot)
+                doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, kp, 0, 0, isEncrypted)
                 If (doc.Length > 0) Then
                     doc = ReplaceChartName(doc, Pers2, Pers2,
                                            Pers1, "")
@@ -501,7 +501,7 @@ Partial Public Class DiaPrintTexte
                                        ByVal pPlanet As Integer, ByRef somethingfound As Boolean)
 
         Dim doc As String
-        Dim infoFindOrNot As Boolean = False
+        Dim isEncrypted As Boolean = False
         Dim txtHeightNeeded As Single
         Dim TxtHeightMax As Single
         Dim Pers1 As String
@@ -515,7 +515,7 @@ Partial Public Class DiaPrintTexte
         Pers2 = (pHor2.FirstName & " " & pHor2.LastName).Trim
 
         ' ----------- Zeichen
-        doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, pPlanet, mTierkreis.GradToTKZeichenNumber(pHor1.Planets(pPlanet).Length), 0, infoFindOrNot)
+        doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, pPlanet, mTierkreis.GradToTKZeichenNumber(pHor1.Planets(pPlanet).Length), 0, isEncrypted)
         If (doc.Length > 0) Then
             ' The sign text names only the planet's owner, so the other name slots stay empty.
             doc = ReplaceChartName(doc, Pers1, Pers1,
@@ -535,7 +535,7 @@ Partial Public Class DiaPrintTexte
         If (pHor2.HouseSystem >= 0) Then
             ahouse = mHouse.InHouse(pHor2, pPlanet, pHor1.Planets(pPlanet).Length, False)
 
-            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, pPlanet, ahouse, 0, infoFindOrNot)
+            doc = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, pPlanet, ahouse, 0, isEncrypted)
 
             ' --------- Haus
             If (doc.Length > 0) Then

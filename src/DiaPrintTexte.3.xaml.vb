@@ -17,7 +17,7 @@ Partial Public Class DiaPrintTexte
         Dim TextboxHeight As Single
         Dim Txt As String = ""
         Dim TxtT As String
-        Dim WasViewed As Boolean = False
+        Dim isEncrypted As Boolean = False
         Dim rtbTextbox As RichTextBox
 
         mDebug.Logfile("DiaPrintTexte\DrawAllJahresvorschau", "-------- Start", 2)
@@ -82,7 +82,7 @@ Partial Public Class DiaPrintTexte
                 DatumBis.CalcCaldat()
 
                 TxtT = mRTFManipulate.minRTFHeader & mTexts.txt(mTexts.eTxt.From) & " " & DatumAb.StrDate(True, False) & " " & mTexts.txt(mTexts.eTxt.DiaTo) & " " & DatumBis.StrDate(True, False) & "}"
-                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetinZeichen, TrEle.Planet1ID, TrEle.ValueID, CStr(0), WasViewed)
+                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetinZeichen, TrEle.Planet1ID, TrEle.ValueID, CStr(0), isEncrypted)
                 If Txt.Length > 0 Then
                     Txt = mRTFManipulate.concatenateRTFDocuments(TxtT, Txt, False)
 
@@ -110,7 +110,7 @@ Partial Public Class DiaPrintTexte
                 DatumBis.CalcCaldat()
 
                 TxtT = mRTFManipulate.minRTFHeader & mTexts.txt(mTexts.eTxt.From) & " " & DatumAb.StrDate(True, False) & " " & mTexts.txt(mTexts.eTxt.DiaTo) & " " & DatumBis.StrDate(True, False) & "}"
-                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetinHaus, TrEle.Planet1ID, TrEle.ValueID, CStr(0), WasViewed)
+                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetinHaus, TrEle.Planet1ID, TrEle.ValueID, CStr(0), isEncrypted)
                 If Txt.Length > 0 Then
                     Txt = mRTFManipulate.concatenateRTFDocuments(TxtT, Txt, False)
 
@@ -135,7 +135,7 @@ Partial Public Class DiaPrintTexte
                 DatumBis.CalcCaldat()
 
                 TxtT = mRTFManipulate.minRTFHeader & mTexts.txt(mTexts.eTxt.From) & " " & DatumAb.StrDate(True, False) & " " & mTexts.txt(mTexts.eTxt.DiaTo) & " " & DatumBis.StrDate(True, False) & "}"
-                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetAspektPlanet, TrEle.Planet1ID, TrEle.Planet2ID, CStr(TrEle.ValueID), WasViewed)
+                Txt = mDBTexte.textGetDocument(clHoroskop.eHoroskopType.Transit, mDBTexte.eTextCategory.PlanetAspektPlanet, TrEle.Planet1ID, TrEle.Planet2ID, CStr(TrEle.ValueID), isEncrypted)
                 If Txt.Length > 0 Then
                     Txt = ReplaceAspektTitel(Txt, TrEle.Planet1ID, TrEle.Planet2ID, TrEle.ValueID)
                     Txt = mRTFManipulate.concatenateRTFDocuments(TxtT, Txt, False)

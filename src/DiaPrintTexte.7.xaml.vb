@@ -28,17 +28,17 @@ Partial Public Class DiaPrintTexte
     ''' <returns></returns>
     Private Function GetAspektText(pPlanetID1 As Integer, pPlanetID2 As Integer, pAspectType As Integer) As String
         Dim ret As String = ""
-        Dim found As Boolean = False
+        Dim isEncrypted As Boolean = False
         '
         ' ------- Aspekt -------
         ' Zuerst versuchen, passenden Aspekttext direkt zu lesen
-        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, pAspectType, found)
+        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, pAspectType, isEncrypted)
         ' The reversed pair is tried only when the direct lookup is empty and the chart type is
         ' none of Transit, Direktion, Progression or Synastrie. For those four only the given
         ' planet order is looked up.
         If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
             ' Dieser Textteil fehlt -> umgekehrten Text suchen
-            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, pAspectType, found)
+            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, pAspectType, isEncrypted)
         End If
         ' The [TITEL] text always names the requested aspect and planet order 1 - 2, even when the
         ' text was found under the reversed pair or a generic sub id.
@@ -61,10 +61,10 @@ Partial Public Class DiaPrintTexte
             Else
                 Subid2 = 17
             End If
-            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, found)
+            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
             If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
                 ' Dieser Textteil fehlt -> umgekehrten Text suchen
-                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, found)
+                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, isEncrypted)
             End If
             If ret.Length > 0 Then
                 ret = ReplaceAspektTitel(ret, pPlanetID1, pPlanetID2, pAspectType)
@@ -74,10 +74,10 @@ Partial Public Class DiaPrintTexte
                 ' Haupt- oder Nebenaspekt ?
                 If mAspekte.IsHauptaspekt(pAspectType) Then
                     Subid2 = 18
-                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, found)
+                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
                     If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
                         ' Dieser Textteil fehlt -> umgekehrten Text suchen
-                        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, found)
+                        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, isEncrypted)
                     End If
                     If ret.Length > 0 Then
                         ret = ReplaceAspektTitel(ret, pPlanetID1, pPlanetID2, pAspectType)
@@ -90,10 +90,10 @@ Partial Public Class DiaPrintTexte
                 ' Last step for every aspect; minor aspects come here straight from the 16/17
                 ' step. If this is empty too, the empty string is returned, so callers get ""
                 ' rather than an error.
-                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, found)
+                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
                 If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
                     ' Dieser Textteil fehlt -> umgekehrten Text suchen
-                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, found)
+                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, isEncrypted)
                 End If
                 If ret.Length > 0 Then
                     ret = ReplaceAspektTitel(ret, pPlanetID1, pPlanetID2, pAspectType)

@@ -271,7 +271,7 @@ Partial Public Class DiaPrintTexte
         ' - _PrintableHeight Printable part of Height page
         ' - _PrintableWidth Printable part of Width page
 
-        Dim pFin As Boolean = False
+        Dim isEncrypted As Boolean = False
         Dim pEmpty As Boolean = False
 
         Logfile("DiaPrintTexte\DrawAll", "--------+ Start", 2)
@@ -296,7 +296,7 @@ Partial Public Class DiaPrintTexte
         If CheckBoxCoverpage.IsChecked Then
 
             ' Add content for molding
-            pText = textGetDocument(_Horoskop.HoroskopType, eTextCategory.FirstPage, 0, 0, 0, pFin)
+            pText = textGetDocument(_Horoskop.HoroskopType, eTextCategory.FirstPage, 0, 0, 0, isEncrypted)
             ' An empty cover text creates no page and only shows a message.
             If pText.Length > 0 Then
                 Dim pZTB As New RichTextBox
@@ -354,7 +354,7 @@ Partial Public Class DiaPrintTexte
 
         ' Horoskop or Astrocartography Type Text
         NewPage(ePageFormat.A4Portrait, False, False)
-        pText = textGetDocument(_Horoskop.HoroskopType, eTextCategory.HoroskopTypAllgemein, 0, 0, 0, pFin)
+        pText = textGetDocument(_Horoskop.HoroskopType, eTextCategory.HoroskopTypAllgemein, 0, 0, 0, isEncrypted)
 
         If pText.Length > 0 Then
             Dim pZTB As New RichTextBox
@@ -405,7 +405,7 @@ Partial Public Class DiaPrintTexte
         ' Finalpage if required by checkbox
         If CheckBoxFinalpage.IsChecked Then
             ' Add content for finalpage
-            pText = textGetDocument(_Horoskop.HoroskopType, eTextCategory.LastPage, 0, 0, 0, pFin)
+            pText = textGetDocument(_Horoskop.HoroskopType, eTextCategory.LastPage, 0, 0, 0, isEncrypted)
             If pText.Length > 0 Then
                 Dim pZTB As New RichTextBox
                 ' Same layout as the cover page: 10 units of top space, remaining height only, 20

@@ -43,10 +43,10 @@ Public Class UCTexte
     End Sub
     Friend Sub ShowText(ByVal pPlanetId As Integer)
         Dim aRefTitle As String = ""
-        Dim aUseAlternate As Boolean = False
-        Dim Title1 As String = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, pPlanetId, 0, CStr(0), aUseAlternate)
+        Dim isEncrypted As Boolean = False
+        Dim Title1 As String = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, pPlanetId, 0, CStr(0), isEncrypted)
         Dim aZeichenNumber As Integer = mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(pPlanetId).Length)
-        Dim Title2 As String = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, pPlanetId, aZeichenNumber, CStr(0), aUseAlternate)
+        Dim Title2 As String = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, pPlanetId, aZeichenNumber, CStr(0), isEncrypted)
         Dim Title2Ref As String = ""
         Dim Hausnummer As Integer
         Dim aName2 As String
@@ -59,7 +59,7 @@ Public Class UCTexte
             ' passes CheckReferenz is kept.
             For Each textRef As mDBTexte.textRefItem In mDBTexte.textRefReadReference(_HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, pPlanetId, aZeichenNumber, 0)
                 If mDBTexte.CheckReferenz(_Horoskop, textRef, aRefTitle) Then
-                    Title2Ref = mDBTexte.textGetDocument(textRef, aUseAlternate)
+                    Title2Ref = mDBTexte.textGetDocument(textRef, isEncrypted)
                 End If
             Next
         End If
@@ -88,7 +88,7 @@ Public Class UCTexte
             aName2 = _Horoskop.FirstName & " " & _Horoskop.LastName
             aName4 = aName2
         End If
-        Text3 = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, pPlanetId, Hausnummer, CStr(0), aUseAlternate)
+        Text3 = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, pPlanetId, Hausnummer, CStr(0), isEncrypted)
         Text3 = Text3.Replace("[NAMEPLANET]", aName2.Trim.ToString)
         Text3 = Text3.Replace("[NAMEPLANET1]", aName2.Trim.ToString) 'Transit-Text
         Text3 = Text3.Replace("[NAMEHAUS]", aName4.Trim.ToString)
@@ -97,7 +97,7 @@ Public Class UCTexte
         If _HoroskopType <> clHoroskop.eHoroskopType.Radix Then
             For Each textRef As mDBTexte.textRefItem In mDBTexte.textRefReadReference(_HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, pPlanetId, Hausnummer, 0)
                 If mDBTexte.CheckReferenz(_Horoskop, textRef, aRefTitle) Then
-                    Text3Ref = mDBTexte.textGetDocument(textRef, aUseAlternate)
+                    Text3Ref = mDBTexte.textGetDocument(textRef, isEncrypted)
                 End If
             Next
         End If
@@ -134,10 +134,10 @@ Public Class UCTexte
             ' CheckReferenz left it.
             For Each textRef As mDBTexte.textRefItem In mDBTexte.textRefReadReference(_HoroskopType, mDBTexte.eTextCategory.non, 0, 0, 0)
                 If textRef.Category = mDBTexte.eTextCategory.AspektwiederholungAllgemein Then
-                    title4 = mDBTexte.textGetDocument(textRef, aUseAlternate)
+                    title4 = mDBTexte.textGetDocument(textRef, isEncrypted)
                 Else
                     If mDBTexte.CheckReferenz(_Horoskop, textRef, aRefTitle) Then
-                        Aspekte = mDBTexte.textGetDocument(textRef, aUseAlternate)
+                        Aspekte = mDBTexte.textGetDocument(textRef, isEncrypted)
                         Aspekte = Aspekte.Replace("[TITEL]", aRefTitle)
                     End If
                 End If
@@ -261,12 +261,12 @@ Public Class UCTexte
     ''' </summary>
     Private Function getTextAspect(ByVal pPlanet1 As Integer, ByVal pPlanet2 As Integer, ByVal AspType As Integer) As String
         Dim aText As String = ""
-        Dim blnAlt As Boolean = False
+        Dim isEncrypted As Boolean = False
         Dim aName1 As String = ""
         Dim aName2 As String = ""
 
         'Aspekt Planet1-Planet2
-        aText = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanet1, pPlanet2, CStr(AspType), blnAlt)
+        aText = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanet1, pPlanet2, CStr(AspType), isEncrypted)
 
         If aText.Length > 0 Then
             ' In synastry, [NAMEPLANET] is the first reference person and [NAMEPLANET2] is the
@@ -282,7 +282,7 @@ Public Class UCTexte
                 aName1 = aName2
             End If
         ElseIf Not _HoroskopType = clHoroskop.eHoroskopType.Direktion And Not _HoroskopType = clHoroskop.eHoroskopType.Progression And Not _HoroskopType = clHoroskop.eHoroskopType.Transit Then 'ACHTUNG FUNKTIONIERT NUR FÜR RADIX
-            aText = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanet2, pPlanet1, CStr(AspType), blnAlt)
+            aText = mDBTexte.textGetDocument(_HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanet2, pPlanet1, CStr(AspType), isEncrypted)
             If aText.Length > 0 Then
                 If _HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
                     aName1 = _Horoskop.RefHoroskopList(0).RefHoroskop.FirstName + " " + _Horoskop.RefHoroskopList(0).RefHoroskop.LastName
