@@ -40,8 +40,8 @@ Partial Public Class DiaPrintTexte
         Dim mTextHeight As Single
         Dim mGrenzwert As Integer
         Dim hsys As Integer
-        Dim asp1 As Integer
-        Dim asp2 As Integer
+        Dim planet1 As Integer
+        Dim planet2 As Integer
 
         _ActY += 10
 
@@ -277,16 +277,16 @@ Partial Public Class DiaPrintTexte
 
                     'planet-planet aspects
                     'do reference aspect planet-planet
-                    For aspektDihedral As Integer = 1 To mObjects.maxObjectExtendedPlanetsArabic
-                        asp1 = i
-                        asp2 = aspektDihedral
+                    For otherPlanet As Integer = 1 To mObjects.maxObjectExtendedPlanetsArabic
+                        planet1 = i
+                        planet2 = otherPlanet
                         ' An AspectType of 0 means no aspect, and each filter below sets aspek1 to
                         ' 0 to skip the text.
-                        Dim aspek1 As Integer = _Horoskop.Aspects(asp1, asp2, 0).AspectType
+                        Dim aspek1 As Integer = _Horoskop.Aspects(planet1, planet2, 0).AspectType
                         'Check orbis
-                        If (aspek1 <> 0) Then If CSng((mPlaneten.GetPlanetOrbis(asp1) + mPlaneten.GetPlanetOrbis(asp2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < _Horoskop.Aspects(asp1, asp2, 0).Orbis Then aspek1 = 0
+                        If (aspek1 <> 0) Then If CSng((mPlaneten.GetPlanetOrbis(planet1) + mPlaneten.GetPlanetOrbis(planet2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < _Horoskop.Aspects(planet1, planet2, 0).Orbis Then aspek1 = 0
                         'Check activity
-                        If (aspek1 <> 0) Then If (Not mPlaneten.IsActive(asp1) Or Not mPlaneten.IsActive(asp2) Or Not mAspekte.AspekteHoroskoptypActive(aspek1)) Then aspek1 = 0
+                        If (aspek1 <> 0) Then If (Not mPlaneten.IsActive(planet1) Or Not mPlaneten.IsActive(planet2) Or Not mAspekte.AspekteHoroskoptypActive(aspek1)) Then aspek1 = 0
                         'check aspectrepetition
                         If (aspek1 <> 0) Then
                             ' The repetition check runs only when reference charts exist. It uses
@@ -295,12 +295,12 @@ Partial Public Class DiaPrintTexte
                             If _Horoskop.RefHoroskopList.Count > 0 Then
                                 Dim z_ref As clHoroskop.sRefHoroskopItem = _Horoskop.RefHoroskopList.Item(_Horoskop.RefHoroskopIndexForAspektwiederholung)
 
-                                Dim maxOr As Integer = z_ref.RefHoroskop.Aspects(asp1, asp2, 0).Orbis
-                                Dim aspek2 As Integer = z_ref.RefHoroskop.Aspects(asp1, asp2, 0).AspectType
+                                Dim maxOr As Integer = z_ref.RefHoroskop.Aspects(planet1, planet2, 0).Orbis
+                                Dim aspek2 As Integer = z_ref.RefHoroskop.Aspects(planet1, planet2, 0).AspectType
                                 ' The reference aspect is measured against the limit built from
                                 ' aspek1's percent, so both charts use the same limit.
-                                If (CSng((mPlaneten.GetPlanetOrbis(asp1) + mPlaneten.GetPlanetOrbis(asp2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < maxOr) Then aspek2 = 0
-                                If (Not mPlaneten.IsActive(asp1) Or Not mPlaneten.IsActive(asp2) Or Not mAspekte.AspekteHoroskoptypActive(aspek2)) Then aspek2 = 0
+                                If (CSng((mPlaneten.GetPlanetOrbis(planet1) + mPlaneten.GetPlanetOrbis(planet2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < maxOr) Then aspek2 = 0
+                                If (Not mPlaneten.IsActive(planet1) Or Not mPlaneten.IsActive(planet2) Or Not mAspekte.AspekteHoroskoptypActive(aspek2)) Then aspek2 = 0
                                 ' If CheckAspektWiederholung rejects the pair of aspect types, no
                                 ' text is printed for this aspect.
                                 If Not mAspekte.CheckAspektWiederholung(aspek1, aspek2, True) Then aspek1 = 0
@@ -310,11 +310,11 @@ Partial Public Class DiaPrintTexte
                         If (aspek1 <> 0) Then
                             Dim mTextbox3 As RichTextBox = New RichTextBox
                             mTextHeightToFill = _PrintableHeight - _ActY
-                            mTextboxDocuToAdd = GetAspektText(asp1, asp2, aspek1)
+                            mTextboxDocuToAdd = GetAspektText(planet1, planet2, aspek1)
                             If (mTextboxDocuToAdd.Length > 0) Then
                                 ' The last argument carries the aspect title, made of the aspect
                                 ' name and the two object names.
-                                mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", mAspekte.AspektName(aspek1) & " " & mObjects.getName(asp1) & " - " & mObjects.getName(asp2))
+                                mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", mAspekte.AspektName(aspek1) & " " & mObjects.getName(planet1) & " - " & mObjects.getName(planet2))
 
                                 mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox3, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                 If mTextbox3 IsNot Nothing And mTextHeight > 0 Then
