@@ -2304,7 +2304,7 @@ Public Class DiaPrint
 
             Const ColumnTextOffset = 55
             Dim voc As Integer
-            Dim tagsymbol, chidium As UCSymbol
+            Dim symbol1, symbol2 As UCSymbol
             Dim labv As Label
 
             ' Consecutive items with the same pair share one row grid: the pair's symbols with a
@@ -2383,25 +2383,25 @@ Public Class DiaPrint
                 labPipe.VerticalAlignment = Windows.VerticalAlignment.Top
                 labPipe.Padding = New Thickness(2, 4, 2, 4)
 
-                tagsymbol = New UCSymbol(mObjects.Ext2GraphicID(sp1), 14, 14, 1, "", mObjects.getName(sp1), 0, Brushes.Transparent, Brushes.Blue)
-                chidium = New UCSymbol(mObjects.Ext2GraphicID(sp2), 14, 14, 1, "", mObjects.getName(sp2), 0, Brushes.Transparent, Brushes.Blue)
+                symbol1 = New UCSymbol(mObjects.Ext2GraphicID(sp1), 14, 14, 1, "", mObjects.getName(sp1), 0, Brushes.Transparent, Brushes.Blue)
+                symbol2 = New UCSymbol(mObjects.Ext2GraphicID(sp2), 14, 14, 1, "", mObjects.getName(sp2), 0, Brushes.Transparent, Brushes.Blue)
 
-                tagsymbol.HorizontalAlignment = Windows.HorizontalAlignment.Right
-                tagsymbol.VerticalAlignment = Windows.VerticalAlignment.Top
-                tagsymbol.Margin = New Thickness(2, 4, 2, 4)
+                symbol1.HorizontalAlignment = Windows.HorizontalAlignment.Right
+                symbol1.VerticalAlignment = Windows.VerticalAlignment.Top
+                symbol1.Margin = New Thickness(2, 4, 2, 4)
 
-                chidium.HorizontalAlignment = Windows.HorizontalAlignment.Left
-                chidium.VerticalAlignment = Windows.VerticalAlignment.Top
-                chidium.Margin = New Thickness(2, 4, 2, 4)
+                symbol2.HorizontalAlignment = Windows.HorizontalAlignment.Left
+                symbol2.VerticalAlignment = Windows.VerticalAlignment.Top
+                symbol2.Margin = New Thickness(2, 4, 2, 4)
 
 
-                g.Children.Add(tagsymbol)
+                g.Children.Add(symbol1)
                 g.Children.Add(labPipe)
-                g.Children.Add(chidium)
+                g.Children.Add(symbol2)
 
-                Grid.SetColumn(tagsymbol, 0)
+                Grid.SetColumn(symbol1, 0)
                 Grid.SetColumn(labPipe, 1)
-                Grid.SetColumn(chidium, 2)
+                Grid.SetColumn(symbol2, 2)
 
                 firstHs1 = sp1
                 firstHs2 = sp2
@@ -2411,19 +2411,19 @@ Public Class DiaPrint
 
             End If
 
-            tagsymbol = New UCSymbol(asp + 50, 12, 12, 1, "", mAspekte.AspektName(asp), 0, Brushes.Transparent, Brushes.Black)
-            chidium = New UCSymbol(mObjects.Ext2GraphicID(TagElement), 13, 13, 1, "", mObjects.getName(TagElement), 0, Brushes.Transparent, Brushes.Black)
+            symbol1 = New UCSymbol(asp + 50, 12, 12, 1, "", mAspekte.AspektName(asp), 0, Brushes.Transparent, Brushes.Black)
+            symbol2 = New UCSymbol(mObjects.Ext2GraphicID(TagElement), 13, 13, 1, "", mObjects.getName(TagElement), 0, Brushes.Transparent, Brushes.Black)
 
             labv = New Label
 
-            tagsymbol.HorizontalAlignment = Windows.HorizontalAlignment.Left
-            tagsymbol.VerticalAlignment = Windows.VerticalAlignment.Top
+            symbol1.HorizontalAlignment = Windows.HorizontalAlignment.Left
+            symbol1.VerticalAlignment = Windows.VerticalAlignment.Top
             ' Aspects are laid out in 55-unit slots along a row. FaktorBahn is the row number,
             ' starting at 0.3, so the first symbols sit 4.5 units down.
-            tagsymbol.Margin = New Thickness(voc * ColumnTextOffset + 10, FaktorBahn * 15, 0, 4)
-            chidium.HorizontalAlignment = Windows.HorizontalAlignment.Left
-            chidium.VerticalAlignment = Windows.VerticalAlignment.Top
-            chidium.Margin = New Thickness(voc * ColumnTextOffset + 20, FaktorBahn * 15, 0, 4)
+            symbol1.Margin = New Thickness(voc * ColumnTextOffset + 10, FaktorBahn * 15, 0, 4)
+            symbol2.HorizontalAlignment = Windows.HorizontalAlignment.Left
+            symbol2.VerticalAlignment = Windows.VerticalAlignment.Top
+            symbol2.Margin = New Thickness(voc * ColumnTextOffset + 20, FaktorBahn * 15, 0, 4)
 
             labv.FontSize = 10
 
@@ -2431,12 +2431,12 @@ Public Class DiaPrint
             labv.Margin = New Thickness(voc * ColumnTextOffset + 30, FaktorBahn * 20 - 4 - 2, 0, 4)
 
 
-            g.Children.Add(tagsymbol)
-            g.Children.Add(chidium)
+            g.Children.Add(symbol1)
+            g.Children.Add(symbol2)
             g.Children.Add(labv)
 
-            Grid.SetColumn(tagsymbol, 3)
-            Grid.SetColumn(chidium, 3)
+            Grid.SetColumn(symbol1, 3)
+            Grid.SetColumn(symbol2, 3)
             Grid.SetColumn(labv, 3)
 
             voc = voc + 1
