@@ -1300,11 +1300,11 @@ Public Class UCHoroskopGrafik
 
         myPlaSymbolSizeScaled = PlaSymbolSize * pSymbScale
 
-        Dim myLen As Double
+        Dim mySpeed As Double
         Dim myAzi As Double
         With pHoroskop.Planets(pPlan)
             myPlanPosOrg = .Length
-            myLen = .Speed
+            mySpeed = .Speed
             myAzi = .Azimut
         End With
         myPlanPos = myPlanPosOrg - _TKStart
@@ -1345,7 +1345,7 @@ Public Class UCHoroskopGrafik
                          mTierkreis.GradToGMS(myPlanPosOrg Mod 30, False, False, False)
             ' Negative speed marks a retrograde planet, in the tooltip here and with an R on the
             ' degree label.
-            If myLen < 0 Then mySymbName &= " " & mTexts.Txt(mTexts.eTxt.TxRetrograd)
+            If mySpeed < 0 Then mySymbName &= " " & mTexts.Txt(mTexts.eTxt.TxRetrograd)
 
             mySymbol = New UCSymbol(mObjects.Ext2GraphicID(pPlan), myPlaSymbolSizeScaled * sc, myPlaSymbolSizeScaled * sc, _
                                      PlaSymbolStroke * pSymbScale, "", mySymbName, 0.9, _
@@ -1370,7 +1370,7 @@ Public Class UCHoroskopGrafik
                 Else
                     mylabel.Content = mTierkreis.GradToGMS(myPlanPosOrg Mod 30, False, False, False)
                 End If
-                If myLen < 0 Then mylabel.Content &= "R"
+                If mySpeed < 0 Then mylabel.Content &= "R"
                 mylabel.FontSize = Math.Max(Int(myPlaSymbolSizeScaled * sc * 0.3), 0.2)
                 mylabel.Margin = New Windows.Thickness(X, Y + myPlaSymbolSizeScaled * sc * 0.9, 0, 0)
                 Canvas.Children.Add(mylabel)
@@ -1458,11 +1458,11 @@ Public Class UCHoroskopGrafik
 
         myPlaSymbolSizeScaled = PlaSymbolSize * pSymbScale
 
-        Dim myLen As Double
+        Dim mySpeed As Double
         Dim myAzi As Double
         With pHoroskop.Planets(pPlan)
             myPlanPosOrg = .Length
-            myLen = .Speed
+            mySpeed = .Speed
             myAzi = .Azimut
         End With
         myPlanPos = myPlanPosOrg - _TKStart
@@ -1512,7 +1512,7 @@ Public Class UCHoroskopGrafik
             mySymbName = mObjects.getName(pPlan) & " " & mTexts.Txt(mTexts.eTxt.DiaIn) & " " & _
                          mTierkreis.GradToTKZeichen(myPlanPosOrg) & " " & _
                          mTierkreis.GradToGMS(myPlanPosOrg Mod 30, False, False, False)
-            If myLen < 0 Then mySymbName &= " " & mTexts.Txt(mTexts.eTxt.TxRetrograd)
+            If mySpeed < 0 Then mySymbName &= " " & mTexts.Txt(mTexts.eTxt.TxRetrograd)
 
 
             mySymbol = New UCSymbol(mObjects.Ext2GraphicID(pPlan), myPlaSymbolSizeScaled * sc, _
@@ -1535,7 +1535,7 @@ Public Class UCHoroskopGrafik
                 Else
                     mylabel.Content = mTierkreis.GradToGMS(myPlanPosOrg Mod 30, False, False, False)
                 End If
-                If myLen < 0 Then mylabel.Content &= "R"
+                If mySpeed < 0 Then mylabel.Content &= "R"
                 mylabel.FontSize = Math.Max(Int(myPlaSymbolSizeScaled * sc * 0.3), 0.2)
                 mylabel.Margin = New Windows.Thickness(X, Y + myPlaSymbolSizeScaled * sc * 0.9, 0, 0)
                 Canvas.Children.Add(mylabel)
