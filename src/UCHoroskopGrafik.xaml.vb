@@ -1319,7 +1319,7 @@ Public Class UCHoroskopGrafik
                 X = CenterX - myRadius * Math.Cos((myPlanPos + myVariation) * _DegRad) * sc
                 Y = CenterY + myRadius * Math.Sin((myPlanPos + myVariation) * _DegRad) * sc
 
-                myPlanFound = SymbolHittest2(pHoroskop, pPlan, X, Y, PlaSymbolSize * pSymbScale)
+                myPlanFound = SymbolPlaceIsFree(pHoroskop, pPlan, X, Y, PlaSymbolSize * pSymbScale)
                 If Not myPlanFound Then myRadius -= PlaSymbolSize * pSymbScale / 4
             Loop
             If Not myPlanFound Then
@@ -1447,7 +1447,7 @@ Public Class UCHoroskopGrafik
         Dim myVariation As Single
         Dim myRadius As Single
         Dim myPlanFound As Boolean = False
-        Dim myMutualShifter As Boolean = False
+        Dim myOutsideCanvas As Boolean = False
         Dim myPdR As Single
         Dim myPlaSymbolSizeScaled As Single
         Dim X, Y As Single
@@ -1476,8 +1476,8 @@ Public Class UCHoroskopGrafik
             If GradeEinzeichnen = True Then
                 myRadius = myRadius + ((myRadius - ZoCircle1) / 2)
             End If
-            myMutualShifter = False
-            Do While Not myPlanFound And Not myMutualShifter
+            myOutsideCanvas = False
+            Do While Not myPlanFound And Not myOutsideCanvas
                 X = CenterX - myRadius * Math.Cos((myPlanPos + myVariation) * _DegRad) * sc
                 Y = CenterY + myRadius * Math.Sin((myPlanPos + myVariation) * _DegRad) * sc
                 myPdR = myPlaSymbolSizeScaled * sc 'Grösse des Planetensymbols
@@ -1486,12 +1486,12 @@ Public Class UCHoroskopGrafik
                 ' next offset is tried.
                 If X < myPdR / 2 Or X > (Canvas.Width - myPdR / 2) _
                     Or Y < myPdR / 2 Or Y > (Canvas.Height - myPdR / 2) Then
-                    myMutualShifter = True
+                    myOutsideCanvas = True
                 Else
-                    myPlanFound = SymbolHittest2(pHoroskop, pPlan, X, Y, PlaSymbolSize * pSymbScale)
+                    myPlanFound = SymbolPlaceIsFree(pHoroskop, pPlan, X, Y, PlaSymbolSize * pSymbScale)
                 End If
 
-                If Not myPlanFound And Not myMutualShifter Then myRadius += PlaSymbolSize * pSymbScale / 4
+                If Not myPlanFound And Not myOutsideCanvas Then myRadius += PlaSymbolSize * pSymbScale / 4
             Loop
             If Not myPlanFound Then
                 If myVariation > 0 Then
@@ -1601,31 +1601,30 @@ Public Class UCHoroskopGrafik
     ''' order, and each avoids only those placed before it. Symbols of another horoscope (the other
     ''' ring) never block. pSymbSize is in sc units, hence the * sc below.
     ''' </summary>
-    Private Function SymbolHittest2(ByVal pHoroskop As clHoroskop, ByVal pPlanet As Integer, ByVal CX As Single, ByVal CY As Single, ByVal pSymbSize As Single) As Boolean
+    Private Function SymbolPlaceIsFree(ByVal pHoroskop As clHoroskop, ByVal pPlanet As Integer, ByVal CX As Single, ByVal CY As Single, ByVal pSymbSize As Single) As Boolean
         'Return True, wenn kein bereits gezeichnetes Planetensymbol den übergebenen Symbol-Kreis überschneidet
-        Dim x1, y1, r1 As Single
-        Dim x, r As Single
+        Dim otherHeight, otherCenterX, otherWidth As Single
+        Dim otherCenterY, distance As Single
         'Treffer mit schon vorhandenen Planetensymbolen überprüfen
         For i7 As Integer = 1 To pPlanet - 1
             If mPlaneten.IsActive(i7) And pHoroskop.Planets(i7).Length >= 0 And Not (pHoroskop.Planets(i7).SymbObject Is Nothing) Then
 
-                r1 = pHoroskop.Planets(i7).SymbObject.Width
-                x1 = pHoroskop.Planets(i7).SymbObject.Height
+                otherWidth = pHoroskop.Planets(i7).SymbObject.Width
+                otherHeight = pHoroskop.Planets(i7).SymbObject.Height
                 ' With degree labels, the occupied area of an existing symbol grows by 25 percent
                 ' in height and 15 percent in width.
                 If GradeEinzeichnen Then 'Wenn Grade eingezeichnet werden, dann grössere Fläche
-                    x1 = x1 * 1.25
-                    r1 = r1 * 1.15
+                    otherHeight = otherHeight * 1.25
+                    otherWidth = otherWidth * 1.15
                 End If
-                ' Centre of the existing symbol is its Margin (top-left) plus half its size; r1
-                ' holds the width and x1 the height.
-                y1 = pHoroskop.Planets(i7).SymbObject.Margin.Left + r1 / 2
-                x = pHoroskop.Planets(i7).SymbObject.Margin.Top + x1 / 2
-                r = Math.Sqrt(((y1 - CX) ^ 2) + ((x - CY) ^ 2))
+                ' Centre of the existing symbol is its Margin (top-left) plus half its size.
+                otherCenterX = pHoroskop.Planets(i7).SymbObject.Margin.Left + otherWidth / 2
+                otherCenterY = pHoroskop.Planets(i7).SymbObject.Margin.Top + otherHeight / 2
+                distance = Math.Sqrt(((otherCenterX - CX) ^ 2) + ((otherCenterY - CY) ^ 2))
                 ' A hit is a centre distance below the sum of both half-sizes. Example: an
                 ' existing symbol 20 px high and a candidate of 5 units at sc 4 (20 px) need at
                 ' least 20 px between centres.
-                If r < x1 / 2 + (pSymbSize * sc / 2) Then
+                If distance < otherHeight / 2 + (pSymbSize * sc / 2) Then
                     Exit Function
                 End If
                 If GradeEinzeichnen Then
@@ -1645,8 +1644,8 @@ Public Class UCHoroskopGrafik
                     ' pSymbSize below the candidate centre, against the existing symbol.
                     py = CY + pSymbSize
                     'Testen, ob ein Punkt mit einem Grad-Label verschnitten wird
-                    If Math.Sqrt(((y1 - px) ^ 2) + ((x - py) ^ 2)) < x1 / 2 + (pSymbSize * sc / 2) OrElse _
-                       Math.Sqrt(((y1 - px2) ^ 2) + ((x - py) ^ 2)) < x1 / 2 + (pSymbSize * sc / 2) Then
+                    If Math.Sqrt(((otherCenterX - px) ^ 2) + ((otherCenterY - py) ^ 2)) < otherHeight / 2 + (pSymbSize * sc / 2) OrElse _
+                       Math.Sqrt(((otherCenterX - px2) ^ 2) + ((otherCenterY - py) ^ 2)) < otherHeight / 2 + (pSymbSize * sc / 2) Then
                         Exit Function
                     End If
                 End If
@@ -1654,7 +1653,7 @@ Public Class UCHoroskopGrafik
         Next
         ' Reached only when no earlier symbol collided; every Exit Function above returns the
         ' default False.
-        SymbolHittest2 = True
+        SymbolPlaceIsFree = True
 
     End Function
 
