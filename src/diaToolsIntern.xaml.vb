@@ -235,10 +235,9 @@ Public Class diaToolsIntern
 
 
         Dim hor As New clHoroskop(clHoroskop.eHoroskopType.Radix)
-        Dim ppolaer As Double
-        Dim pl_azi As Double
-        Dim dist As Double
-        Dim disttemp As Double
+        Dim planetLength As Double
+        Dim planetDistance As Double
+        Dim distmin As Double
         Dim distmax As Double
         Dim jdtemp As Double
         Dim jdmin As Double
@@ -256,7 +255,7 @@ Public Class diaToolsIntern
 
             ' Reset for each planet. The large start value makes the first sample always become
             ' the minimum, and zero lets the first positive sample become the maximum.
-            dist = 9999999999
+            distmin = 9999999999
             distmax = 0
 
             mytime.Year = 1000
@@ -268,17 +267,17 @@ Public Class diaToolsIntern
             ' so each date found is only accurate to within 5 days.
             For jdtemp = mytime.JD To mytime.JD + 365.0 * 1000 Step 5
 
-                CalculateOnePlanet(pl_no, jdtemp, hor, ppolaer, pl_azi)
+                CalculateOnePlanet(pl_no, jdtemp, hor, planetLength, planetDistance)
 
-                ' The value compared is the one CalculateOnePlanet returns in pl_azi. A tie keeps
+                ' The value compared is the one CalculateOnePlanet returns in planetDistance. A tie keeps
                 ' the earlier date because the comparisons are strict.
-                If pl_azi < dist Then
-                    dist = pl_azi
+                If planetDistance < distmin Then
+                    distmin = planetDistance
                     jdmin = jdtemp
                 End If
 
-                If pl_azi > distmax Then
-                    distmax = pl_azi
+                If planetDistance > distmax Then
+                    distmax = planetDistance
                     jdmax = jdtemp
                 End If
 
@@ -288,7 +287,7 @@ Public Class diaToolsIntern
             ' dates for output.
             mytime.JD = jdmin
             mytime.CalcCaldat()
-            TxtOutput.Text = TxtOutput.Text & pl_no.ToString & ": " & mytime.StrDate(True, False) & "; " & Format(dist, "0.0000")
+            TxtOutput.Text = TxtOutput.Text & pl_no.ToString & ": " & mytime.StrDate(True, False) & "; " & Format(distmin, "0.0000")
 
             mytime.JD = jdmax
             mytime.CalcCaldat()
