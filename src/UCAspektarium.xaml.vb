@@ -313,12 +313,12 @@ Partial Public Class UCAspektarium
             Exit Sub
         End If
 
-        Dim _Loop As Integer = pPlanetId 'refPlanetID1
-        Dim _Loop2 As Integer = pPlanetId 'refPlanetID2
-        ' For these types _Loop is 0, which never matches a column since _x starts at 1, so only
+        Dim refPlanetID1 As Integer = pPlanetId
+        Dim refPlanetID2 As Integer = pPlanetId
+        ' For these types refPlanetID1 is 0, which never matches a column since _x starts at 1, so only
         ' the left-column symbol and its row are highlighted.
         If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Direktion Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Progression Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
-            _Loop = 0
+            refPlanetID1 = 0
         End If
         ' IDs above 100 come from top-row symbols of two-chart grids. Solar, Lunar, Synastrie and
         ' Transit leave them unhighlighted. Other types strip the offset and match only the left
@@ -327,14 +327,14 @@ Partial Public Class UCAspektarium
             If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Solar Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Lunar Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Transit Then
                 Exit Sub
             Else
-                _Loop = 0
-                _Loop2 = pPlanetId - 100
+                refPlanetID1 = 0
+                refPlanetID2 = pPlanetId - 100
                 pPlanetId = pPlanetId - 100
             End If
         End If
         Dim _SymObject1, _SymObject2 As UCSymbol
-        If _Loop > 0 Then
-            _SymObject1 = _Horoskop.Planets(_Loop).SymbObjectAspektarium1
+        If refPlanetID1 > 0 Then
+            _SymObject1 = _Horoskop.Planets(refPlanetID1).SymbObjectAspektarium1
             If _SymObject1 IsNot Nothing Then
                 _SymObject1.Highlight(pHighlightOn)
             End If
@@ -351,7 +351,7 @@ Partial Public Class UCAspektarium
                 If _Horoskop.Aspects(_x, _y, 0).AspektariumObject IsNot Nothing Then
                     ' In single-chart grids both values equal the planet ID, so its whole row and
                     ' column light up. Only layer 0 is searched.
-                    If (_Loop = _x) Or (_Loop2 = _y) Then
+                    If (refPlanetID1 = _x) Or (refPlanetID2 = _y) Then
                         _Horoskop.Aspects(_x, _y, 0).AspektariumObject.Highlight(pHighlightOn)
                     End If
                 End If

@@ -185,7 +185,7 @@ Public Class UCTimePeriod
   'Jahr- Monat- Wochen- und Tagbloecke  
   Private Sub DrawHeader()
     '======================
-    Dim PeriodToturDays As Single
+    Dim PixelsPerDay As Single
     Dim NoBoxes As Single
     Dim SkalaPath As New Path 'Path für die einzelnen Blöcke
 
@@ -228,7 +228,7 @@ Public Class UCTimePeriod
 
     '=> Hier Tage pro Pixel statt Pixel pro Tag ausnutzen 
 
-    PeriodToturDays = _NettoDrawLength / _Periode
+    PixelsPerDay = _NettoDrawLength / _Periode
 
     ' The list is rebuilt on every header draw. Only the scale calls given pVertikalSkala = True
     ' add grid lines to it.
@@ -236,7 +236,7 @@ Public Class UCTimePeriod
 
     ' The branches go from most to fewest pixels per day. Every branch except the last draws a
     ' year row and a month row above a day or week row.
-    If PeriodToturDays >= 480 Then
+    If PixelsPerDay >= 480 Then
       CanvasHeader.Height = 3 * _HeaderBoxHeight
       For i As Integer = 0 To 2 'Zusammengesetzt 3 Boxen (15 Höhe | 2 Linien ) 
         SkalaPath = DrawHeaderBox(_NettoDrawLength - 2, _HeaderBoxHeight, False)
@@ -272,7 +272,7 @@ Public Class UCTimePeriod
         SkalaPath.Fill = Brushes.LightGray
         CanvasHeader.Children.Insert(0, SkalaPath)
       Next i
-    ElseIf PeriodToturDays >= 20 Then
+    ElseIf PixelsPerDay >= 20 Then
       CanvasHeader.Height = 3 * _HeaderBoxHeight
       For i As Integer = 0 To 2 'Zusammengesetzt 3 Boxen ( 15 Höhe | 2 Linien ) 
         SkalaPath = DrawHeaderBox(_NettoDrawLength - 2, _HeaderBoxHeight, False)
@@ -301,7 +301,7 @@ Public Class UCTimePeriod
       End If
       DrawHeaderScalaDay()
 
-    ElseIf PeriodToturDays >= (20 / 7) Then
+    ElseIf PixelsPerDay >= (20 / 7) Then
       CanvasHeader.Height = 3 * _HeaderBoxHeight
 
       For i As Integer = 0 To 2 'Zusammengesetzt 3 Boxen ( 15 Höhe | 2 Linien ) 
@@ -331,7 +331,7 @@ Public Class UCTimePeriod
       End If
       DrawHeaderScalaWeek()
 
-    ElseIf PeriodToturDays >= (2 / 3) Then
+    ElseIf PixelsPerDay >= (2 / 3) Then
       CanvasHeader.Height = 2 * _HeaderBoxHeight
       For i As Integer = 0 To 1 'Zusammengesetzt 2 Boxen ( 15 Höhe | 2 Linien ) 
         SkalaPath = DrawHeaderBox(_NettoDrawLength - 2, _HeaderBoxHeight, False)
@@ -354,7 +354,7 @@ Public Class UCTimePeriod
       End If
       DrawHeaderScalaMonth()
 
-    ElseIf PeriodToturDays >= 0.0821917808219178 Then
+    ElseIf PixelsPerDay >= 0.0821917808219178 Then
       CanvasHeader.Height = 1 * _HeaderBoxHeight 'Height = 15   
       SkalaPath = DrawHeaderBox(_NettoDrawLength - 2, _HeaderBoxHeight, False)
       SkalaPath.Margin = New Thickness(20.5, 0.5, 0, 0)
@@ -371,19 +371,19 @@ Public Class UCTimePeriod
 
     ' Zoom minus is disabled below this density and zoom plus above 240 px per day. Each click
     ' changes the period by a factor of 1.5.
-    If PeriodToturDays < 0.1643835616438356 Then
+    If PixelsPerDay < 0.1643835616438356 Then
       comZoomMinus.IsEnabled = False
     Else
       comZoomMinus.IsEnabled = True
     End If
-    If PeriodToturDays > 240 Then
+    If PixelsPerDay > 240 Then
       comZoomPlus.IsEnabled = False
     Else
       comZoomPlus.IsEnabled = True
     End If
     'Zoom
     '=============
-    If _Horoskop.HoroskopType = clhoroskop.eHoroskopType.SternenUhrZeitraum And PeriodToturDays < 0.0821917808219178 Then
+    If _Horoskop.HoroskopType = clhoroskop.eHoroskopType.SternenUhrZeitraum And PixelsPerDay < 0.0821917808219178 Then
       comZoomPlus.IsEnabled = False
     End If
 
@@ -503,7 +503,7 @@ Public Class UCTimePeriod
   Private Sub DrawHeaderScalaMonth(Optional ByVal pVertikalSkala As Boolean = False)
     '============================================================================= 
 
-    Dim PeriodToturDays As Single
+    Dim PixelsPerDay As Single
     Dim SkalaPath As New Path
     Dim SkalaMonth As Double
     Dim ActMonth As Integer
@@ -520,12 +520,12 @@ Public Class UCTimePeriod
       _DateTime.CalcCaldat()
       If ActMonth <> _DateTime.Month Then
         ' x of the month boundary, which is found to within 6 hours.
-        PeriodToturDays = (SkalaMonth - _PeriodeStart) * _NettoDrawLength / _Periode
-        SkalaPath = DrawHeaderBox(PeriodToturDays - StartPos, _HeaderBoxHeight, True)
+        PixelsPerDay = (SkalaMonth - _PeriodeStart) * _NettoDrawLength / _Periode
+        SkalaPath = DrawHeaderBox(PixelsPerDay - StartPos, _HeaderBoxHeight, True)
         SkalaPath.Margin = New Thickness(StartPos + 20, _HeaderBoxHeight, 0, 0)
         CanvasHeader.Children.Add(SkalaPath)
-        If PeriodToturDays - StartPos > 10 Then
-          If PeriodToturDays - StartPos > 60 Then
+        If PixelsPerDay - StartPos > 10 Then
+          If PixelsPerDay - StartPos > 60 Then
             ShowMonthAbbreviation = False
           Else
             ShowMonthAbbreviation = True
@@ -539,7 +539,7 @@ Public Class UCTimePeriod
           CanvasHeader.Children.Add(tmpLable)
         End If
         ' Truncation followed by .5 keeps every box edge on a pixel centre.
-        StartPos = Int(PeriodToturDays) + 0.5
+        StartPos = Int(PixelsPerDay) + 0.5
         ActMonth = _DateTime.Month
         If SkalaMonth > _PeriodeStart And pVertikalSkala Then
           VertikalScalaList.Add(StartPos + 2 + 20)
@@ -571,7 +571,7 @@ Public Class UCTimePeriod
   Private Sub DrawHeaderScalaWeek(Optional ByVal pVertikalSkala As Boolean = False)
     '============================================================================= 
 
-    Dim PeriodToturDays As Single
+    Dim PixelsPerDay As Single
     Dim SkalaPath As New Path
     Dim SkalaWeek As Double
     Dim ActDayOfWeek As DayOfWeek
@@ -592,18 +592,18 @@ Public Class UCTimePeriod
       _DateTime.JD = SkalaWeek
       _DateTime.CalcCaldat()
       If ActDayOfWeek = DayOfWeek.Sunday And _DateTime.DayOfWeek = DayOfWeek.Monday Then
-        PeriodToturDays = (SkalaWeek - _PeriodeStart) * _NettoDrawLength / _Periode
-        SkalaPath = DrawHeaderBox(PeriodToturDays - StartPos, _HeaderBoxHeight, True)
+        PixelsPerDay = (SkalaWeek - _PeriodeStart) * _NettoDrawLength / _Periode
+        SkalaPath = DrawHeaderBox(PixelsPerDay - StartPos, _HeaderBoxHeight, True)
         SkalaPath.Margin = New Thickness(StartPos + 20, _HeaderBoxHeight * 2, 0, 0)
         CanvasHeader.Children.Add(SkalaPath)
-        If PeriodToturDays - StartPos > 15 Then
+        If PixelsPerDay - StartPos > 15 Then
           Dim tmpLable As New Label
           tmpLable.Foreground = Brushes.Black
           tmpLable.Content = CStr(ActDay)
           tmpLable.Margin = New Thickness(StartPos + 2 + 20, _HeaderBoxHeight * 2 - 4, 0, 0)
           CanvasHeader.Children.Add(tmpLable)
         End If
-        StartPos = Int(PeriodToturDays) + 0.5
+        StartPos = Int(PixelsPerDay) + 0.5
         ActDay = _DateTime.Day
         If SkalaWeek > _PeriodeStart + 0.5 And pVertikalSkala Then
           VertikalScalaList.Add(StartPos + 2 + 20)
@@ -630,7 +630,7 @@ Public Class UCTimePeriod
   End Sub
   Private Sub DrawHeaderScalaDay(Optional ByVal pVertikalSkala As Boolean = False)
     '============================================================================
-    Dim PeriodToturDays As Single
+    Dim PixelsPerDay As Single
     Dim SkalaPath As New Path
     Dim SkaDay As Double
     Dim ActDay As Integer
@@ -647,11 +647,11 @@ Public Class UCTimePeriod
       _DateTime.JD = SkaDay
       _DateTime.CalcCaldat()
       If ActDay <> _DateTime.Day Then
-        PeriodToturDays = (SkaDay - _PeriodeStart) * _NettoDrawLength / _Periode
-        SkalaPath = DrawHeaderBox(PeriodToturDays - StartPos, _HeaderBoxHeight, True)
+        PixelsPerDay = (SkaDay - _PeriodeStart) * _NettoDrawLength / _Periode
+        SkalaPath = DrawHeaderBox(PixelsPerDay - StartPos, _HeaderBoxHeight, True)
         SkalaPath.Margin = New Thickness(StartPos + 20, _HeaderBoxHeight * 2, 0, 0)
         CanvasHeader.Children.Add(SkalaPath)
-        If PeriodToturDays - StartPos > 15 Then
+        If PixelsPerDay - StartPos > 15 Then
           Dim tmpLable As New Label
           tmpLable.Foreground = Brushes.Black
           If _DateTime.DayOfWeek = DayOfWeek.Monday Then
@@ -661,7 +661,7 @@ Public Class UCTimePeriod
           tmpLable.Margin = New Thickness(StartPos + 2 + 20, _HeaderBoxHeight * 2 - 4, 0, 0)
           CanvasHeader.Children.Add(tmpLable)
         End If
-        StartPos = Int(PeriodToturDays) + 0.5
+        StartPos = Int(PixelsPerDay) + 0.5
         If SkaDay > _PeriodeStart + (1 / 4) And pVertikalSkala Then
           VertikalScalaList.Add(StartPos + 2 + 20)
         End If

@@ -501,26 +501,26 @@ Module mParameter
     Public Sub ParameterHorWrite(ByVal pParameterType As eParameterType, ByVal pForID As Integer, ByVal pForIDIndex As Integer, ByVal pParameterID As eParameterID, ByVal pValueBoolean As Boolean, pFlush As Boolean)
         If Not Initialize() Then Exit Sub
 
-        Dim TempBoolean As Integer = 0
+        Dim valueInteger As Integer = 0
         Dim StrWhere As String
 
         If pValueBoolean Then
-            TempBoolean = 1
+            valueInteger = 1
         Else
-            TempBoolean = 0
+            valueInteger = 0
         End If
         StrWhere = "ParameterType=" & CInt(pParameterType).ToString & " AND ParameterID=" & CInt(pParameterID).ToString & " AND ForID=" & pForID.ToString & " AND ForIndex=" & pForIDIndex.ToString
         Dim dr As DataRow() = DT.Select(StrWhere, "")
         If dr.Count <= 0 Then
             ' new row
             Logfile(_Module, "new Boolean parameter ID: " & pParameterID.ToString & "; value: " & pValueBoolean.ToString)
-            DT.Rows.Add(pParameterType, pParameterID, pForID, pForIDIndex, TempBoolean, 0.0, "")
+            DT.Rows.Add(pParameterType, pParameterID, pForID, pForIDIndex, valueInteger, 0.0, "")
         Else
             dr(0)("ParameterType") = pParameterType
             dr(0)("ParameterID") = pParameterID
             dr(0)("ForID") = pForID
             dr(0)("ForIndex") = pForIDIndex
-            dr(0)("ValueInteger") = TempBoolean
+            dr(0)("ValueInteger") = valueInteger
             dr(0)("ValueDouble") = 0.0
             dr(0)("ValueString") = ""
         End If
