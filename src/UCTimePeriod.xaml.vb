@@ -630,7 +630,7 @@ Public Class UCTimePeriod
   End Sub
   Private Sub DrawHeaderScalaDay(Optional ByVal pVertikalSkala As Boolean = False)
     '============================================================================
-    Dim PixelsPerDay As Single
+    Dim DayEndPos As Single
     Dim SkalaPath As New Path
     Dim SkaDay As Double
     Dim ActDay As Integer
@@ -647,11 +647,11 @@ Public Class UCTimePeriod
       _DateTime.JD = SkaDay
       _DateTime.CalcCaldat()
       If ActDay <> _DateTime.Day Then
-        PixelsPerDay = (SkaDay - _PeriodeStart) * _NettoDrawLength / _Periode
-        SkalaPath = DrawHeaderBox(PixelsPerDay - StartPos, _HeaderBoxHeight, True)
+        DayEndPos = (SkaDay - _PeriodeStart) * _NettoDrawLength / _Periode
+        SkalaPath = DrawHeaderBox(DayEndPos - StartPos, _HeaderBoxHeight, True)
         SkalaPath.Margin = New Thickness(StartPos + 20, _HeaderBoxHeight * 2, 0, 0)
         CanvasHeader.Children.Add(SkalaPath)
-        If PixelsPerDay - StartPos > 15 Then
+        If DayEndPos - StartPos > 15 Then
           Dim tmpLable As New Label
           tmpLable.Foreground = Brushes.Black
           If _DateTime.DayOfWeek = DayOfWeek.Monday Then
@@ -661,7 +661,7 @@ Public Class UCTimePeriod
           tmpLable.Margin = New Thickness(StartPos + 2 + 20, _HeaderBoxHeight * 2 - 4, 0, 0)
           CanvasHeader.Children.Add(tmpLable)
         End If
-        StartPos = Int(PixelsPerDay) + 0.5
+        StartPos = Int(DayEndPos) + 0.5
         If SkaDay > _PeriodeStart + (1 / 4) And pVertikalSkala Then
           VertikalScalaList.Add(StartPos + 2 + 20)
         End If
