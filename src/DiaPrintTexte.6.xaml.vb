@@ -39,8 +39,8 @@ Partial Public Class DiaPrintTexte
 
     Dim pTx As String
     Dim pRTBox As New RichTextBox
-    Dim pTextHeigth As Single
-    Dim pTextHeight2 As Single
+    Dim pMaxTextHeight As Single
+    Dim pTextHeight As Single
     Dim pMinHeight As Single = 300
     ' Side columns share what is left beside the 300-wide middle. For example, a printable width
     ' of 700 gives (700 - 300) / 2 - 20 = 180 per side column, beside the fixed 320 middle column.
@@ -49,15 +49,15 @@ Partial Public Class DiaPrintTexte
     ' 1. Teil -------------------------------------------------------------------------
     pTx = "<FlowDocument><Paragraph TextAlignment=""Center""><Span FontSize=""18"">" & Txt(eTxt.ChartData) & "</Span></Paragraph>"
     _ActY += 20
-    pTextHeigth = _PrintableHeight
+    pMaxTextHeight = _PrintableHeight
     pTx = mRTFManipulate.CharEncode(pTx)
     pRTBox = New RichTextBox
-    pTextHeight2 = FillDocumentInTextbox(pRTBox, pTx, _PrintableWidth, pTextHeigth)
+    pTextHeight = FillDocumentInTextbox(pRTBox, pTx, _PrintableWidth, pMaxTextHeight)
     pRTBox.Margin = New Thickness(ZoPrintBorderLeft * sc(), _ActY, 0, 0)
     pRTBox.BorderThickness = New Thickness(0)
     _PageHoroskop.Children.Add(pRTBox)
 
-    _ActY += pTextHeight2 + 15
+    _ActY += pTextHeight + 15
 
     pTx = "<FlowDocument>"
     pTx = pTx & "<Table><Table.Columns> " &
@@ -164,12 +164,12 @@ Partial Public Class DiaPrintTexte
     pTx = pTx & "</FlowDocument>"
     pTx = mRTFManipulate.CharEncode(pTx)
     pRTBox = New RichTextBox
-    pTextHeight2 = FillDocumentInTextbox(pRTBox, pTx, _PrintableWidth, pTextHeigth)
+    pTextHeight = FillDocumentInTextbox(pRTBox, pTx, _PrintableWidth, pMaxTextHeight)
     pRTBox.Margin = New Thickness(ZoPrintBorderLeft * sc(), _ActY, 0, 0)
     pRTBox.BorderThickness = New Thickness(0)
     _PageHoroskop.Children.Add(pRTBox)
 
-    _ActY += pTextHeight2 + 40
+    _ActY += pTextHeight + 40
 
     ' The house system is taken from chart A only.
     pTx = "<FlowDocument><Paragraph>" & Txt(eTxt.DiaHouses) & ": " & houseSystemName(pHoroskopA.HouseSystem)
@@ -179,15 +179,15 @@ Partial Public Class DiaPrintTexte
       pTx = pTx & "<LineBreak/>" & Txt(eTxt.DiaSiderisch) & " " & STxt(eTxt.ArrZodiacType, pHoroskopA.Zodiac)
     End If
     pTx = pTx & "</Paragraph></FlowDocument>"
-    pTextHeigth = _PrintableHeight
+    pMaxTextHeight = _PrintableHeight
     pTx = mRTFManipulate.CharEncode(pTx)
     pRTBox = New RichTextBox
-    pTextHeight2 = FillDocumentInTextbox(pRTBox, pTx, _PrintableWidth, pTextHeigth)
+    pTextHeight = FillDocumentInTextbox(pRTBox, pTx, _PrintableWidth, pMaxTextHeight)
     pRTBox.Margin = New Thickness(ZoPrintBorderLeft * sc(), _ActY, 0, 0)
     pRTBox.BorderThickness = New Thickness(0)
     _PageHoroskop.Children.Add(pRTBox)
 
-    _ActY += pTextHeight2 + 30
+    _ActY += pTextHeight + 30
 
     ' Planet tables sit left and right of the centred aspectarium. For width 700: the left table
     ' starts at the border and is 190 wide, the aspectarium covers 200..500, and the right table

@@ -490,27 +490,27 @@ Public Class UCDBPanel
         While Changed
             Changed = False
             For Index As Integer = 0 To PersItemLocalList.Count - 2
-                Dim PersonasGang As DBHoroskopPersonItem = PersItemLocalList(Index)
-                Dim PersonasNaechster As DBHoroskopPersonItem = PersItemLocalList(Index + 1)
+                Dim currentPerson As DBHoroskopPersonItem = PersItemLocalList(Index)
+                Dim nextPerson As DBHoroskopPersonItem = PersItemLocalList(Index + 1)
                 Dim ChangeIt As Boolean = False
 
                 Select Case _SortOption
                 Case eSortOption.FirstName
                     ' String.Compare is culture-sensitive and places Nothing before any text.
-                    If String.Compare(PersonasGang.FirstName, PersonasNaechster.FirstName) > 0 Then ChangeIt = True
+                    If String.Compare(currentPerson.FirstName, nextPerson.FirstName) > 0 Then ChangeIt = True
                 Case eSortOption.LastName
-                    If String.Compare(PersonasGang.LastName, PersonasNaechster.LastName) > 0 Then ChangeIt = True
+                    If String.Compare(currentPerson.LastName, nextPerson.LastName) > 0 Then ChangeIt = True
                 Case eSortOption.HoroskopType
-                    If PersonasGang.HoroscopeType > PersonasNaechster.HoroscopeType Then ChangeIt = True
+                    If currentPerson.HoroscopeType > nextPerson.HoroscopeType Then ChangeIt = True
                 Case eSortOption.Lastused
                     ' Last-used sorts in descending order, so the most recently used chart comes
                     ' first.
-                    If (PersonasGang.LastUsed < PersonasNaechster.LastUsed) Then ChangeIt = True
+                    If (currentPerson.LastUsed < nextPerson.LastUsed) Then ChangeIt = True
                 End Select
 
                 If ChangeIt Then
-                    PersItemLocalList.Item(Index) = PersonasNaechster
-                    PersItemLocalList.Item(Index + 1) = PersonasGang
+                    PersItemLocalList.Item(Index) = nextPerson
+                    PersItemLocalList.Item(Index + 1) = currentPerson
                     Changed = True
                 End If
             Next Index

@@ -301,10 +301,10 @@ Module mAspekte
       Dim Delim As String = vbTab
 
       Try
-         Using foxFile As New StreamWriter(Filename, False, System.Text.Encoding.UTF8)
+         Using FileWriter As New StreamWriter(Filename, False, System.Text.Encoding.UTF8)
 
          ' Of this header, only the sixth field is read back, as the version.
-         foxFile.WriteLine("HoroscopType" & Delim & "AspectID" & Delim & "isActive" & Delim & "isActiveZodiac" & Delim & "OrbisPercent" & Delim & version.ToString)
+         FileWriter.WriteLine("HoroscopType" & Delim & "AspectID" & Delim & "isActive" & Delim & "isActiveZodiac" & Delim & "OrbisPercent" & Delim & version.ToString)
 
          ' Types 1..20 are written, the same range the reader accepts.
          For HoroskopType As Integer = 1 To 20
@@ -330,7 +330,7 @@ Module mAspekte
                   Outline &= "0" & Delim
                End If
                Outline &= AspektOrbis.ToString
-               foxFile.WriteLine(Outline)
+               FileWriter.WriteLine(Outline)
             Next
          Next
          End Using
