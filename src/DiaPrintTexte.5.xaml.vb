@@ -386,7 +386,7 @@ Partial Public Class DiaPrintTexte
 
         ' Each side column is (_PrintableWidth - 300) / 2 - 10 wide, e.g. printable width 700
         ' gives 190. The planet table goes in the left column.
-        DrawPlanetenDaten2(mGrafikConf.ZoPrintBorderLeft * sc, (_PrintableWidth - TabellenWidth) / 2 - 10, TabellenWidth, _Horoskop)
+        DrawPlanetenDaten(mGrafikConf.ZoPrintBorderLeft * sc, (_PrintableWidth - TabellenWidth) / 2 - 10, TabellenWidth, _Horoskop)
 
         Dim UCAsp As New UCAspektarium(_Horoskop, TabellenWidth, TabellenWidth, True)
 

@@ -192,8 +192,8 @@ Partial Public Class DiaPrintTexte
     ' Planet tables sit left and right of the centred aspectarium. For width 700: the left table
     ' starts at the border and is 190 wide, the aspectarium covers 200..500, and the right table
     ' starts at 510 and is 190 wide.
-    DrawPlanetenDaten2(ZoPrintBorderLeft * sc(), (_PrintableWidth - pMinHeight) / 2 - 10, pMinHeight, pHoroskopA)
-    DrawPlanetenDaten2((_PrintableWidth + pMinHeight) / 2 + 10 + ZoPrintBorderLeft * sc(), (_PrintableWidth - pMinHeight) / 2 - 10, pMinHeight, pHoroskopB)
+    DrawPlanetenDaten(ZoPrintBorderLeft * sc(), (_PrintableWidth - pMinHeight) / 2 - 10, pMinHeight, pHoroskopA)
+    DrawPlanetenDaten((_PrintableWidth + pMinHeight) / 2 + 10 + ZoPrintBorderLeft * sc(), (_PrintableWidth - pMinHeight) / 2 - 10, pMinHeight, pHoroskopB)
 
     ' The aspectarium is built from the main chart, not from A or B, and is square at 300.
     Dim pAspektarium = New UCAspektarium(_Horoskop, pMinHeight, pMinHeight, True)

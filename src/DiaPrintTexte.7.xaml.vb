@@ -418,11 +418,11 @@ Partial Public Class DiaPrintTexte
     ''' <param name="pWidth"></param>
     ''' <param name="pHeight"></param>
     ''' <param name="pHoroskop"></param>
-    Private Sub DrawPlanetenDaten2(pLeft As Single, pWidth As Single, pHeight As Single, pHoroskop As clHoroskop)
+    Private Sub DrawPlanetenDaten(pLeft As Single, pWidth As Single, pHeight As Single, pHoroskop As clHoroskop)
         '
         ' --------------------------------------------------------------------------------------
         '
-        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten2", "----- Start", 2)
+        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten", "----- Start", 2)
         '
         ' --------------------------------------------------------------------------------------
         '
@@ -616,7 +616,7 @@ Partial Public Class DiaPrintTexte
         ' _ActY is only read here; the caller has to move it past the grid.
         rec.Margin = New Thickness(pLeft, _ActY, 0, 0)
         _PageHoroskop.Children.Add(rec)
-        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten2", "------ Exit", 2)
+        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten", "------ Exit", 2)
     End Sub
 
     Private Sub DrawVisitenkarte(pWidth As Single, pHeight As Single, X As Single, Y As Single)

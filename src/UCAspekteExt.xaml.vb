@@ -856,7 +856,7 @@ Public Class UCAspekteExt
 #Region "Events"
 
 
-    Private Sub comClose_Click1(sender As Object, e As System.Windows.RoutedEventArgs) Handles comClose.Click
+    Private Sub comClose_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles comClose.Click
         RaiseEvent Close()
     End Sub
 

@@ -38,7 +38,7 @@ Public Class UCTexte
         _HoroskopType = pHoroskop.HoroskopType
         RenderText(mTexts.Txt(mTexts.eTxt.TextInterpretationInfo))
     End Sub
-    Private Sub comClose_Click1(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles comClose.Click
+    Private Sub comClose_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles comClose.Click
         RaiseEvent Close()
     End Sub
     Friend Sub ShowText(ByVal pPlanetId As Integer)

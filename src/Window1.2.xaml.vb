@@ -6,7 +6,7 @@ Imports System.Windows.Media
 Partial Public Class Window1
     Inherits System.Windows.Window
 
-    Private _AspektatiumHeight = 400 ' hö0e der ganzen Aspektspalte (jeden Eintrag um 12 Aspekte verkleinern
+    Private _AspektariumHeight = 400 ' hö0e der ganzen Aspektspalte (jeden Eintrag um 12 Aspekte verkleinern
     Private _textWindowHeight = 200
     Private _HelpContext As String = "90000"
     Dim DatabaseCleanupPending As Boolean = False

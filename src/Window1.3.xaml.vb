@@ -522,7 +522,7 @@ Partial Public Class Window1
             Exit Sub
         End If
         ' Example: a right grid 700 high and an aspect table 313 high give h = 381.
-        Dim h As Single = RightGrid.ActualHeight - _AspektatiumHeight - 6
+        Dim h As Single = RightGrid.ActualHeight - _AspektariumHeight - 6
         Dim w As Single = MainGrid.ColumnDefinitions(2).MaxWidth
         _MainToolbox = New UCToolbox(myHoroskop, w, h)
         _MainToolbox.HorizontalAlignment = Windows.HorizontalAlignment.Left

@@ -564,10 +564,10 @@ Public Class DiaPrint
         If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.Synastrie Then
             If mGrafikConf.PrnPlanetendaten Then
 
-                DrawPlanetenDaten2(mGrafikConf.ZoPrintBorderLeft * sc(), ((GrafikWidth - _AspWidthHeight) / 2) - 10, _AspWidthHeight, _
+                DrawPlanetenDaten(mGrafikConf.ZoPrintBorderLeft * sc(), ((GrafikWidth - _AspWidthHeight) / 2) - 10, _AspWidthHeight, _
                                   _Horoskop.RefHoroskopList(0).RefHoroskop)
 
-                DrawPlanetenDaten2(((GrafikWidth + _AspWidthHeight) / 2) + 10 + mGrafikConf.ZoPrintBorderLeft * sc(), ((GrafikWidth - _AspWidthHeight) / 2) - 10, _AspWidthHeight, _
+                DrawPlanetenDaten(((GrafikWidth + _AspWidthHeight) / 2) + 10 + mGrafikConf.ZoPrintBorderLeft * sc(), ((GrafikWidth - _AspWidthHeight) / 2) - 10, _AspWidthHeight, _
                                  _Horoskop.RefHoroskopList(1).RefHoroskop)
             End If
 
@@ -575,7 +575,7 @@ Public Class DiaPrint
         Else
 
             If mGrafikConf.PrnPlanetendaten Then
-                DrawPlanetenDaten2(mGrafikConf.ZoPrintBorderLeft * sc(), ((GrafikWidth - _AspWidthHeight) / 2) - 10, _AspWidthHeight, _Horoskop)
+                DrawPlanetenDaten(mGrafikConf.ZoPrintBorderLeft * sc(), ((GrafikWidth - _AspWidthHeight) / 2) - 10, _AspWidthHeight, _Horoskop)
             End If
 
             Dim _VisitHeight As Single = 70
@@ -1000,9 +1000,9 @@ Public Class DiaPrint
     ''' <summary>
     ''' The table of planet positions and house cusps beside the aspect grid.
     ''' </summary>
-    Private Sub DrawPlanetenDaten2(pLeft As Single, pWidth As Single, pHeight As Single, pHoroskop As clHoroskop)
+    Private Sub DrawPlanetenDaten(pLeft As Single, pWidth As Single, pHeight As Single, pHoroskop As clHoroskop)
 
-        mDebug.Logfile("DiaPrint/DrawPlanetenDaten2", "----- Start", 2)
+        mDebug.Logfile("DiaPrint/DrawPlanetenDaten", "----- Start", 2)
 
         Dim tb As Label
         Dim tg As Grid
@@ -1216,7 +1216,7 @@ Public Class DiaPrint
 
         _PageHoroskop.Children.Add(tg)
 
-        mDebug.Logfile("DiaPrint/DrawPlanetenDaten2", "------ Exit", 2)
+        mDebug.Logfile("DiaPrint/DrawPlanetenDaten", "------ Exit", 2)
 
     End Sub
 
