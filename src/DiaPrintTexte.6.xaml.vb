@@ -316,7 +316,7 @@ Partial Public Class DiaPrintTexte
         pPc.XmlnsDictionary.Add("x", "http://schemas.microsoft.com/winfx/2006/xaml")
         pDoc = TryCast(System.Windows.Markup.XamlReader.Load(pStream, pPc), FlowDocument)
       Catch ex As Exception
-        mDebug.Logfile("DiaPrintTexte\FillDocumentInTextbox", "Exception in AXML parse: " & ex.Message, 1)
+        mDebug.Logfile("DiaPrintTexte\FillDocumentInTextbox", "Exception in XAML parse: " & ex.Message, 1)
         MessageBox.Show("DiaPrintTexte\FillDocumentInTextbox: " & ex.Message)
         Return 0
       End Try

@@ -304,44 +304,44 @@ Module mRTFManipulate
         End If
     End Function
 
-    Friend Function trimRTF(pStrTRF As String) As String
+    Friend Function trimRTF(pStrRTF As String) As String
 
         'Stufe 1: Fängt der Modifikator mit einem Lineode an?
         Dim f As Boolean = False
         While Not f
             ' Removes leading \line, \par and spaces in any mix until none is left. An empty
             ' string stops at once.
-            If pStrTRF.Substring(0, Math.Min(5, pStrTRF.Length)) = "\line" Then
-                pStrTRF = pStrTRF.Substring(5)
-            ElseIf pStrTRF.Substring(0, Math.Min(4, pStrTRF.Length)) = "\par" Then
-                pStrTRF = pStrTRF.Substring(4)
-            ElseIf pStrTRF.Substring(0, Math.Min(1, pStrTRF.Length)) = " " Then
-                pStrTRF = pStrTRF.Substring(1)
+            If pStrRTF.Substring(0, Math.Min(5, pStrRTF.Length)) = "\line" Then
+                pStrRTF = pStrRTF.Substring(5)
+            ElseIf pStrRTF.Substring(0, Math.Min(4, pStrRTF.Length)) = "\par" Then
+                pStrRTF = pStrRTF.Substring(4)
+            ElseIf pStrRTF.Substring(0, Math.Min(1, pStrRTF.Length)) = " " Then
+                pStrRTF = pStrRTF.Substring(1)
             Else
                 f = True
             End If
         End While
 
         'Stufe 2: Entferne Stufe 1/3 (unsichtbare Abedings): Ganoses End- Tag kann weg, wenn Applikation des Modifikators erster RTF- Anstrich ist:
-        If (pStrTRF.Length < 10) Then Return pStrTRF
+        If (pStrRTF.Length < 10) Then Return pStrRTF
 
         Dim linecode As String
 
         linecode = "\par" & vbCrLf & "}" & vbCrLf
         ' The match ends one character before the end. Keeping the last 4 characters keeps "}",
         ' CRLF and that final character, so only "\par" CRLF is dropped.
-        While pStrTRF.Length > linecode.Length AndAlso pStrTRF.Substring(pStrTRF.Length - linecode.Length - 1, linecode.Length) = linecode
-            pStrTRF = pStrTRF.Substring(0, pStrTRF.Length - linecode.Length - 1) & pStrTRF.Substring(pStrTRF.Length - 4)
+        While pStrRTF.Length > linecode.Length AndAlso pStrRTF.Substring(pStrRTF.Length - linecode.Length - 1, linecode.Length) = linecode
+            pStrRTF = pStrRTF.Substring(0, pStrRTF.Length - linecode.Length - 1) & pStrRTF.Substring(pStrRTF.Length - 4)
         End While
 
         'same with \line, e.g. "{jetzt\line}"
         linecode = "\line}" & vbCrLf
-        While pStrTRF.Length > linecode.Length AndAlso pStrTRF.Substring(pStrTRF.Length - linecode.Length - 1, linecode.Length) = linecode
+        While pStrRTF.Length > linecode.Length AndAlso pStrRTF.Substring(pStrRTF.Length - linecode.Length - 1, linecode.Length) = linecode
             ' Likewise drops only "\line" and keeps "}", CRLF and the final character.
-            pStrTRF = pStrTRF.Substring(0, pStrTRF.Length - linecode.Length - 1) & pStrTRF.Substring(pStrTRF.Length - 4)
+            pStrRTF = pStrRTF.Substring(0, pStrRTF.Length - linecode.Length - 1) & pStrRTF.Substring(pStrRTF.Length - 4)
         End While
 
-        Return pStrTRF
+        Return pStrRTF
     End Function
 
 End Module
