@@ -310,7 +310,7 @@ Public Class DiaConfPlaneten
                 OrbisGrad = 0
             End If
             ' Each row is passed with False; the call after the loop finishes the batch.
-            mPlaneten.UpdatePlanetenHoroskoptyp(CType(PI.PlanetID, Integer), CType(PI.isActive.IsChecked, Boolean), OrbisGrad, False)
+            mPlaneten.UpdatePlanetenHoroskoptyp(PI.PlanetID, CType(PI.isActive.IsChecked, Boolean), OrbisGrad, False)
         Next
         mPlaneten.UpdatePlanetenHoroskoptyp()
         For i As Integer = 0 To Me.StackPanelAspekte.Children.Count - 1
@@ -325,7 +325,7 @@ Public Class DiaConfPlaneten
             End If
             ' As with the planets, the rows pass False and the call with True after the loop
             ' finishes the batch.
-            mAspekte.UpdateAspekteHoroskoptyp(CType(AI.AspektID, Integer), CType(AI.isActive.IsChecked, Boolean), CType(AI.isActiveZo.IsChecked, Boolean), CType(AI.Orbis.Text, Integer), False)
+            mAspekte.UpdateAspekteHoroskoptyp(AI.AspektID, CType(AI.isActive.IsChecked, Boolean), CType(AI.isActiveZo.IsChecked, Boolean), CType(AI.Orbis.Text, Integer), False)
         Next
         mAspekte.UpdateAspekteHoroskoptyp(True)
         If RadLilithTrue.IsChecked Then

@@ -260,21 +260,21 @@ Public Class DiaExportImport
             ' Valid horoscope types are 1 to 20, and valid values for anrede are -1 to 3.
             ' Out-of-range rows are skipped.
             If CInt(pRow(1)) <= 0 Or CInt(pRow(1)) >= 21 Then
-                message = "Error in person record; unknown value for horoscope type: " & CStr(pRow(1)) & "; line: " & ConcStringArray(pRow)
+                message = "Error in person record; unknown value for horoscope type: " & pRow(1) & "; line: " & ConcStringArray(pRow)
                 WriteLogfile(message, True)
                 MessageBox.Show(message, "Error in ImportHoroskopV3.Section1")
                 Return True
             End If
             If CInt(pRow(2)) < -1 Or CInt(pRow(2)) > 3 Then
-                message = "Error in person record; unknown value for anrede: " & CStr(pRow(2)) & "; line: " & ConcStringArray(pRow)
+                message = "Error in person record; unknown value for anrede: " & pRow(2) & "; line: " & ConcStringArray(pRow)
                 WriteLogfile(message, True)
                 MessageBox.Show(message, "Error in ImportHoroskopV3.Section1")
                 Return True
             End If
             myPersonItem2.PersonId = 0
             myPersonItem2.Anrede = CInt(pRow(2))
-            myPersonItem2.FirstName = CStr(pRow(3))
-            myPersonItem2.LastName = CStr(pRow(4))
+            myPersonItem2.FirstName = pRow(3)
+            myPersonItem2.LastName = pRow(4)
             myPersonItem2.HoroscopeType = CInt(pRow(1))
             myPersonItem2.HouseSystem = CInt(pRow(5))
             myPersonItem2.doSync = False

@@ -74,7 +74,7 @@ Partial Public Class DiaPrintTexte
                         ' The boxes are stacked by their top margin. _ActY is the absolute offset
                         ' on the FixedPage, and the left edge is the configured border scaled by
                         ' sc().
-                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                         _PageHoroskop.Children.Add(mTextbox)
                         ' Each box advances _ActY by its height plus a 20 unit gap.
                         _ActY += mTextHeight + 20
@@ -90,7 +90,7 @@ Partial Public Class DiaPrintTexte
                     mTextHeightToFill = _PrintableHeight - _ActY - 20
                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mText, _PrintableWidth, mTextHeightToFill, False))
                     If mTextHeight > 0 Then
-                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                         _PageHoroskop.Children.Add(mTextbox)
                         _ActY += mTextHeight + 20
                         mPageIsPrepared = True
@@ -117,7 +117,7 @@ Partial Public Class DiaPrintTexte
                                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                     If mTextHeight > 0 Then
-                                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                         _PageHoroskop.Children.Add(mTextbox)
                                         _ActY = _ActY + mTextHeight + 20
                                         mPageIsPrepared = True
@@ -182,7 +182,7 @@ Partial Public Class DiaPrintTexte
                         mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
 
                         If mTextHeight > 0 Then
-                            mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                            mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                             _PageHoroskop.Children.Add(mTextbox)
                             _ActY += mTextHeight + 20
                             PageHasAnythingToPrint = True
@@ -198,7 +198,7 @@ Partial Public Class DiaPrintTexte
                         mTextHeightToFill = _PrintableHeight - _ActY - 20
                         mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                         If mTextHeight > 0 Then
-                            mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                            mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                             _PageHoroskop.Children.Add(mTextbox)
                             _ActY += mTextHeight + 20
                             PageHasAnythingToPrint = True
@@ -219,7 +219,7 @@ Partial Public Class DiaPrintTexte
                                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                     If mTextHeight > 0 Then
-                                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                         _PageHoroskop.Children.Add(mTextbox)
                                         _ActY = _ActY + mTextHeight + 20
                                         PageHasAnythingToPrint = True
@@ -242,7 +242,7 @@ Partial Public Class DiaPrintTexte
                             mTextHeightToFill = _PrintableHeight - _ActY
                             mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                             If mTextHeight > 0 Then
-                                mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                 _PageHoroskop.Children.Add(mTextbox)
                                 _ActY += mTextHeight + 20
                                 PageHasAnythingToPrint = True
@@ -263,7 +263,7 @@ Partial Public Class DiaPrintTexte
                                         mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                         mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                         If mTextHeight > 0 Then
-                                            mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                            mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                             _PageHoroskop.Children.Add(mTextbox)
                                             _ActY = _ActY + mTextHeight + 20
                                             PageHasAnythingToPrint = True
@@ -318,7 +318,7 @@ Partial Public Class DiaPrintTexte
 
                                 mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox3, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                 If mTextbox3 IsNot Nothing And mTextHeight > 0 Then
-                                    mTextbox3.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                    mTextbox3.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                     _PageHoroskop.Children.Add(mTextbox3)
                                     _ActY += mTextHeight + 20
                                     PageHasAnythingToPrint = True
@@ -382,7 +382,7 @@ Partial Public Class DiaPrintTexte
                 mTextHeightToFill = _PrintableHeight - _ActY
                 mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox2, mText0, _PrintableWidth, mTextHeightToFill, False))
                 If (mTextbox2 IsNot Nothing And mTextHeight > 0) Then
-                    mTextbox2.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                    mTextbox2.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                     _PageHoroskop.Children.Add(mTextbox2)
                     _ActY += mTextHeight + 20
                     pageprinted = True

@@ -1830,7 +1830,7 @@ Public Class UCHoroskopGrafik
             MessageBox.Show("Error, planetID in SubInt1 not found", "UCHoroskopGrafik._PlanetHighlightOff")
             Exit Sub
         Else
-            RaiseEvent HighlightPlanet(CType(myUCSymbol.SubInt1, Integer), False)
+            RaiseEvent HighlightPlanet(myUCSymbol.SubInt1, False)
         End If
     End Sub
 
@@ -1840,7 +1840,7 @@ Public Class UCHoroskopGrafik
             MessageBox.Show("Error, planetID in SubInt1 not found", "UCHoroskopGrafik._PlanetHighlightOff")
             Exit Sub
         Else
-            RaiseEvent HighlightPlanet(CType(myUCSymbol.SubInt1, Integer), True)
+            RaiseEvent HighlightPlanet(myUCSymbol.SubInt1, True)
         End If
 
     End Sub
@@ -2225,7 +2225,7 @@ Public Class UCHoroskopGrafik
         Else 'Planeten
             ' Only IDs below 100 raise ClickPlanet; symbols tagged with the +100 offset are
             ' ignored.
-            If myUCSymbol.SubInt1 < 100 Then RaiseEvent ClickPlanet(CType(myUCSymbol.SubInt1, Integer))
+            If myUCSymbol.SubInt1 < 100 Then RaiseEvent ClickPlanet(myUCSymbol.SubInt1)
         End If
 
     End Sub

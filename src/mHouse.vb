@@ -756,27 +756,27 @@ Friend Module mHouse
 
     Public Function houseSystemName(hs As Integer) As String
         Select Case hs
-            Case CType(eHouseSystem.Placidus, Integer)
+            Case eHouseSystem.Placidus
                 Return txt(eTxt.HousePlacidus)
-            Case CType(eHouseSystem.Regiomontanus, Integer)
+            Case eHouseSystem.Regiomontanus
                 Return txt(eTxt.HouseRegiomontanus)
-            Case CType(eHouseSystem.Koch, Integer)
+            Case eHouseSystem.Koch
                 Return txt(eTxt.HouseKoch)
-            Case CType(eHouseSystem.Equal, Integer)
+            Case eHouseSystem.Equal
                 Return txt(eTxt.HouseEqual)
             Case CType(eHouseSystem.Equal_MCH10, Integer)
                 Return txt(eTxt.HouseEqual_MCH10)
-            Case CType(eHouseSystem.Whole_AS, Integer)
+            Case eHouseSystem.Whole_AS
                 Return txt(eTxt.HouseWhole_AS)
-            Case CType(eHouseSystem.Whole_SS, Integer)
+            Case eHouseSystem.Whole_SS
                 Return txt(eTxt.HouseWhole_SS)
-            Case CType(eHouseSystem.Campanus, Integer)
+            Case eHouseSystem.Campanus
                 Return txt(eTxt.HouseCampanus)
-            Case CType(eHouseSystem.Porphyrius, Integer)
+            Case eHouseSystem.Porphyrius
                 Return txt(eTxt.HousePorphyrius)
-            Case CType(eHouseSystem.Vehlow, Integer)
+            Case eHouseSystem.Vehlow
                 Return txt(eTxt.HouseVehlow)
-            Case CType(eHouseSystem.KompositMittel, Integer)
+            Case eHouseSystem.KompositMittel
                 Return txt(eTxt.HouseKompositMittel)
             ' Any value not listed above, negative ones included, yields an empty string.
             Case Else
