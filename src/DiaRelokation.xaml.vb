@@ -157,7 +157,6 @@ Public Class DiaRelokation
    Private Sub comOrtSuchen_Click(sender As Object, e As RoutedEventArgs) Handles comOrtSuchen.Click
       Dim SelLand As New mCountry.LandItem
       Dim myOrtItem As mLocation.OrtItem
-      Dim myLandItem As mCountry.LandItem
 
       SelLand = ComboLand.SelectedItem
       Dim akt_cnty_code As String

@@ -74,7 +74,6 @@ Public Class DiaStichworte			'Stichworte beim Horoskop setzen
         Dim pGrid As Grid
         Dim pLabel As Label
 
-        Const msModul = "DiaStichworte.comStichwortNew_Click"
 
         ' Keywords need at least 3 characters.
         If TextBoxStichwort.Text.Length < 3 Then
@@ -149,7 +148,6 @@ Public Class DiaStichworte			'Stichworte beim Horoskop setzen
         Dim pLabel As Label
         Dim pJ As Integer
 
-        Const msModul = "FillSelectedList"
         If _Horoskop Is Nothing Then Exit Sub
 
         StackPanelSelection.Children.Clear()
@@ -188,7 +186,6 @@ Public Class DiaStichworte			'Stichworte beim Horoskop setzen
     Private Sub StichwortClick(sender As Object, e As RoutedEventArgs)
         Dim pLabel As Label
 
-        Const msModul = "StichwortClick"
 
         If _Horoskop Is Nothing Then Exit Sub
         ' sender is the row Grid, so sender.tag.tag is the StichwortID. A keyword already in the
@@ -239,7 +236,6 @@ Public Class DiaStichworte			'Stichworte beim Horoskop setzen
         Dim pAnswer As MessageBoxResult
         Dim pTxt As String
 
-        Const msModul = "DeleteStichwort_Click"
 
         pTxt = mTexts.Txt(mTexts.eTxt.MsgKeywordDelete1) & vbNewLine & mTexts.Txt(mTexts.eTxt.MsgKeywordDelete2)
         pAnswer = System.Windows.MessageBox.Show(pTxt, mTexts.Txt(mTexts.eTxt.KeywordDelete), MessageBoxButton.YesNo)
@@ -256,7 +252,6 @@ Public Class DiaStichworte			'Stichworte beim Horoskop setzen
     Private Sub chkGeburtstagskalender_Click(sender As Object, e As RoutedEventArgs) Handles chkGeburtstagskalender.Click
         Dim pFlag As Boolean
 
-        Const msModul = "chkGeburtstagskalender_Click"
 
         If _Init = False Then Exit Sub
         ' IsThreeState is not set, so a user click leaves IsChecked at True or False.

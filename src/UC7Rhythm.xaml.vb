@@ -321,7 +321,6 @@ Partial Public Class UC7Rhythm
     Public Sub RH7CalculatePeriod(ByVal pPeriode As Integer, ByVal pDirection As Boolean)
         Dim hausGrad As Double
         Dim gehaltenGrad As Double
-        Dim houseID As Integer
         Dim OwnPointNext As Double
         Dim alterproPlanet As Double
         Dim objAlter As tAuslPlanet

@@ -698,12 +698,7 @@ Public Class UCAspekteExt
     Private Sub drawHeader(pDraw As Boolean, pWidth As Single, pHeight As Single)
 
         Const cProc As String = "UCAspekteExt\drawHeader"
-        Dim posY As Single
-        Dim posX As Single
-        Dim lineWidth As Single
         Dim maxLines As Integer = mObjects.maxObjectExtended
-        Dim widthOneLine As Single
-        Dim numberLab As Controls.Label
 
 
         If Not pDraw Then

@@ -160,7 +160,6 @@ Public Class UCGeo
         Dim i1 As Integer
         Dim i2 As Integer
         Dim ibTmp As Integer
-        Dim itemBorder As mBorder.borderItem
         Dim CollBorder As New ObjectModel.Collection(Of mBorder.borderItem)
         Dim iLand As Integer
 
@@ -452,7 +451,7 @@ Public Class UCGeo
                            ByVal pType As Integer)
 
         Dim xStart As Single
-        Dim tmp, tmpStart, tmpLenNorth, tmpLenSouth, iBreite, tmpLen, tmpLineSegmentAutoNorth, tmpLineSegmentAutoSouth As Single
+        Dim tmpStart, tmpLenNorth, tmpLenSouth, iBreite, tmpLen, tmpLineSegmentAutoNorth, tmpLineSegmentAutoSouth As Single
         Dim i As Integer
 
         Dim pfh As String() = New String() {mTexts.Txt(mTexts.eTxt.DiaAscShort), mTexts.Txt(mTexts.eTxt.DiaMedcoShort), mTexts.Txt(mTexts.eTxt.DiaDescShort), mTexts.Txt(mTexts.eTxt.DiaImmcoShort)}
@@ -734,17 +733,13 @@ Public Class UCGeo
         Dim ret As Double = -1
         Dim tmpLen As Double
         Dim tmpLenStart As Double = 0
-        Dim tmpNord As Double
-        Dim tmpSued As Double
         Dim breiteTmp As Double
         Dim laengeTmp As Double
         Dim found As Boolean = False
         Dim PlanetZone As Double
-        Dim step1 As Double
         Dim loopGuard As Integer = 0 'Immer mit einem zusätzlichen Schutz versehen, damit Abstürze vermieden werden!!
         Dim stepSmallest As Double = 999
         Dim stepLen As Double
-        Dim tmpLen1 As Double
 
         PlanetZone = mPlaneten.CalculateOnePlanet(pPlanetId, _Horoskop.DateTime.JD, _Horoskop)
 

@@ -138,7 +138,6 @@ Module mAspekte
    End Sub
 
    Private Function ReadConfigFromFile() As Boolean
-      Dim line As String
       Dim AspektType As Integer
       Dim dWinkel As Single
       Dim Vielfache As Boolean

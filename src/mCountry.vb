@@ -194,7 +194,6 @@ Public Module mCountry
     ''' <returns>Number of Rows found</returns>
     Friend Function CountrySearchByCode(pCountryCode As String, ByRef pCountryResultItem As LandItem, Optional pUnique As Boolean = True) As Integer
         Dim Search As String
-        Dim result As Integer
 
         If Not countryInit Then
             If readCountryFromFile() = False Then Return 0
