@@ -516,7 +516,7 @@ Partial Public Class DiaPrintTexte
 
                 ' ----- Zeichen
                 Dim myHausSize As Single = 40
-                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Planets(id).Length) + 130, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", formname, 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
+                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Planets(id).Length) + UCSymbol.symbolID_TKWidder - 1, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", formname, 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
                 ' Lowered by a tenth of its size, which is 1.6 at planetSize 16.
                 que.Margin = New Thickness((5 + x + textBoxHAusgesamtWidth + textBoxSignWidth + 10) * _FontSizeFactor, rowmargin + planetSize / 10, 0, 0)
                 que.VerticalAlignment = VerticalAlignment.Top
@@ -602,7 +602,7 @@ Partial Public Class DiaPrintTexte
 
 
                 ' ----- Zeichen
-                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Houses(id)) + 130, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", "", 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
+                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Houses(id)) + UCSymbol.symbolID_TKWidder - 1, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", "", 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
                 que.Margin = New Thickness((5 + textBoxHAusgesamtWidth + textBoxSignWidth + 10) * _FontSizeFactor, rowmargin, 0, 0)
                 que.VerticalAlignment = VerticalAlignment.Top
                 que.HorizontalAlignment = HorizontalAlignment.Left

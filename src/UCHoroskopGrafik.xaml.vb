@@ -630,7 +630,7 @@ Public Class UCHoroskopGrafik
             Dim mysymbx As Single = CenterX - myTKZeichenRadius * Math.Cos(TKBegin * _DegRad) * sc - mysymbSize / 2
             Dim mysymbY As Single = CenterY + myTKZeichenRadius * Math.Sin(TKBegin * _DegRad) * sc - mysymbSize / 2
             ' Sign symbols use IDs 131 to 142 for signs 1 to 12.
-            Dim x As New UCSymbol(tkPos + 131 - 1, mysymbSize, mysymbSize, _
+            Dim x As New UCSymbol(tkPos + UCSymbol.symbolID_TKWidder - 1, mysymbSize, mysymbSize, _
                                              ZoStrokeThicknessTKZeichen, "", mTierkreis.TkzName(tkPos), 0, _
                                              New Windows.Media.SolidColorBrush(_BackgroundColor), _
                                              New Windows.Media.SolidColorBrush(ColorZOZeichen))

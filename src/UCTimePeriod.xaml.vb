@@ -1174,7 +1174,7 @@ Public Class UCTimePeriod
         myPath.Margin = New Thickness(tmpTraXBegin + 20, 5, 0, 0)
         myPath.ToolTip = mTierkreis.TkzName(tmpLE.ValueID)
         Me.Children.Add(myPath)
-        Dim tmpImg As New UCSymbol(tmpLE.ValueID + 131 - 1, 10, 10, 1, "", myPath.ToolTip, 0, Brushes.Transparent, Brushes.Black)
+        Dim tmpImg As New UCSymbol(tmpLE.ValueID + UCSymbol.symbolID_TKWidder - 1, 10, 10, 1, "", myPath.ToolTip, 0, Brushes.Transparent, Brushes.Black)
         tmpImg.Margin = New Thickness(tmpTraXBegin + 20 + 2, 5, 0, 0)
         Me.Children.Add(tmpImg)
         ' Entry 0 begins at the period start rather than at a real change, so it gets no date.
@@ -1296,7 +1296,7 @@ Public Class UCTimePeriod
         If tmpLE.ValueID = -32 Or tmpLE.ValueID = -31 Then
           Dim tmpHausNummer As Integer = mHouse.InHouse(pHoroskop, Me.PlanetID, CType(tmpLE.JDEnd, Single), True) 'PlanetHouse 
           Dim tmpZeichenNummer As Integer = mTierkreis.GradToTKZeichenNumber(CType(tmpLE.JDEnd, Single))
-          Dim tmpZeichen As New UCSymbol(tmpZeichenNummer + 131 - 1, 12, 12, 1, "", mTierkreis.TkzName(tmpZeichenNummer), 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.ColorPlanetsTransit))
+          Dim tmpZeichen As New UCSymbol(tmpZeichenNummer + UCSymbol.symbolID_TKWidder - 1, 12, 12, 1, "", mTierkreis.TkzName(tmpZeichenNummer), 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.ColorPlanetsTransit))
           If pHoroskop.HoroskopType = clhoroskop.eHoroskopType.SternenUhrZeitraum Then
             tmpZeichen.Margin = New Thickness(tmpTraXBegin - 5 + 20, tmpTraY - 25, 0, 0)
             Me.Children.Add(tmpZeichen)

@@ -553,8 +553,8 @@ Partial Public Class Window1
 
                 ' Energy IDs start at 1 and map onto symbol IDs from 131, so EnergieID 1 uses
                 ' symbol 131.
-                Dim mwEnergieKoerper1 As New UCSymbol(EnergieID1 + 131 - 1, 15, 15, 1, "", "Energie 1", 0, Windows.Media.Brushes.Transparent, Windows.Media.Brushes.Black)
-                Dim mwEnergieKoerper2 As New UCSymbol(EnergieID2 + 131 - 1, 15, 15, 1, "", "Energie 2", 0, Windows.Media.Brushes.Transparent, Windows.Media.Brushes.Black)
+                Dim mwEnergieKoerper1 As New UCSymbol(EnergieID1 + UCSymbol.symbolID_TKWidder - 1, 15, 15, 1, "", "Energie 1", 0, Windows.Media.Brushes.Transparent, Windows.Media.Brushes.Black)
+                Dim mwEnergieKoerper2 As New UCSymbol(EnergieID2 + UCSymbol.symbolID_TKWidder - 1, 15, 15, 1, "", "Energie 2", 0, Windows.Media.Brushes.Transparent, Windows.Media.Brushes.Black)
 
                 mwGrid.Children.Add(mwEnergieKoerper1)
                 mwGrid.Children.Add(Label_PunktPunkt)

@@ -1086,7 +1086,7 @@ Public Class DiaPrint
                 Dim w2 As Single = 40
                 Dim tzn As Integer = mTierkreis.GradToTKZeichenNumber(pHoroskop.Planets(mObjects.old2ExtID(j)).Length)
                 ' The sign number is shifted into the symbol ID range: sign 1 becomes symbol 131.
-                Dim ucTK As New UCSymbol(tzn + 131 - 1, _Grad, _Grad, _
+                Dim ucTK As New UCSymbol(tzn + UCSymbol.symbolID_TKWidder - 1, _Grad, _Grad, _
                                          mGrafikConf.AspektariumStrokeThickness, "", text, 1, _
                                          Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
 
@@ -1195,7 +1195,7 @@ Public Class DiaPrint
                 ''' Zeichen
 
                 Dim tzn As Integer = mTierkreis.GradToTKZeichenNumber(pHoroskop.Houses(j))
-                Dim ucTK As New UCSymbol(tzn + 131 - 1, _Grad, _Grad, _
+                Dim ucTK As New UCSymbol(tzn + UCSymbol.symbolID_TKWidder - 1, _Grad, _Grad, _
                                          mGrafikConf.AspektariumStrokeThickness, "", "", 1, _
                                          Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
 
@@ -2071,8 +2071,8 @@ Public Class DiaPrint
 
                 '''  Symbole erstellen
 
-                Dim sym1 = New UCSymbol(PosA + 131 - 1, 15, 15, 1, "", mTexts.Txt(mTexts.eTxt.Energy) & " 1", 0, Brushes.Transparent, Brushes.Black)
-                Dim sym2 = New UCSymbol(PosB + 131 - 1, 15, 15, 1, "", mTexts.Txt(mTexts.eTxt.Energy) & " 2", 0, Brushes.Transparent, Brushes.Black)
+                Dim sym1 = New UCSymbol(PosA + UCSymbol.symbolID_TKWidder - 1, 15, 15, 1, "", mTexts.Txt(mTexts.eTxt.Energy) & " 1", 0, Brushes.Transparent, Brushes.Black)
+                Dim sym2 = New UCSymbol(PosB + UCSymbol.symbolID_TKWidder - 1, 15, 15, 1, "", mTexts.Txt(mTexts.eTxt.Energy) & " 2", 0, Brushes.Transparent, Brushes.Black)
 
                 g.Children.Add(sym1)
                 g.Children.Add(labMinus)
