@@ -57,9 +57,9 @@ Partial Public Class DiaPrintTexte
                 ' From here the lookup key uses a sub id in place of the aspect type: 16 for
                 ' harmonious aspects, 17 for all others, then 18 for main aspects only, then 15.
                 ' Each step tries the reversed pair again under the same chart-type rule.
-                Subid2 = 16
+                Subid2 = AspektTypHarmonisch
             Else
-                Subid2 = 17
+                Subid2 = AspektTypSpannung
             End If
             ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
             If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
@@ -73,7 +73,7 @@ Partial Public Class DiaPrintTexte
             Else
                 ' Haupt- oder Nebenaspekt ?
                 If mAspekte.IsHauptaspekt(pAspectType) Then
-                    Subid2 = 18
+                    Subid2 = AspektTypHauptaspekt
                     ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
                     If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
                         ' Dieser Textteil fehlt -> umgekehrten Text suchen
@@ -86,7 +86,7 @@ Partial Public Class DiaPrintTexte
                     End If
                 End If
                 ' Automatische Aspekttexte
-                Subid2 = 15
+                Subid2 = AspektTypAllgemein
                 ' Last step for every aspect; minor aspects come here straight from the 16/17
                 ' step. If this is empty too, the empty string is returned, so callers get ""
                 ' rather than an error.

@@ -868,7 +868,7 @@ Public Class UCDBPanel
             ' Aspect type tag 19 hides the target combo and tests the planet against every object
             ' from P_SUN to S_CHIRON. The chart is rejected as soon as one active aspect lies
             ' within the allowed orb, so only charts where the planet has no such aspect pass.
-            If comboAspekteArt.SelectedItem.tag = 19 Then
+            If comboAspekteArt.SelectedItem.tag = AspektTypUnaspektiert Then
                 For Planet2 = mObjects.getObjectID("P_SUN") To mObjects.getObjectID("S_CHIRON")
                     ' AC and MC are taken into account only when the chart has a house system.
                     If (Not (Planet2 = mObjects.getObjectID("H_AC")) And Not (Planet2 = mObjects.getObjectID("H_MC"))) Or pHor.HouseSystem >= 0 Then
@@ -916,10 +916,10 @@ Public Class UCDBPanel
                     ' 18 only those for which IsHauptaspekt holds. Any other tag must equal the
                     ' aspect type.
                     If comboAspekteArt.SelectedItem.tag = AspektCurrent Then RetValue = True
-                    If comboAspekteArt.SelectedItem.tag = 15 Then RetValue = True
-                    If comboAspekteArt.SelectedItem.tag = 16 And AspektIsHarmonisch(AspektCurrent, 0, 0) Then RetValue = True
-                    If comboAspekteArt.SelectedItem.tag = 17 And Not AspektIsHarmonisch(AspektCurrent, 0, 0) Then RetValue = True
-                    If comboAspekteArt.SelectedItem.tag = 18 And IsHauptaspekt(AspektCurrent) Then RetValue = True
+                    If comboAspekteArt.SelectedItem.tag = AspektTypAllgemein Then RetValue = True
+                    If comboAspekteArt.SelectedItem.tag = AspektTypHarmonisch And AspektIsHarmonisch(AspektCurrent, 0, 0) Then RetValue = True
+                    If comboAspekteArt.SelectedItem.tag = AspektTypSpannung And Not AspektIsHarmonisch(AspektCurrent, 0, 0) Then RetValue = True
+                    If comboAspekteArt.SelectedItem.tag = AspektTypHauptaspekt And IsHauptaspekt(AspektCurrent) Then RetValue = True
                     If Not RetValue Then
                         Return False
                     End If
@@ -1307,7 +1307,7 @@ Public Class UCDBPanel
         Else
             comboAspekteArt.Visibility = Visibility.Visible
             ' Aspect type tag 19 needs no target planet.
-            If comboAspekteArt.SelectedItem.Tag <> 19 Then
+            If comboAspekteArt.SelectedItem.Tag <> AspektTypUnaspektiert Then
                 comboAspekteZu.Visibility = Visibility.Visible
             Else
                 comboAspekteZu.Visibility = Visibility.Hidden

@@ -1028,14 +1028,14 @@ Module mDBTexte
             Return Aspect
         End If
 
-        If pAspektType = 15 Then
+        If pAspektType = AspektTypAllgemein Then
             Return Aspect
         End If
 
         If AspektIsHarmonisch(Aspect, 0, 0) Then
-            If pAspektType = 16 Then Return Aspect
+            If pAspektType = AspektTypHarmonisch Then Return Aspect
         Else
-            If pAspektType = 17 Then Return Aspect
+            If pAspektType = AspektTypSpannung Then Return Aspect
         End If
 
         Return 0
