@@ -573,7 +573,7 @@ Public Class DiaMondkalender
             Loop
 
             If Val Then
-                If Aspekt = 1 Then      'Konjunktion
+                If Aspekt = eAspektIDs.Konjunktion Then
                     ' For a conjunction the absolute angle never goes below zero, so its sign
                     ' cannot flip. The signed difference, wrapped into -195..195, is used
                     ' instead, so passing through zero shows as a sign change.

@@ -1784,7 +1784,7 @@ Public Class UCTimePeriod
               ' Aspect ID 1 uses the signed difference of the two lengths, wrapped into -195..195,
               ' instead of the folded separation, which is never negative and so could only touch
               ' zero without changing sign.
-              If tmpAspID = 1 Then
+              If tmpAspID = eAspektIDs.Konjunktion Then
                 LimDeviation = CType(LimEnd - pHoroskop.Planets(CheckPlanID).Length, Single)
                 If LimDeviation > 195 Then
                   LimDeviation -= 360

@@ -297,7 +297,7 @@ Public Class clTransitList
                             End If
 
                             ' Bei 0° Konjunktion (die Einstiegskonjunktion ist immer 0) wird die Winkeldifferenz aufVorzeichenwechsel geprüft
-                            If Aspekt = 1 Then
+                            If Aspekt = eAspektIDs.Konjunktion Then
                                 Aspekt_Winkel = CSng(PlaneLength1 - H.Planets(PlanetID2).Length)
                                 If Aspekt_Winkel > 180 + 15 Then Aspekt_Winkel = Aspekt_Winkel - 360      ' Konjunktion immer "ein-laufend"
                                 If Aspekt_Winkel < -(180 + 15) Then Aspekt_Winkel = Aspekt_Winkel + 360 ' Konjunktion immer "ein-laufend"
