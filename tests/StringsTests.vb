@@ -42,8 +42,8 @@ Public Class StringsTests
         {"AspectName", Enumerable.Range(1, 14).ToArray()},         ' mAspekte.AspektName, IDs of ConfigAspects.csv
         {"WeekDay", Enumerable.Range(0, 7).ToArray()},             ' Extensions.GetDayname, System.DayOfWeek
         {"TimeUnit", Enumerable.Range(0, 7).ToArray()},            ' UCToolbox.eTimeUnit Year..Second
-        {"Elemente", Enumerable.Range(1, 4).ToArray()},            ' diaprint, DiaPrintTexte.8, UCGrafikConf
-        {"Kreuze", Enumerable.Range(1, 3).ToArray()},              ' diaprint, DiaPrintTexte.8
+        {"Elemente", Enumerable.Range(1, 4).ToArray()},            ' diaprint, DiaPrintTexte.ElementsAndLanguage, UCGrafikConf
+        {"Kreuze", Enumerable.Range(1, 3).ToArray()},              ' diaprint, DiaPrintTexte.ElementsAndLanguage
         {"TextCategory", {1, 2, 3, 4, 5, 6, 12, 13}},              ' mDBTexte.fillComboTextCategory
         {"ArrZodiacType", Enumerable.Range(0, 3).ToArray()},       ' mTierkreis.eZodiac of a chart
         {"ArrPIHTeil", Enumerable.Range(0, 5).ToArray()},          ' DiaConfPlaneten, UCDBPanel
