@@ -37,11 +37,11 @@ Module mEphemeriden
 
     ''' <summary>
     ''' Reads one semicolon-separated file per object. The header line starts with "PlID". Fields 3
-    ''' to 6 hold JD, ra, r and dec, and the position is converted before it is stored.
+    ''' to 6 hold JD, R, L and B, and the position is converted before it is stored.
     ''' </summary>
     Private Function LoadEphemerides(pEphObjectID As Integer) As Boolean
-        Dim jdagl As Double, rag As Double, decg As Double, zr As Double, t, ra, dec As Double
-        Dim r As Double
+        Dim jdagl As Double, x As Double, y As Double, z As Double, t, dist, lat As Double
+        Dim lon As Double
         Dim xeasy(3, 3) As Double
 
         Dim Datei As String = My.Application.Info.DirectoryPath & "\Ephemerides_" & pEphObjectID & ".csv"
@@ -71,20 +71,20 @@ Module mEphemeriden
 
                         jdagl = CDbl(lineData(3).Replace(",", Dezimalkomma))
 
-                        ra = CDbl(lineData(4).Replace(",", Dezimalkomma))
-                        r = CDbl(lineData(5).Replace(",", Dezimalkomma))
-                        dec = CDbl(lineData(6).Replace(",", Dezimalkomma))
+                        dist = CDbl(lineData(4).Replace(",", Dezimalkomma))
+                        lon = CDbl(lineData(5).Replace(",", Dezimalkomma))
+                        lat = CDbl(lineData(6).Replace(",", Dezimalkomma))
 
-                        Call mMyMath.CART(ra, dec, r, rag, decg, zr)
+                        Call mMyMath.CART(dist, lat, lon, x, y, z)
 
                         ' Julian centuries since JD 2451545; for example JD 2488070 gives t = 1.
                         t = (jdagl - 2451545) / 36525
 
                         Call mMyMath.PMATECL(0, t, xeasy)
-                        Call mMyMath.PRECART(xeasy, rag, decg, zr)
-                        Call mMyMath.Polar(rag, decg, zr, ra, dec, r)
+                        Call mMyMath.PRECART(xeasy, x, y, z)
+                        Call mMyMath.Polar(x, y, z, dist, lat, lon)
 
-                        eph.Rows.Add(CInt(lineData(0)), CSng(jdagl), CSng(ra), CSng(r), CSng(dec))
+                        eph.Rows.Add(CInt(lineData(0)), CSng(jdagl), CSng(dist), CSng(lon), CSng(lat))
 
                     End If
 
