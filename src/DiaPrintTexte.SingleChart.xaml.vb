@@ -24,7 +24,7 @@ Partial Public Class DiaPrintTexte
     Private Sub DrawAllSingleChart()
         Dim mText As String
         Dim mRefTitel As String = ""
-        Dim mIsRef As Boolean = False 'is a reference
+        Dim isEncrypted As Boolean = False
         Dim mPageIsPrepared As Boolean = False
         'this function will
         '              add one page with planet overall text
@@ -40,8 +40,8 @@ Partial Public Class DiaPrintTexte
         Dim mTextHeight As Single
         Dim mGrenzwert As Integer
         Dim hsys As Integer
-        Dim asp1 As Integer
-        Dim asp2 As Integer
+        Dim planet1 As Integer
+        Dim planet2 As Integer
 
         _ActY += 10
 
@@ -59,7 +59,7 @@ Partial Public Class DiaPrintTexte
                 DrawPlanetTitle(i)
 
                 'PLANET GENERAL TEXT
-                mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, mIsRef)
+                mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, isEncrypted)
                 If (mTextboxDocuToAdd.Length > 0) Then
                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                     mTextbox = New RichTextBox
@@ -74,7 +74,7 @@ Partial Public Class DiaPrintTexte
                         ' The boxes are stacked by their top margin. _ActY is the absolute offset
                         ' on the FixedPage, and the left edge is the configured border scaled by
                         ' sc().
-                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                         _PageHoroskop.Children.Add(mTextbox)
                         ' Each box advances _ActY by its height plus a 20 unit gap.
                         _ActY += mTextHeight + 20
@@ -83,14 +83,14 @@ Partial Public Class DiaPrintTexte
                 End If
 
                 'PLANET-SIGN TEXT
-                mText = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, mIsRef)
+                mText = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, isEncrypted)
                 If (mText.Length > 0) Then
                     mText = ReplaceChartName(mText, "", "", "", "")
                     mTextbox = New RichTextBox
                     mTextHeightToFill = _PrintableHeight - _ActY - 20
                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mText, _PrintableWidth, mTextHeightToFill, False))
                     If mTextHeight > 0 Then
-                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                         _PageHoroskop.Children.Add(mTextbox)
                         _ActY += mTextHeight + 20
                         mPageIsPrepared = True
@@ -112,12 +112,12 @@ Partial Public Class DiaPrintTexte
 
                                 mTextbox = New RichTextBox
                                 mTextHeightToFill = _PrintableHeight - _ActY - 20
-                                mTextboxDocuToAdd = textGetDocument(aRefText, mIsRef)
+                                mTextboxDocuToAdd = textGetDocument(aRefText, isEncrypted)
                                 If mTextboxDocuToAdd.Length > 0 Then
                                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                     If mTextHeight > 0 Then
-                                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                         _PageHoroskop.Children.Add(mTextbox)
                                         _ActY = _ActY + mTextHeight + 20
                                         mPageIsPrepared = True
@@ -173,7 +173,7 @@ Partial Public Class DiaPrintTexte
                     System.Windows.Forms.Application.DoEvents()
 
                     'PLANET GENERAL TEXT
-                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, mIsRef)
+                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAllgemein, i, 0, objRef1, isEncrypted)
                     If (mTextboxDocuToAdd.Length > 0) Then
                         mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
 
@@ -182,7 +182,7 @@ Partial Public Class DiaPrintTexte
                         mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
 
                         If mTextHeight > 0 Then
-                            mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                            mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                             _PageHoroskop.Children.Add(mTextbox)
                             _ActY += mTextHeight + 20
                             PageHasAnythingToPrint = True
@@ -190,7 +190,7 @@ Partial Public Class DiaPrintTexte
                     End If
 
                     'PLANET-SIGN TEXT
-                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, mIsRef)
+                    mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinZeichen, i, mTierkreis.GradToTKZeichenNumber(_Horoskop.Planets(i).Length), objRef1, isEncrypted)
                     If (mTextboxDocuToAdd.Length > 0) Then
                         mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
 
@@ -198,7 +198,7 @@ Partial Public Class DiaPrintTexte
                         mTextHeightToFill = _PrintableHeight - _ActY - 20
                         mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                         If mTextHeight > 0 Then
-                            mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                            mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                             _PageHoroskop.Children.Add(mTextbox)
                             _ActY += mTextHeight + 20
                             PageHasAnythingToPrint = True
@@ -214,12 +214,12 @@ Partial Public Class DiaPrintTexte
 
                                 mTextbox = New RichTextBox
                                 mTextHeightToFill = _PrintableHeight - _ActY - 20
-                                mTextboxDocuToAdd = textGetDocument(aRefText, mIsRef)
+                                mTextboxDocuToAdd = textGetDocument(aRefText, isEncrypted)
                                 If mTextboxDocuToAdd.Length > 0 Then
                                     mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                     mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                     If mTextHeight > 0 Then
-                                        mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                        mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                         _PageHoroskop.Children.Add(mTextbox)
                                         _ActY = _ActY + mTextHeight + 20
                                         PageHasAnythingToPrint = True
@@ -234,7 +234,7 @@ Partial Public Class DiaPrintTexte
                         ' The house number returned by InHouse is the key for both the house text
                         ' and its references.
                         hsys = mHouse.InHouse(_Horoskop, i, _Horoskop.Planets(i).Length, False)
-                        mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, i, hsys, objRef1, mIsRef)
+                        mTextboxDocuToAdd = textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetinHaus, i, hsys, objRef1, isEncrypted)
                         If (mTextboxDocuToAdd.Length > 0) Then
                             mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
 
@@ -242,7 +242,7 @@ Partial Public Class DiaPrintTexte
                             mTextHeightToFill = _PrintableHeight - _ActY
                             mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                             If mTextHeight > 0 Then
-                                mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                 _PageHoroskop.Children.Add(mTextbox)
                                 _ActY += mTextHeight + 20
                                 PageHasAnythingToPrint = True
@@ -258,12 +258,12 @@ Partial Public Class DiaPrintTexte
 
                                     mTextbox = New RichTextBox
                                     mTextHeightToFill = _PrintableHeight - _ActY - 20
-                                    mTextboxDocuToAdd = textGetDocument(aRefText, mIsRef)
+                                    mTextboxDocuToAdd = textGetDocument(aRefText, isEncrypted)
                                     If mTextboxDocuToAdd.Length > 0 Then
                                         mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", "")
                                         mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                         If mTextHeight > 0 Then
-                                            mTextbox.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                            mTextbox.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                             _PageHoroskop.Children.Add(mTextbox)
                                             _ActY = _ActY + mTextHeight + 20
                                             PageHasAnythingToPrint = True
@@ -277,16 +277,16 @@ Partial Public Class DiaPrintTexte
 
                     'planet-planet aspects
                     'do reference aspect planet-planet
-                    For aspektDihedral As Integer = 1 To mObjects.maxObjectExtendedPlanetsArabic
-                        asp1 = i
-                        asp2 = aspektDihedral
+                    For otherPlanet As Integer = 1 To mObjects.maxObjectExtendedPlanetsArabic
+                        planet1 = i
+                        planet2 = otherPlanet
                         ' An AspectType of 0 means no aspect, and each filter below sets aspek1 to
                         ' 0 to skip the text.
-                        Dim aspek1 As Integer = _Horoskop.Aspects(asp1, asp2, 0).AspectType
+                        Dim aspek1 As Integer = _Horoskop.Aspects(planet1, planet2, 0).AspectType
                         'Check orbis
-                        If (aspek1 <> 0) Then If CSng((mPlaneten.GetPlanetOrbis(asp1) + mPlaneten.GetPlanetOrbis(asp2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < _Horoskop.Aspects(asp1, asp2, 0).Orbis Then aspek1 = 0
+                        If (aspek1 <> 0) Then If CSng((mPlaneten.GetPlanetOrbis(planet1) + mPlaneten.GetPlanetOrbis(planet2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < _Horoskop.Aspects(planet1, planet2, 0).Orbis Then aspek1 = 0
                         'Check activity
-                        If (aspek1 <> 0) Then If (Not mPlaneten.IsActive(asp1) Or Not mPlaneten.IsActive(asp2) Or Not mAspekte.AspekteHoroskoptypActive(aspek1)) Then aspek1 = 0
+                        If (aspek1 <> 0) Then If (Not mPlaneten.IsActive(planet1) Or Not mPlaneten.IsActive(planet2) Or Not mAspekte.AspekteHoroskoptypActive(aspek1)) Then aspek1 = 0
                         'check aspectrepetition
                         If (aspek1 <> 0) Then
                             ' The repetition check runs only when reference charts exist. It uses
@@ -295,12 +295,12 @@ Partial Public Class DiaPrintTexte
                             If _Horoskop.RefHoroskopList.Count > 0 Then
                                 Dim z_ref As clHoroskop.sRefHoroskopItem = _Horoskop.RefHoroskopList.Item(_Horoskop.RefHoroskopIndexForAspektwiederholung)
 
-                                Dim maxOr As Integer = z_ref.RefHoroskop.Aspects(asp1, asp2, 0).Orbis
-                                Dim aspek2 As Integer = z_ref.RefHoroskop.Aspects(asp1, asp2, 0).AspectType
+                                Dim maxOr As Integer = z_ref.RefHoroskop.Aspects(planet1, planet2, 0).Orbis
+                                Dim aspek2 As Integer = z_ref.RefHoroskop.Aspects(planet1, planet2, 0).AspectType
                                 ' The reference aspect is measured against the limit built from
                                 ' aspek1's percent, so both charts use the same limit.
-                                If (CSng((mPlaneten.GetPlanetOrbis(asp1) + mPlaneten.GetPlanetOrbis(asp2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < maxOr) Then aspek2 = 0
-                                If (Not mPlaneten.IsActive(asp1) Or Not mPlaneten.IsActive(asp2) Or Not mAspekte.AspekteHoroskoptypActive(aspek2)) Then aspek2 = 0
+                                If (CSng((mPlaneten.GetPlanetOrbis(planet1) + mPlaneten.GetPlanetOrbis(planet2)) / 2 * (mAspekte.AspekteHoroskoptypOrbisPercent(aspek1) / 100.0)) < maxOr) Then aspek2 = 0
+                                If (Not mPlaneten.IsActive(planet1) Or Not mPlaneten.IsActive(planet2) Or Not mAspekte.AspekteHoroskoptypActive(aspek2)) Then aspek2 = 0
                                 ' If CheckAspektWiederholung rejects the pair of aspect types, no
                                 ' text is printed for this aspect.
                                 If Not mAspekte.CheckAspektWiederholung(aspek1, aspek2, True) Then aspek1 = 0
@@ -310,15 +310,15 @@ Partial Public Class DiaPrintTexte
                         If (aspek1 <> 0) Then
                             Dim mTextbox3 As RichTextBox = New RichTextBox
                             mTextHeightToFill = _PrintableHeight - _ActY
-                            mTextboxDocuToAdd = GetAspektText(asp1, asp2, aspek1)
+                            mTextboxDocuToAdd = GetAspektText(planet1, planet2, aspek1)
                             If (mTextboxDocuToAdd.Length > 0) Then
                                 ' The last argument carries the aspect title, made of the aspect
                                 ' name and the two object names.
-                                mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", mAspekte.AspektName(aspek1) & " " & mObjects.getName(asp1) & " - " & mObjects.getName(asp2))
+                                mTextboxDocuToAdd = ReplaceChartName(mTextboxDocuToAdd, "", "", "", mAspekte.AspektName(aspek1) & " " & mObjects.getName(planet1) & " - " & mObjects.getName(planet2))
 
                                 mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox3, mTextboxDocuToAdd, _PrintableWidth, mTextHeightToFill, False))
                                 If mTextbox3 IsNot Nothing And mTextHeight > 0 Then
-                                    mTextbox3.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                                    mTextbox3.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                                     _PageHoroskop.Children.Add(mTextbox3)
                                     _ActY += mTextHeight + 20
                                     PageHasAnythingToPrint = True
@@ -357,13 +357,13 @@ Partial Public Class DiaPrintTexte
                     ' The general aspect-repetition text is taken without CheckReferenz. An empty
                     ' text raises a notification, and the page is still built.
                     If aRefTextText.Category = mDBTexte.eTextCategory.AspektwiederholungAllgemein Then
-                        aspektRepetitionGenText = textGetDocument(aRefTextText, mIsRef)
+                        aspektRepetitionGenText = textGetDocument(aRefTextText, isEncrypted)
                         If (aspektRepetitionGenText.Length < 1) Then
                             MessageBox.Show("Text Notification: general text for aspect repetition not found", "DiaPrintTexte\DrawAll")
                         End If
                     Else
                         If CheckReferenz(_Horoskop, aRefTextText, mRefTitel) Then
-                            mTextboxDocuToAdd = textGetDocument(aRefTextText, mIsRef)
+                            mTextboxDocuToAdd = textGetDocument(aRefTextText, isEncrypted)
                             ' [TITEL] in each accepted reference is replaced by mRefTitel before
                             ' the texts are joined.
                             If mTextboxDocuToAdd.Length > 0 Then mTextGeneralAspect = concatenateRTFDocuments(mTextGeneralAspect, mTextboxDocuToAdd.Replace("[TITEL]", mRefTitel), False)
@@ -382,7 +382,7 @@ Partial Public Class DiaPrintTexte
                 mTextHeightToFill = _PrintableHeight - _ActY
                 mTextHeight = CSng(FillRTFDocumentInTextbox(mTextbox2, mText0, _PrintableWidth, mTextHeightToFill, False))
                 If (mTextbox2 IsNot Nothing And mTextHeight > 0) Then
-                    mTextbox2.Margin = New Thickness(CDbl(mGrafikConf.ZoPrintBorderLeft * sc()), CDbl(_ActY), 0, 0)
+                    mTextbox2.Margin = New Thickness(mGrafikConf.ZoPrintBorderLeft * sc(), _ActY, 0, 0)
                     _PageHoroskop.Children.Add(mTextbox2)
                     _ActY += mTextHeight + 20
                     pageprinted = True

@@ -28,17 +28,17 @@ Partial Public Class DiaPrintTexte
     ''' <returns></returns>
     Private Function GetAspektText(pPlanetID1 As Integer, pPlanetID2 As Integer, pAspectType As Integer) As String
         Dim ret As String = ""
-        Dim found As Boolean = False
+        Dim isEncrypted As Boolean = False
         '
         ' ------- Aspekt -------
         ' Zuerst versuchen, passenden Aspekttext direkt zu lesen
-        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, pAspectType, found)
+        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, pAspectType, isEncrypted)
         ' The reversed pair is tried only when the direct lookup is empty and the chart type is
         ' none of Transit, Direktion, Progression or Synastrie. For those four only the given
         ' planet order is looked up.
         If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
             ' Dieser Textteil fehlt -> umgekehrten Text suchen
-            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, pAspectType, found)
+            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, pAspectType, isEncrypted)
         End If
         ' The [TITEL] text always names the requested aspect and planet order 1 - 2, even when the
         ' text was found under the reversed pair or a generic sub id.
@@ -57,14 +57,14 @@ Partial Public Class DiaPrintTexte
                 ' From here the lookup key uses a sub id in place of the aspect type: 16 for
                 ' harmonious aspects, 17 for all others, then 18 for main aspects only, then 15.
                 ' Each step tries the reversed pair again under the same chart-type rule.
-                Subid2 = 16
+                Subid2 = AspektTypHarmonisch
             Else
-                Subid2 = 17
+                Subid2 = AspektTypSpannung
             End If
-            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, found)
+            ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
             If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
                 ' Dieser Textteil fehlt -> umgekehrten Text suchen
-                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, found)
+                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, isEncrypted)
             End If
             If ret.Length > 0 Then
                 ret = ReplaceAspektTitel(ret, pPlanetID1, pPlanetID2, pAspectType)
@@ -73,11 +73,11 @@ Partial Public Class DiaPrintTexte
             Else
                 ' Haupt- oder Nebenaspekt ?
                 If mAspekte.IsHauptaspekt(pAspectType) Then
-                    Subid2 = 18
-                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, found)
+                    Subid2 = AspektTypHauptaspekt
+                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
                     If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
                         ' Dieser Textteil fehlt -> umgekehrten Text suchen
-                        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, found)
+                        ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, isEncrypted)
                     End If
                     If ret.Length > 0 Then
                         ret = ReplaceAspektTitel(ret, pPlanetID1, pPlanetID2, pAspectType)
@@ -86,14 +86,14 @@ Partial Public Class DiaPrintTexte
                     End If
                 End If
                 ' Automatische Aspekttexte
-                Subid2 = 15
+                Subid2 = AspektTypAllgemein
                 ' Last step for every aspect; minor aspects come here straight from the 16/17
                 ' step. If this is empty too, the empty string is returned, so callers get ""
                 ' rather than an error.
-                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, found)
+                ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID1, pPlanetID2, Subid2, isEncrypted)
                 If ret.Length = 0 And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Transit And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Direktion And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Progression And _Horoskop.HoroskopType <> clHoroskop.eHoroskopType.Synastrie Then
                     ' Dieser Textteil fehlt -> umgekehrten Text suchen
-                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, found)
+                    ret = mDBTexte.textGetDocument(_Horoskop.HoroskopType, mDBTexte.eTextCategory.PlanetAspektPlanet, pPlanetID2, pPlanetID1, Subid2, isEncrypted)
                 End If
                 If ret.Length > 0 Then
                     ret = ReplaceAspektTitel(ret, pPlanetID1, pPlanetID2, pAspectType)
@@ -418,11 +418,11 @@ Partial Public Class DiaPrintTexte
     ''' <param name="pWidth"></param>
     ''' <param name="pHeight"></param>
     ''' <param name="pHoroskop"></param>
-    Private Sub DrawPlanetenDaten2(pLeft As Single, pWidth As Single, pHeight As Single, pHoroskop As clHoroskop)
+    Private Sub DrawPlanetenDaten(pLeft As Single, pWidth As Single, pHeight As Single, pHoroskop As clHoroskop)
         '
         ' --------------------------------------------------------------------------------------
         '
-        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten2", "----- Start", 2)
+        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten", "----- Start", 2)
         '
         ' --------------------------------------------------------------------------------------
         '
@@ -516,7 +516,7 @@ Partial Public Class DiaPrintTexte
 
                 ' ----- Zeichen
                 Dim myHausSize As Single = 40
-                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Planets(id).Length) + 130, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", formname, 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
+                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Planets(id).Length) + UCSymbol.symbolID_TKWidder - 1, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", formname, 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
                 ' Lowered by a tenth of its size, which is 1.6 at planetSize 16.
                 que.Margin = New Thickness((5 + x + textBoxHAusgesamtWidth + textBoxSignWidth + 10) * _FontSizeFactor, rowmargin + planetSize / 10, 0, 0)
                 que.VerticalAlignment = VerticalAlignment.Top
@@ -602,7 +602,7 @@ Partial Public Class DiaPrintTexte
 
 
                 ' ----- Zeichen
-                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Houses(id)) + 130, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", "", 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
+                que = New UCSymbol(mTierkreis.GradToTKZeichenNumber(pHoroskop.Houses(id)) + UCSymbol.symbolID_TKWidder - 1, planetSize, planetSize, mGrafikConf.AspektariumStrokeThickness, "", "", 1, Brushes.Transparent, New SolidColorBrush(mGrafikConf.AspektariumStroke))
                 que.Margin = New Thickness((5 + textBoxHAusgesamtWidth + textBoxSignWidth + 10) * _FontSizeFactor, rowmargin, 0, 0)
                 que.VerticalAlignment = VerticalAlignment.Top
                 que.HorizontalAlignment = HorizontalAlignment.Left
@@ -616,7 +616,7 @@ Partial Public Class DiaPrintTexte
         ' _ActY is only read here; the caller has to move it past the grid.
         rec.Margin = New Thickness(pLeft, _ActY, 0, 0)
         _PageHoroskop.Children.Add(rec)
-        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten2", "------ Exit", 2)
+        mDebug.Logfile("DiaPrintTexte/DrawPlanetenDaten", "------ Exit", 2)
     End Sub
 
     Private Sub DrawVisitenkarte(pWidth As Single, pHeight As Single, X As Single, Y As Single)
