@@ -503,7 +503,7 @@ Public Class UCTimePeriod
   Private Sub DrawHeaderScalaMonth(Optional ByVal pVertikalSkala As Boolean = False)
     '============================================================================= 
 
-    Dim PixelsPerDay As Single
+    Dim MonthEndPos As Single
     Dim SkalaPath As New Path
     Dim SkalaMonth As Double
     Dim ActMonth As Integer
@@ -520,12 +520,12 @@ Public Class UCTimePeriod
       _DateTime.CalcCaldat()
       If ActMonth <> _DateTime.Month Then
         ' x of the month boundary, which is found to within 6 hours.
-        PixelsPerDay = (SkalaMonth - _PeriodeStart) * _NettoDrawLength / _Periode
-        SkalaPath = DrawHeaderBox(PixelsPerDay - StartPos, _HeaderBoxHeight, True)
+        MonthEndPos = (SkalaMonth - _PeriodeStart) * _NettoDrawLength / _Periode
+        SkalaPath = DrawHeaderBox(MonthEndPos - StartPos, _HeaderBoxHeight, True)
         SkalaPath.Margin = New Thickness(StartPos + 20, _HeaderBoxHeight, 0, 0)
         CanvasHeader.Children.Add(SkalaPath)
-        If PixelsPerDay - StartPos > 10 Then
-          If PixelsPerDay - StartPos > 60 Then
+        If MonthEndPos - StartPos > 10 Then
+          If MonthEndPos - StartPos > 60 Then
             ShowMonthAbbreviation = False
           Else
             ShowMonthAbbreviation = True
@@ -539,7 +539,7 @@ Public Class UCTimePeriod
           CanvasHeader.Children.Add(tmpLable)
         End If
         ' Truncation followed by .5 keeps every box edge on a pixel centre.
-        StartPos = Int(PixelsPerDay) + 0.5
+        StartPos = Int(MonthEndPos) + 0.5
         ActMonth = _DateTime.Month
         If SkalaMonth > _PeriodeStart And pVertikalSkala Then
           VertikalScalaList.Add(StartPos + 2 + 20)
@@ -571,7 +571,7 @@ Public Class UCTimePeriod
   Private Sub DrawHeaderScalaWeek(Optional ByVal pVertikalSkala As Boolean = False)
     '============================================================================= 
 
-    Dim PixelsPerDay As Single
+    Dim WeekEndPos As Single
     Dim SkalaPath As New Path
     Dim SkalaWeek As Double
     Dim ActDayOfWeek As DayOfWeek
@@ -592,18 +592,18 @@ Public Class UCTimePeriod
       _DateTime.JD = SkalaWeek
       _DateTime.CalcCaldat()
       If ActDayOfWeek = DayOfWeek.Sunday And _DateTime.DayOfWeek = DayOfWeek.Monday Then
-        PixelsPerDay = (SkalaWeek - _PeriodeStart) * _NettoDrawLength / _Periode
-        SkalaPath = DrawHeaderBox(PixelsPerDay - StartPos, _HeaderBoxHeight, True)
+        WeekEndPos = (SkalaWeek - _PeriodeStart) * _NettoDrawLength / _Periode
+        SkalaPath = DrawHeaderBox(WeekEndPos - StartPos, _HeaderBoxHeight, True)
         SkalaPath.Margin = New Thickness(StartPos + 20, _HeaderBoxHeight * 2, 0, 0)
         CanvasHeader.Children.Add(SkalaPath)
-        If PixelsPerDay - StartPos > 15 Then
+        If WeekEndPos - StartPos > 15 Then
           Dim tmpLable As New Label
           tmpLable.Foreground = Brushes.Black
           tmpLable.Content = CStr(ActDay)
           tmpLable.Margin = New Thickness(StartPos + 2 + 20, _HeaderBoxHeight * 2 - 4, 0, 0)
           CanvasHeader.Children.Add(tmpLable)
         End If
-        StartPos = Int(PixelsPerDay) + 0.5
+        StartPos = Int(WeekEndPos) + 0.5
         ActDay = _DateTime.Day
         If SkalaWeek > _PeriodeStart + 0.5 And pVertikalSkala Then
           VertikalScalaList.Add(StartPos + 2 + 20)
