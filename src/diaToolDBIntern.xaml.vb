@@ -76,12 +76,9 @@ Partial Public Class diaToolDBIntern
         Dim zt As New clDateTime
         TextBoxOuput.Clear()
 
-        Dim ausgabe As StreamWriter
-
         ' The output file is opened for appending, so each run adds another header and repeats
         ' all rows.
-        ausgabe = My.Computer.FileSystem.OpenTextFileWriter(TextBoxEphDateiname.Text & "_output", True)
-        Try
+        Using ausgabe As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(TextBoxEphDateiname.Text & "_output", True)
         ausgabe.WriteLine("date;JD;meanapogee;oscapogee;interapogee;interperigee;truenode;meannode")
         Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(TextBoxEphDateiname.Text, System.Text.Encoding.Default)
             MyReader.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
@@ -159,9 +156,7 @@ Partial Public Class diaToolDBIntern
             End While
             MyReader.Close()
         End Using
-        Finally
-        ausgabe.Close()
-        End Try
+        End Using
     End Sub
 
     Private Function parsePosition(ByVal pStr As String, ByRef pDirectionDirect As Boolean) As Double

@@ -147,7 +147,6 @@ Public Module mGewichtung
     ''' </summary>
     ''' <remarks>tested: 24.06.2010</remarks>
     Private Sub GewWriteFile()
-        Dim tWriter As System.IO.StreamWriter = Nothing
         Dim tZeile As String
         Dim tTrenn As String = vbTab
         Dim pType, pObj As Integer
@@ -161,7 +160,7 @@ Public Module mGewichtung
         Try
 
             ' False truncates the file, so every row is rewritten each time.
-            tWriter = New System.IO.StreamWriter(vDBPath, False, System.Text.Encoding.UTF8)
+            Using tWriter As New System.IO.StreamWriter(vDBPath, False, System.Text.Encoding.UTF8)
             ' The header keeps the version in its fourth field, where the reader takes it from.
             tWriter.WriteLine("WeightType (0=pl in sign, 1=pl in house" & tTrenn & "Planet" & tTrenn & "Value" & tTrenn & _version.ToString)
             ' Writes one row per type and object id from 1 up, which is the same range the reader
@@ -174,15 +173,9 @@ Public Module mGewichtung
                 Next
             Next
             ' Speicherung erfolgreich verlaufen
-            tWriter.Close()
+            End Using
         Catch exc As Exception
             System.Windows.MessageBox.Show(exc.Message)
-            If tWriter IsNot Nothing Then
-                Try
-                    tWriter.Close()
-                Catch
-                End Try
-            End If
             'Bei Fehler in der Altdatei belassen
             Exit Sub
         End Try
