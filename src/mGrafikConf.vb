@@ -1247,9 +1247,7 @@ Module mGrafikConf
         sFilter = "ParameterID=" & CInt(eGrafikParameterID.ParIDGra_ConfigName).ToString & " AND ForID=" & ActualConfigID.ToString
         dr = DT.Select(sFilter, "")
         If dr.Length > 0 Then
-            For Each drName As DataRow In dr
-                drName.Delete()
-            Next
+            dr(0).Delete()
             mDebug.Logfile("mGrafikConf\DeleteConfig", "------ Exit", eDebugReportType.NormalLog2)
         End If
         Dim sSelIDs As String = CInt(eGrafikParameterID.ParIDGra_SelectedConfigScreen).ToString & "," & CInt(eGrafikParameterID.ParIDGra_SelectedConfigPrinter).ToString
