@@ -852,20 +852,15 @@ Public Class UCGrafikConf
             Return False
         End If
 
-        For Each tb As TextBox In {TextBoxZOCircle1, TextBoxZOCircle2, TextBoxZOCircleAspects, TextBoxZOCircleInner, TextBoxZOCircleInnerHouse, TextBoxZOAxis, TextBoxZOStrokeThicknessMain, TextBoxPlaStrokeThickness, TextBoxPlaSymbolSize, TextBoxTKZStrokeThickness, TextBoxPrnBorderLeft, TextBoxPrnBorderTop, TextBoxPrnBorderRight, TextBoxPrnBorderBottom, TextBoxPrnMainY, TextBoxPrnAspY}
+        Dim numberBoxes As TextBox() = {TextBoxZOCircle1, TextBoxZOCircle2, TextBoxZOCircleAspects, TextBoxZOCircleInner, TextBoxZOCircleInnerHouse, TextBoxZOAxis, TextBoxZOStrokeThicknessMain, TextBoxPlaStrokeThickness, TextBoxPlaSymbolSize, TextBoxTKZStrokeThickness, TextBoxPrnBorderLeft, TextBoxPrnBorderTop, TextBoxPrnBorderRight, TextBoxPrnBorderBottom, TextBoxPrnMainY, TextBoxPrnAspY}
+        ' The zodiac ring's boxes are read below only while the ring is on.
+        If CheckBoxSternzeichenkreis.IsChecked Then numberBoxes = numberBoxes.Concat({TextBoxSternzeichenkreisInnen, TextBoxSternzeichenkreisAussen, TextBoxSternzeichenkreisOffset}).ToArray()
+        For Each tb As TextBox In numberBoxes
             If Not Double.TryParse(tb.Text, dValue) Then
                 MessageBox.Show(mTexts.Txt(eTxt.Err_InvalidNumberField), mTexts.Txt(eTxt.DiaHeadGrafikConf))
                 Return False
             End If
         Next
-        If CheckBoxSternzeichenkreis.IsChecked Then
-            For Each tb As TextBox In {TextBoxSternzeichenkreisInnen, TextBoxSternzeichenkreisAussen, TextBoxSternzeichenkreisOffset}
-                If Not Double.TryParse(tb.Text, dValue) Then
-                    MessageBox.Show(mTexts.Txt(eTxt.Err_InvalidNumberField), mTexts.Txt(eTxt.DiaHeadGrafikConf))
-                    Return False
-                End If
-            Next
-        End If
 
         ' These boxes are taken as they stand. Only the box passed in was tested against a range
         ' above.
