@@ -74,11 +74,10 @@ Friend Module mHouse
             ' Any other value uses the solar arc: the radix MC is advanced by the progressed Sun
             ' minus the radix Sun. Example: Sun 100, radix Sun 95, radix MC 358 gives an arc of 5
             ' and an MC of 3.
+            rDate = mPlaneten.ProgressionDatum(pHoroskop)
             If mParameter.ParameterHorGetInteger(mParameter.eParameterType.Unspecified, 0, 0, mParameter.eParameterID.PARIDProgressionHouseVariant, 0) = 0 Then
-                rDate = mPlaneten.ProgressionDatum(pHoroskop)
                 rSternzeit = LMST(rDate - 2400000.5, pHoroskop.OrtItem.Laenge)
             Else
-                rDate = mPlaneten.ProgressionDatum(pHoroskop)
                 Dim rHD2 As Double = pHoroskop.Planets(objID_Sonne).Length _
                                    - pHoroskop.RefHoroskopList(0).RefHoroskop.Planets(objID_Sonne).length
                 ' Wraps the arc into 0..360 so it always runs forward, e.g. 2 - 355 = -353 becomes
