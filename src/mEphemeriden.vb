@@ -143,7 +143,8 @@ Module mEphemeriden
 
         result = eph.Select(filter, "JD ASC")
 
-        If result.Count = 0 Then
+        ' A single row that is not the requested date lies beyond the file's first or last row.
+        If result.Count = 0 OrElse (result.Count = 1 AndAlso CSng(pJD) <> CSng(result(0)("JD"))) Then
             ' -1 in all outputs marks missing data.
             pR = -1
             pL = -1
@@ -157,13 +158,6 @@ Module mEphemeriden
             If mLicense.isDevelopmentVersion = True Then MessageBox.Show("more than two values for Chiron for JD:" & pJD.ToString() & "; Numb.Values:" & result.Count.ToString(), "Chiron Database")
         End If
 
-
-        If result.Count = 1 AndAlso CSng(pJD) <> CSng(result(0)("JD")) Then
-            pR = -1
-            pL = -1
-            pB = -1
-            Return False
-        End If
 
         If result.Count = 1 Then
             pR = result(0)("R")
