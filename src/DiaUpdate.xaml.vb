@@ -33,7 +33,7 @@ Public Class DiaUpdate
             System.Windows.Forms.Application.DoEvents()
             Dim Result As MessageBoxResult = MessageBox.Show(mTexts.Txt(mTexts.eTxt.MsgOnlineUpdateQuestion), mTexts.Txt(mTexts.eTxt.Head_Update), MessageBoxButton.YesNo)
             If Result <> MessageBoxResult.No Then
-                System.Diagnostics.Process.Start("http://www.update-server.example/data38/Aquarius3UpdateSetup.exe")
+                System.Diagnostics.Process.Start("https://www.update-server.example/data38/Aquarius3UpdateSetup.exe")
                 Me.Close()
             End If
 
