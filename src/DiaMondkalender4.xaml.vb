@@ -653,6 +653,9 @@ Public Class DiaMondkalender
         aktJD.CalcJD()
         _JDEnd = aktJD.JD
 
+        ' DoEvents below lets clicks through, so the button is off until the print-out is done;
+        ' a second run would clear _lEvents while the loop below enumerates it.
+        comCalculate.IsEnabled = False
         ProgressBar1.Value = 0.0
         Windows.Forms.Application.DoEvents()
 
@@ -734,6 +737,7 @@ Public Class DiaMondkalender
         Next
 
         ProgressBar1.Value = 0.0
+        comCalculate.IsEnabled = True
 
     End Sub
 
