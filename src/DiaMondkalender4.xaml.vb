@@ -309,7 +309,13 @@ Public Class DiaMondkalender
                             ' and deltaPlanetLongitude as the motion over the last step, so
                             ' the crossing lies that fraction of a step back. With step 0.25
                             ' and 0.8 of 3.2 degrees, the crossing is 0.0625 days earlier. One
-                            ' minute is then added.
+                            ' minute is then added. Moving backward into the previous sign, the
+                            ' crossing is the start of the old sign, so Grad is the old sample's
+                            ' degrees in its sign plus the (negative) motion.
+                            If deltaPlanetLongitude < 0 Then
+                                GradToTKZeichenNumber(oldPlanetLongitude, Grad, _zodiac, schrittZeit - schritt)
+                                Grad += deltaPlanetLongitude
+                            End If
                             Eintrag.JD = schrittZeit - schritt * Grad / deltaPlanetLongitude + (1 / 24 / 60)   'Korrektur
                             Eintrag.MKEvent = eEvents.Zeichenwechsel
                             Eintrag.Planet = II
