@@ -337,6 +337,9 @@ Public Class DiaMondkalender
 
         If CheckBoxAufAbsteigend.IsChecked Then
             schritt = 0.25
+            ' The first sample compares with the Moon's own start longitude, not with 0 or the
+            ' longitude the sign changes above left behind, so no crossing shows at the start.
+            oldPlanetLongitude = CalculateOnePlanet(objID_Mond, _JDStart, Horoskop)
             For schrittZeit = _JDStart To _JDEnd Step schritt
                 planetLongitude = CalculateOnePlanet(objID_Mond, schrittZeit, Horoskop)
                 deltaPlanetLongitude = planetLongitude - oldPlanetLongitude
