@@ -488,7 +488,7 @@ Public Class DiaMondkalender
                     ' Half-day steps up to Venus, 5 days for slower objects.
                     If planet <= objID_Venus Then schritt = 0.5 Else schritt = 5
                     ' 99999 marks that no previous motion exists yet. The first motion is
-                    ' measured from longitude 0 and is never compared.
+                    ' measured from longitude 0, so it is neither compared nor kept.
                     oldDeltaPlanetLongitude = 99999
                     oldPlanetLongitude = 0
                     For schrittZeit = _JDStart To _JDEnd Step schritt
@@ -513,7 +513,7 @@ Public Class DiaMondkalender
                                 _lEvents.Add(Eintrag)
                             End If
                         End If
-                        oldDeltaPlanetLongitude = deltaPlanetLongitudeRet
+                        If schrittZeit > _JDStart Then oldDeltaPlanetLongitude = deltaPlanetLongitudeRet
                         oldPlanetLongitude = planetLongitude
                     Next
                 End If
