@@ -501,9 +501,11 @@ Public Class DiaMondkalender
                                 'Richtungsaenderung
                                 Eintrag = New clMKElement
                                 ' The turn is the zero of the motion, interpolated between the
-                                ' two steps. Old +0.3, new -0.1 and step 0.5 give 0.5 * 0.1 /
-                                ' 0.4 = 0.125 days before the current sample.
-                                Eintrag.JD = schrittZeit - schritt * Math.Abs(deltaPlanetLongitudeRet) / (Math.Abs(deltaPlanetLongitudeRet) + Math.Abs(oldDeltaPlanetLongitude))
+                                ' two steps, each motion standing for the middle of its step.
+                                ' Old +0.3, new -0.1 and step 0.5 give 0.5 * 0.1 / 0.4 = 0.125
+                                ' days before the middle of the last step, 0.375 days before the
+                                ' current sample.
+                                Eintrag.JD = schrittZeit - schritt / 2 - schritt * Math.Abs(deltaPlanetLongitudeRet) / (Math.Abs(deltaPlanetLongitudeRet) + Math.Abs(oldDeltaPlanetLongitude))
                                 Eintrag.MKEvent = eEvents.Richtungsaenderung
                                 Eintrag.Planet = planet
                                 ' Negative means the motion is now backward, which is printed
