@@ -436,7 +436,9 @@ Public Class DiaMondkalender
         If CheckBoxEklipsen.IsChecked Then
             Dim Full As Boolean = False
             Dim eclipseJD As Double = 0
-            schrittZeit = _JDStart
+            ' CalcMoonEclipse returns the first full or new moon more than 12 days after the time
+            ' it is given, so the search starts 12 days before _JDStart.
+            schrittZeit = _JDStart - 12
             ' The value returned by CalcMoonEclipse becomes the next start time, and Full is
             ' read for the event type. A result at or beyond either end pushes schrittZeit
             ' past _JDEnd, which is the only way this loop stops.
