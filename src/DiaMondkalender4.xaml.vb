@@ -309,7 +309,13 @@ Public Class DiaMondkalender
                             ' and deltaPlanetLongitude as the motion over the last step, so
                             ' the crossing lies that fraction of a step back. With step 0.25
                             ' and 0.8 of 3.2 degrees, the crossing is 0.0625 days earlier. One
-                            ' minute is then added.
+                            ' minute is then added. Moving backward into the previous sign, the
+                            ' crossing is the start of the old sign, so Grad is the old sample's
+                            ' degrees in its sign plus the (negative) motion.
+                            If deltaPlanetLongitude < 0 Then
+                                GradToTKZeichenNumber(oldPlanetLongitude, Grad, _zodiac, schrittZeit - schritt)
+                                Grad += deltaPlanetLongitude
+                            End If
                             Eintrag.JD = schrittZeit - schritt * Grad / deltaPlanetLongitude + (1 / 24 / 60)   'Korrektur
                             Eintrag.MKEvent = eEvents.Zeichenwechsel
                             Eintrag.Planet = II
@@ -331,6 +337,9 @@ Public Class DiaMondkalender
 
         If CheckBoxAufAbsteigend.IsChecked Then
             schritt = 0.25
+            ' The first sample compares with the Moon's own start longitude, not with 0 or the
+            ' longitude the sign changes above left behind, so no crossing shows at the start.
+            oldPlanetLongitude = CalculateOnePlanet(objID_Mond, _JDStart, Horoskop)
             For schrittZeit = _JDStart To _JDEnd Step schritt
                 planetLongitude = CalculateOnePlanet(objID_Mond, schrittZeit, Horoskop)
                 deltaPlanetLongitude = planetLongitude - oldPlanetLongitude
@@ -427,7 +436,9 @@ Public Class DiaMondkalender
         If CheckBoxEklipsen.IsChecked Then
             Dim Full As Boolean = False
             Dim eclipseJD As Double = 0
-            schrittZeit = _JDStart
+            ' CalcMoonEclipse returns the first full or new moon more than 12 days after the time
+            ' it is given, so the search starts 12 days before _JDStart.
+            schrittZeit = _JDStart - 12
             ' The value returned by CalcMoonEclipse becomes the next start time, and Full is
             ' read for the event type. A result at or beyond either end pushes schrittZeit
             ' past _JDEnd, which is the only way this loop stops.
@@ -479,7 +490,7 @@ Public Class DiaMondkalender
                     ' Half-day steps up to Venus, 5 days for slower objects.
                     If planet <= objID_Venus Then schritt = 0.5 Else schritt = 5
                     ' 99999 marks that no previous motion exists yet. The first motion is
-                    ' measured from longitude 0 and is never compared.
+                    ' measured from longitude 0, so it is neither compared nor kept.
                     oldDeltaPlanetLongitude = 99999
                     oldPlanetLongitude = 0
                     For schrittZeit = _JDStart To _JDEnd Step schritt
@@ -492,9 +503,11 @@ Public Class DiaMondkalender
                                 'Richtungsaenderung
                                 Eintrag = New clMKElement
                                 ' The turn is the zero of the motion, interpolated between the
-                                ' two steps. Old +0.3, new -0.1 and step 0.5 give 0.5 * 0.1 /
-                                ' 0.4 = 0.125 days before the current sample.
-                                Eintrag.JD = schrittZeit - schritt * Math.Abs(deltaPlanetLongitudeRet) / (Math.Abs(deltaPlanetLongitudeRet) + Math.Abs(oldDeltaPlanetLongitude))
+                                ' two steps, each motion standing for the middle of its step.
+                                ' Old +0.3, new -0.1 and step 0.5 give 0.5 * 0.1 / 0.4 = 0.125
+                                ' days before the middle of the last step, 0.375 days before the
+                                ' current sample.
+                                Eintrag.JD = schrittZeit - schritt / 2 - schritt * Math.Abs(deltaPlanetLongitudeRet) / (Math.Abs(deltaPlanetLongitudeRet) + Math.Abs(oldDeltaPlanetLongitude))
                                 Eintrag.MKEvent = eEvents.Richtungsaenderung
                                 Eintrag.Planet = planet
                                 ' Negative means the motion is now backward, which is printed
@@ -504,7 +517,7 @@ Public Class DiaMondkalender
                                 _lEvents.Add(Eintrag)
                             End If
                         End If
-                        oldDeltaPlanetLongitude = deltaPlanetLongitudeRet
+                        If schrittZeit > _JDStart Then oldDeltaPlanetLongitude = deltaPlanetLongitudeRet
                         oldPlanetLongitude = planetLongitude
                     Next
                 End If
@@ -653,6 +666,9 @@ Public Class DiaMondkalender
         aktJD.CalcJD()
         _JDEnd = aktJD.JD
 
+        ' DoEvents below lets clicks through, so the button is off until the print-out is done;
+        ' a second run would clear _lEvents while the loop below enumerates it.
+        comCalculate.IsEnabled = False
         ProgressBar1.Value = 0.0
         Windows.Forms.Application.DoEvents()
 
@@ -734,6 +750,7 @@ Public Class DiaMondkalender
         Next
 
         ProgressBar1.Value = 0.0
+        comCalculate.IsEnabled = True
 
     End Sub
 
