@@ -651,6 +651,7 @@ Public Class DiaPrint
                 If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.TransiteZeitraum _
                       Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.DirektionZeitraum _
                       Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.ProgressionZeitraum _
+                      Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.SternenUhrZeitraum _
                    Then
 
                     NewPage(ePageFormat.A4Portrait)
