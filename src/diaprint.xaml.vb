@@ -2125,6 +2125,7 @@ Public Class DiaPrint
                         _MySP.Height = _PageHoroskop.Height - _YStart - (mGrafikConf.ZoPrintBorderBottom * sc()) - 20
 
                         HorColumnWidth = _MySP.Width
+                        _MySP.Children.Add(g)
 
                     Else
                         IsFertig = True
