@@ -1812,9 +1812,14 @@ Public Class DiaPrint
         _NextColumn = 1
 
         ' A "to" period below the "from" period is lifted to it. Setting the index raises
-        ' SelectionChanged, which after load starts a redraw of its own before this loop
-        ' continues.
-        If ComboBox7erPeriodeBis.SelectedIndex < ComboBox7erPeriodeVon.SelectedIndex Then ComboBox7erPeriodeBis.SelectedIndex = ComboBox7erPeriodeVon.SelectedIndex
+        ' SelectionChanged; _isLoaded is held off meanwhile, so that handler does not start a
+        ' second redraw inside this one.
+        If ComboBox7erPeriodeBis.SelectedIndex < ComboBox7erPeriodeVon.SelectedIndex Then
+            Dim wasLoaded As Boolean = _isLoaded
+            _isLoaded = False
+            ComboBox7erPeriodeBis.SelectedIndex = ComboBox7erPeriodeVon.SelectedIndex
+            _isLoaded = wasLoaded
+        End If
 
 
         ' One framed panel per period, filled in two columns that meet 20 units either side of the
