@@ -651,6 +651,7 @@ Public Class DiaPrint
                 If _Horoskop.HoroskopType = clHoroskop.eHoroskopType.TransiteZeitraum _
                       Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.DirektionZeitraum _
                       Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.ProgressionZeitraum _
+                      Or _Horoskop.HoroskopType = clHoroskop.eHoroskopType.SternenUhrZeitraum _
                    Then
 
                     NewPage(ePageFormat.A4Portrait)
@@ -1811,9 +1812,14 @@ Public Class DiaPrint
         _NextColumn = 1
 
         ' A "to" period below the "from" period is lifted to it. Setting the index raises
-        ' SelectionChanged, which after load starts a redraw of its own before this loop
-        ' continues.
-        If ComboBox7erPeriodeBis.SelectedIndex < ComboBox7erPeriodeVon.SelectedIndex Then ComboBox7erPeriodeBis.SelectedIndex = ComboBox7erPeriodeVon.SelectedIndex
+        ' SelectionChanged; _isLoaded is held off meanwhile, so that handler does not start a
+        ' second redraw inside this one.
+        If ComboBox7erPeriodeBis.SelectedIndex < ComboBox7erPeriodeVon.SelectedIndex Then
+            Dim wasLoaded As Boolean = _isLoaded
+            _isLoaded = False
+            ComboBox7erPeriodeBis.SelectedIndex = ComboBox7erPeriodeVon.SelectedIndex
+            _isLoaded = wasLoaded
+        End If
 
 
         ' One framed panel per period, filled in two columns that meet 20 units either side of the
@@ -2124,6 +2130,7 @@ Public Class DiaPrint
                         _MySP.Height = _PageHoroskop.Height - _YStart - (mGrafikConf.ZoPrintBorderBottom * sc()) - 20
 
                         HorColumnWidth = _MySP.Width
+                        _MySP.Children.Add(g)
 
                     Else
                         IsFertig = True
