@@ -1558,7 +1558,9 @@ Public Class UCTimePeriod
         Dim ActEclipse As Double
         _aPlaAspektY(mObjects.objID_Vollmond) = 0
         _aPlaAspektY(mObjects.objID_Neumond) = 0
-        ActEclipse = _Parent._PeriodeStart
+        ' CalcMoonEclipse returns the first full or new moon more than 12 days on, so the search
+        ' starts 12 days before the period.
+        ActEclipse = _Parent._PeriodeStart - 12
         Do While ActEclipse < _Parent._PeriodeStart + _Parent._Periode
           ' Each search continues from the previous result. A result outside the open interval
           ' (start, end) stops the loop by pushing ActEclipse past the end.
