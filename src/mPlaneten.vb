@@ -65,6 +65,9 @@ Public Module mPlaneten
         Next
 
         filename = mDatabase.DatabaseDir & "\" & PlanetConfigFilename
+        ' A missing file comes back from its "_bck" backup. Without one, every chart type keeps
+        ' the defaults above, as with a file that holds only its header.
+        If Not mFileServices.FileExistsRestore(filename, True) Then Return True
 
         lineno = 0
         Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(filename, Text.Encoding.Default)
@@ -171,6 +174,7 @@ Public Module mPlaneten
         Try
             ' The current file becomes the "_bck" backup before the new one is written.
             Call My.Computer.FileSystem.RenameFile(filename, fName)
+        Catch ex As IO.FileNotFoundException
         Catch ex As Exception
             Call MessageBox.Show(ex.Message)
         End Try
