@@ -808,7 +808,9 @@ Public Module mPlaneten
                     MessageBox.Show("Ungültige PlanetenID: " & pPlanetID, "Fehler in mPlaneten.CalculateOnePlanet")
                     LThis = -1
             End Select
-            If pHoroskop.Zodiac <> mTierkreis.eZodiac.Tropical Then
+            ' The Arabic points come from the chart's own lengths and cusps, which are already in
+            ' its zodiac; the galactic center comes tropical.
+            If pHoroskop.Zodiac <> mTierkreis.eZodiac.Tropical And (pPlanetID < objID_PointOfFortune Or pPlanetID > objID_PointOFDeath) Then
                 LThis = mTierkreis.getSideric(LThis, JD, pHoroskop.Zodiac)
             End If
             pL = LThis
