@@ -616,13 +616,15 @@ Public Module mPlaneten
         pHoroskop.Planets(objID_GalacticCenter).Azimut = -1
 
         ' Only index 1 passes date and zodiac; the loop passes the length alone. Lengths below 0
-        ' mean "not computed" and are skipped.
+        ' mean "not computed" and are skipped. AC..IC, the Arabic points and the cusps are not
+        ' computed here but set later in the chart's zodiac, and keep that value when a calculated
+        ' chart comes here again (mAspekte.IsAspektExt).
         If pHoroskop.Zodiac <> mTierkreis.eZodiac.Tropical Then
             pHoroskop.Planets(1).Length = mTierkreis.getSideric(pHoroskop.Planets(1).Length, _
                                                                 pHoroskop.DateTime.JD, _
                                                                 pHoroskop.Zodiac)
-            For i = 2 To maxObjectExtended
-                If pHoroskop.Planets(i).Length >= 0 Then
+            For i = 2 To objID_GalacticCenter
+                If pHoroskop.Planets(i).Length >= 0 And (i < objID_AC Or i > objID_IC) And (i < objID_PointOfFortune Or i > objID_PointOFDeath) Then
                     pHoroskop.Planets(i).Length = mTierkreis.getSideric(pHoroskop.Planets(i).Length)
                 End If
             Next
