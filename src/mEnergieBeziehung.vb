@@ -721,7 +721,7 @@ Module mEnergieBeziehung
 
         Aspekt(1, 2, 0) = 100
         Aspekt(1, 2, 1) = 100
-        Aspekt(1, 2, 2) = 6
+        Aspekt(1, 2, 2) = 60
         Aspekt(1, 2, 3) = 100
         Aspekt(1, 2, 4) = 85
         Aspekt(1, 2, 5) = 85

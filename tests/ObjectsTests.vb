@@ -82,6 +82,23 @@ Public Class ObjectsTests
         Next
     End Sub
 
+    ' The system-1 scores of mEnergieBeziehung (0 where a table gives none). Energies 2 (Taurus)
+    ' with 3 (Gemini) and with 6 (Virgo) are scored for a trine (aspect ID 3) like their row.
+    <Fact>
+    Public Sub EnergyRelationTables_HoldOnlyTheScoreSteps()
+        Dim m As Type = GetType(mObjects).Assembly.GetType("Aquarius3.mEnergieBeziehung")
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        m.GetMethod("Init", flags).Invoke(Nothing, Nothing)
+        For Each table As String In {"PlanetZeichen", "PlanetHaus", "Haus", "Herrscher", "Aspekt"}
+            For Each v As Integer In CType(m.GetField(table, flags).GetValue(Nothing), Array)
+                Assert.Contains(v, {0, 25, 40, 50, 60, 75, 85, 100})
+            Next
+        Next
+        Dim aspekt As Array = m.GetField("Aspekt", flags).GetValue(Nothing)
+        Assert.Equal(60, aspekt.GetValue(1, 2, 2))
+        Assert.Equal(60, aspekt.GetValue(1, 5, 2))
+    End Sub
+
     ' Placidus chart of 1990-06-15 10:30 UT at Vienna (48.2083 N, 16.3731 E): local
     ' sidereal time 77.3230 deg; MC, ASC and cusps from the spherical-astronomy formulas with the
     ' obliquity of date 23.4405 deg.
