@@ -751,7 +751,7 @@ Module mEnergieBeziehung
 
         Aspekt(1, 5, 0) = 100
         Aspekt(1, 5, 1) = 100
-        Aspekt(1, 5, 2) = 6
+        Aspekt(1, 5, 2) = 60
         Aspekt(1, 5, 3) = 100
         Aspekt(1, 5, 4) = 85
         Aspekt(1, 5, 5) = 85
