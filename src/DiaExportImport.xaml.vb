@@ -431,6 +431,10 @@ Public Class DiaExportImport
             End If
             Dim NewID As Integer
             NewID = mFolder.folderAdd(pRow(2), True)
+            If NewID < 0 Then
+                WriteLogfile("Error in function folderAdd; line: " & ConcStringArray(pRow), True)
+                Return False
+            End If
             IDTranslationAdd(pRow(0), NewID, eIDType.Folder) 'Translate new ID into old ID
         ElseIf pSection = 5 Then    'Notes
             If pRow.Length < 3 Then

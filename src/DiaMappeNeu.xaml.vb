@@ -51,7 +51,10 @@ Class DiaMappeNeu
             End If
         Else
             ' Rename folder
-            mFolder.folderUpdateID(_folderID, TextBoxName.Text, True)
+            If Not mFolder.folderUpdateID(_folderID, TextBoxName.Text, True) Then
+                MessageBox.Show("Error renaming folder", "Rename folder")
+                Exit Sub
+            End If
         End If
         ResultNewName = TextBoxName.Text
         Me.Close()

@@ -104,12 +104,16 @@ Module mFolder
 
     End Function ' readFolderConfigFile
 
-    Private Sub writeFolderConfigFile()
+    ''' <summary>
+    ''' Returns False when the file cannot be written. The old file then comes back from the
+    ''' backup, and the next call reads the table again from it, so the change is not kept.
+    ''' </summary>
+    Private Function writeFolderConfigFile() As Boolean
 
         Dim myfile As String = mDatabase.DatabaseDir & "\" & FolderConfigFilename
         ' Moves the current file aside as the backup first, so a failed write can be recovered by
         ' FileExistsRestore.
-        mFileServices.prepareForWrite(myfile)
+        Dim movedAside As Boolean = mFileServices.prepareForWrite(myfile)
 
         Dim tab As String = vbTab
         Dim i As Integer
@@ -141,9 +145,15 @@ Module mFolder
 
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.Message)
+            If movedAside And File.Exists(myfile & "_bck") Then File.Delete(myfile)
+            mFileServices.FileExistsRestore(myfile, True)
+            _init = False
+            Return False
         End Try
 
-    End Sub ' writeFolderConfigFile
+        Return True
+
+    End Function ' writeFolderConfigFile
 
 #End Region
 
@@ -203,7 +213,7 @@ Module mFolder
         ' With pCommit False the row stays in memory only, until a later committing call writes
         ' the whole table.
         If pCommit Then
-            writeFolderConfigFile()
+            If Not writeFolderConfigFile() Then Return -1
         End If
 
         Return newID
@@ -224,7 +234,7 @@ Module mFolder
         r(0).Item("FolderName") = pFolderName
 
         If pCommit Then
-            writeFolderConfigFile()
+            If Not writeFolderConfigFile() Then Return False
         End If
 
         Return True
@@ -244,7 +254,7 @@ Module mFolder
 
         r(0).Delete()
         If pCommit Then
-            writeFolderConfigFile()
+            If Not writeFolderConfigFile() Then Return False
         End If
 
         Return True
