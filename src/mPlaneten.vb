@@ -65,6 +65,9 @@ Public Module mPlaneten
         Next
 
         filename = mDatabase.DatabaseDir & "\" & PlanetConfigFilename
+        ' A missing file comes back from its "_bck" backup. Without one, every chart type keeps
+        ' the defaults above, as with a file that holds only its header.
+        If Not mFileServices.FileExistsRestore(filename, True) Then Return True
 
         lineno = 0
         Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(filename, Text.Encoding.Default)
@@ -171,6 +174,7 @@ Public Module mPlaneten
         Try
             ' The current file becomes the "_bck" backup before the new one is written.
             Call My.Computer.FileSystem.RenameFile(filename, fName)
+        Catch ex As IO.FileNotFoundException
         Catch ex As Exception
             Call MessageBox.Show(ex.Message)
         End Try
@@ -612,13 +616,15 @@ Public Module mPlaneten
         pHoroskop.Planets(objID_GalacticCenter).Azimut = -1
 
         ' Only index 1 passes date and zodiac; the loop passes the length alone. Lengths below 0
-        ' mean "not computed" and are skipped.
+        ' mean "not computed" and are skipped. AC..IC, the Arabic points and the cusps are not
+        ' computed here but set later in the chart's zodiac, and keep that value when a calculated
+        ' chart comes here again (mAspekte.IsAspektExt).
         If pHoroskop.Zodiac <> mTierkreis.eZodiac.Tropical Then
             pHoroskop.Planets(1).Length = mTierkreis.getSideric(pHoroskop.Planets(1).Length, _
                                                                 pHoroskop.DateTime.JD, _
                                                                 pHoroskop.Zodiac)
-            For i = 2 To maxObjectExtended
-                If pHoroskop.Planets(i).Length >= 0 Then
+            For i = 2 To objID_GalacticCenter
+                If pHoroskop.Planets(i).Length >= 0 And (i < objID_AC Or i > objID_IC) And (i < objID_PointOfFortune Or i > objID_PointOFDeath) Then
                     pHoroskop.Planets(i).Length = mTierkreis.getSideric(pHoroskop.Planets(i).Length)
                 End If
             Next
@@ -804,7 +810,9 @@ Public Module mPlaneten
                     MessageBox.Show("Ungültige PlanetenID: " & pPlanetID, "Fehler in mPlaneten.CalculateOnePlanet")
                     LThis = -1
             End Select
-            If pHoroskop.Zodiac <> mTierkreis.eZodiac.Tropical Then
+            ' The Arabic points come from the chart's own lengths and cusps, which are already in
+            ' its zodiac; the galactic center comes tropical.
+            If pHoroskop.Zodiac <> mTierkreis.eZodiac.Tropical And (pPlanetID < objID_PointOfFortune Or pPlanetID > objID_PointOFDeath) Then
                 LThis = mTierkreis.getSideric(LThis, JD, pHoroskop.Zodiac)
             End If
             pL = LThis
