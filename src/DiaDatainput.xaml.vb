@@ -170,6 +170,8 @@ Partial Public Class DiaDatainput
         '-------------------------------------------- Zeitzone und Verschiebung
         If _LoadHoroskop Then
 
+            ' The offset text is set first, because the click handler below parses it.
+            TextBoxVerschieung.Text = _DateTime.StrTime(_Horoskop.OrtItem.ManualOffset)
 
             If _Horoskop.OrtItem.UseManualOffset Then
 
@@ -186,8 +188,6 @@ Partial Public Class DiaDatainput
                 RadioButtonZonenzeit_Click(Nothing, Nothing)
 
             End If
-
-            TextBoxVerschieung.Text = _DateTime.StrTime(_Horoskop.OrtItem.ManualOffset)
 
             mTimezone.TimezoneGetOffset(_Horoskop.OrtItem.TimezoneOffset, _TimeZoneItem)
 
