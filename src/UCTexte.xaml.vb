@@ -163,13 +163,16 @@ Public Class UCTexte
         End If
 
         ' The section order here is the display order: general, sign, house, sign reference,
-        ' aspects, chart-type notes.
+        ' house reference, aspects, chart-type notes.
         TextAsp = mRTFManipulate.concatenateRTFDocuments(Title1, Title2, True)
         If Text3.Length > 0 Then
             TextAsp = mRTFManipulate.concatenateRTFDocuments(TextAsp, Text3, True)
         End If
         If Title2Ref.Length > 0 Then
             TextAsp = mRTFManipulate.concatenateRTFDocuments(TextAsp, Title2Ref, True)
+        End If
+        If Text3Ref.Length > 0 Then
+            TextAsp = mRTFManipulate.concatenateRTFDocuments(TextAsp, Text3Ref, True)
         End If
         If AspText.Length > 0 Then
             TextAsp = mRTFManipulate.concatenateRTFDocuments(TextAsp, AspText, True)
