@@ -96,8 +96,9 @@ Public Class clDateTime
             mDebug.Logfile("clDateTime\DateTimeIsTimeString 1", "Exception: " + ex.Message, 2)
             DateTimeIsTimeString = False
         End Try
-        ' The minus sign applies only to Hour; Minute and Second stay positive.
-        If negative Then
+        ' The minus sign applies only to Hour, and only when Hour was just set from the text;
+        ' Minute and Second stay positive.
+        If negative And pUpdate And DateTimeIsTimeString Then
             Hour = -Hour
         End If
     End Function

@@ -136,6 +136,16 @@ Public Class PlacesTests
         Assert.Equal("-05:30:00", New clDateTime().StrTime(-5.5F))
     End Sub
 
+    ' Checking a negative time text without update leaves the stored time as it was.
+    <Fact>
+    Public Sub DateTimeIsTimeString_NegativeTextSetsHourOnlyOnUpdate()
+        Dim t As New clDateTime With {.Hour = 5}
+        Assert.True(t.DateTimeIsTimeString("-01:30:00", False))
+        Assert.Equal(5, t.Hour)
+        Assert.True(t.DateTimeIsTimeString("-01:30:00", True))
+        Assert.Equal({-1, 30}, {t.Hour, t.Minute})
+    End Sub
+
     <Fact>
     Public Sub PPRelations_WriteFilterDeleteAndReadBack()
         reloadRelations()
