@@ -290,7 +290,7 @@ Public Class clDateTime
             s = ""
         End Try
         If pInclWeekday Then
-            s = GetDayname(False) + ", " + s
+            s = mTexts.STxt(mTexts.eTxt.WeekDay, New Date(pYear, pMonth, pDay).DayOfWeek) + ", " + s
         End If
         StrDate = s
     End Function

@@ -146,6 +146,33 @@ Public Class PlacesTests
         Assert.Equal({-1, 30}, {t.Hour, t.Minute})
     End Sub
 
+    ' StrDate with its own day, month and year names the weekday of that date. The weekday names
+    ' come from mTexts, whose loader needs WPF, so a small table stands in for strings.csv.
+    <Fact>
+    Public Sub StrDate_NamesTheWeekdayOfThePassedDate()
+        Dim table As New Data.DataTable()
+        table.Columns.Add("key", GetType(Integer))
+        table.Columns.Add("index", GetType(Integer))
+        table.Columns.Add("DE")
+        table.Columns.Add("EN")
+        For d = 0 To 6
+            table.Rows.Add(mTexts.eTxt.WeekDay, d, "W" & d, "")
+        Next
+        Dim texts = GetType(clDateTime).Assembly.GetType("Aquarius3.mTexts")
+        Dim tableField = texts.GetField("txTable", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim initField = texts.GetField("_Initialized", BindingFlags.NonPublic Or BindingFlags.Static)
+        tableField.SetValue(Nothing, table)
+        initField.SetValue(Nothing, True)
+        Try
+            Dim dt As New clDateTime With {.Day = 1, .Month = 1, .Year = 2024}     ' a Monday
+            Assert.StartsWith("W3, ", dt.StrDate(3, 1, 2024, True, True))           ' a Wednesday
+            Assert.StartsWith("W1, ", dt.StrDate(True, True))
+        Finally
+            initField.SetValue(Nothing, False)
+            tableField.SetValue(Nothing, Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub PPRelations_WriteFilterDeleteAndReadBack()
         reloadRelations()
