@@ -77,8 +77,8 @@ Public Class clDateTime
         Dim myTime As Date
         Dim s As String
         Dim negative As Boolean
-        ' pString must not be empty, because the sign check runs outside the Try.
-        If (pString.Substring(0, 1) = "-") Then
+        ' Left also takes an empty text, which then goes to Date.Parse like any other.
+        If Left(pString, 1) = "-" Then
             negative = True
             pString = pString.Substring(1, pString.Length - 1)
         End If
@@ -107,7 +107,7 @@ Public Class clDateTime
         Dim myTime As Date
         Dim s As String
         Dim negative As Boolean
-        If pString.Substring(0, 1) = "-" Then
+        If Left(pString, 1) = "-" Then
             negative = True
             pString = pString.Substring(1, pString.Length - 1)
         End If

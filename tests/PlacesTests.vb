@@ -136,7 +136,8 @@ Public Class PlacesTests
         Assert.Equal("-05:30:00", New clDateTime().StrTime(-5.5F))
     End Sub
 
-    ' Checking a negative time text without update leaves the stored time as it was.
+    ' Checking a negative time text without update leaves the stored time as it was; an emptied
+    ' time or offset box (DiaDatainput) is read, not thrown on.
     <Fact>
     Public Sub DateTimeIsTimeString_NegativeTextSetsHourOnlyOnUpdate()
         Dim t As New clDateTime With {.Hour = 5}
@@ -144,6 +145,10 @@ Public Class PlacesTests
         Assert.Equal(5, t.Hour)
         Assert.True(t.DateTimeIsTimeString("-01:30:00", True))
         Assert.Equal({-1, 30}, {t.Hour, t.Minute})
+        Assert.True(t.DateTimeIsTimeString("", True))
+        Assert.Equal({0, 0}, {t.Hour, t.Minute})
+        Dim h, m, s As Integer
+        Assert.True(t.DateTimeIsTimeString("", h, m, s))
     End Sub
 
     ' StrDate with its own day, month and year names the weekday of that date. The weekday names
