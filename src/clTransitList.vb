@@ -411,7 +411,8 @@ Public Class clTransitList
     ''' <summary>
     ''' Merges aspect entries with the same planets and aspect ID whose periods overlap or lie
     ''' within 2 of each other. For example, i 100–110 and c 95–101 become i 95–110, and c is marked
-    ''' invalid.
+    ''' invalid. Two entries that each have an exact time are separate passes, which the aspect
+    ''' loop split on purpose, and stay apart.
     ''' </summary>
     Private Sub ClearDuplicateAspects()
         ' spezielle! rechenintensive! Funktion zum Finden doppelter Einträge innerhalb von _Transitlist.
@@ -425,6 +426,7 @@ Public Class clTransitList
                        _TraList.Item(i).Planet2ID = _TraList.Item(c).Planet2ID And
                        _TraList.Item(i).ValueID = _TraList.Item(c).ValueID And
                        Not _TraList.Item(c).Stat = TrListElement.eStat.ungültig And
+                       Not (_TraList.Item(i).JDExact > 0 And _TraList.Item(c).JDExact > 0) And
                        Not c = i Then
 
                         If _TraList.Item(c).JDBegin < _TraList.Item(i).JDBegin And _TraList.Item(c).JDEnd >= _TraList.Item(i).JDBegin - 2 Then

@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports Xunit
 
 Public Class AstronomyTests
@@ -180,6 +181,21 @@ Public Class AstronomyTests
             Assert.InRange(Diff(CDbl(r(3).Replace("r", "")), lil), -31.0, 31.0)
             Assert.InRange(Diff(CDbl(r(4).Replace("r", "")), lil), -6.0, 6.0)
         Next
+    End Sub
+
+    ' The aspect loop of clTransitList gives a retrograde planet's second exact pass of the same
+    ' aspect an entry of its own; the merge of duplicates keeps it and joins only the piece
+    ' without an exact time (back in orb after one step out) to the pass before it.
+    <Fact>
+    Public Sub TransitList_KeepsEachExactPassOfAnAspect()
+        Dim list As New clTransitList(100, 300, Nothing)
+        Dim entries = CType(GetType(clTransitList).GetField("_TraList", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(list), List(Of clTransitList.TrListElement))
+        For Each e In {({100.0, 180.0, 150.0}), ({180.0, 260.0, 210.0}), ({262.0, 300.0, 0.0})}
+            entries.Add(New clTransitList.TrListElement(clTransitList.eElementType.Aspekt) With {.Planet1ID = 9, .Planet2ID = 1, .ValueID = 4, .JDBegin = e(0), .JDEnd = e(1), .JDExact = e(2)})
+        Next
+        GetType(clTransitList).GetMethod("ClearDuplicateAspects", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(list, Nothing)
+        Assert.Equal({150.0, 210.0}, entries.Select(Function(x) x.JDExact))
+        Assert.Equal({180.0, 300.0}, entries.Select(Function(x) x.JDEnd))
     End Sub
 
 End Class
