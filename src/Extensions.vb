@@ -77,8 +77,8 @@ Public Class clDateTime
         Dim myTime As Date
         Dim s As String
         Dim negative As Boolean
-        ' pString must not be empty, because the sign check runs outside the Try.
-        If (pString.Substring(0, 1) = "-") Then
+        ' Left also takes an empty text, which then goes to Date.Parse like any other.
+        If Left(pString, 1) = "-" Then
             negative = True
             pString = pString.Substring(1, pString.Length - 1)
         End If
@@ -96,8 +96,9 @@ Public Class clDateTime
             mDebug.Logfile("clDateTime\DateTimeIsTimeString 1", "Exception: " + ex.Message, 2)
             DateTimeIsTimeString = False
         End Try
-        ' The minus sign applies only to Hour; Minute and Second stay positive.
-        If negative Then
+        ' The minus sign applies only to Hour, and only when Hour was just set from the text;
+        ' Minute and Second stay positive.
+        If negative And pUpdate And DateTimeIsTimeString Then
             Hour = -Hour
         End If
     End Function
@@ -106,7 +107,7 @@ Public Class clDateTime
         Dim myTime As Date
         Dim s As String
         Dim negative As Boolean
-        If pString.Substring(0, 1) = "-" Then
+        If Left(pString, 1) = "-" Then
             negative = True
             pString = pString.Substring(1, pString.Length - 1)
         End If
@@ -289,7 +290,7 @@ Public Class clDateTime
             s = ""
         End Try
         If pInclWeekday Then
-            s = GetDayname(False) + ", " + s
+            s = mTexts.STxt(mTexts.eTxt.WeekDay, New Date(pYear, pMonth, pDay).DayOfWeek) + ", " + s
         End If
         StrDate = s
     End Function
