@@ -150,6 +150,14 @@ Module mFileServices
 
     End Function ' myCLng
 
+    ''' <summary>
+    ''' A text field for the tab-separated files: quoted, with inner quotes doubled, so that a tab,
+    ''' quote or line break stays inside the field when TextFieldParser reads it back.
+    ''' </summary>
+    Friend Function quoteField(pValue As Object) As String
+        Return """" & pValue.ToString.Replace("""", """""") & """"
+    End Function ' quoteField
+
 #End Region ' Converting
 
 End Module

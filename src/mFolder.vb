@@ -127,9 +127,7 @@ Module mFolder
             For i = 0 To DT.Rows.Count - 1
                 Dim row As DataRow = DT.Rows(i)
                 s = row.Item("FolderID").ToString & tab
-                ' The name is quoted, inner quotes doubled, as mParameter writes its strings, so a
-                ' tab or quote in it stays inside its field.
-                s &= """" & row.Item("FolderName").ToString.Replace("""", """""") & """" & tab
+                s &= quoteField(row.Item("FolderName")) & tab
                 s += row.Item("FolderType").ToString
 
                 ' Only the first data row carries the version. The reader takes the maximum over

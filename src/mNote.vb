@@ -142,10 +142,8 @@ Module mNote
                 drow = DT.Rows(i1)
                 hstr2 = drow("HoroscopeID").ToString & del
                 hstr2 &= drow("NoteType").ToString & del
-                ' Header and text are quoted, inner quotes doubled, as mParameter writes its
-                ' strings, so a tab, quote or line break in them stays inside its field.
-                hstr2 &= """" & drow("Header").ToString.Replace("""", """""") & """" & del
-                hstr2 &= """" & drow("Text").ToString.Replace("""", """""") & """" & del
+                hstr2 &= quoteField(drow("Header")) & del
+                hstr2 &= quoteField(drow("Text")) & del
                 drow = Nothing
                 If i1 = 0 Then
                     hstr2 &= del & version.ToString

@@ -277,7 +277,7 @@ Module mParameter
                 line = line & x("ForID").ToString & sep
                 line = line & x("ForIndex").ToString & sep
                 line = line & x("ValueInteger").ToString & sep
-                line += """" & x("ValueString").ToString.Replace("""", """""") & """" & sep
+                line += quoteField(x("ValueString")) & sep
                 ' Written with the current culture's decimal separator. The reader turns a comma
                 ' into a point and parses with the invariant culture.
                 line = line & x("ValueDouble").ToString & sep
